@@ -1,0 +1,2 @@
+Partial Public Class Appfunc_dataQuery
+End Class

@@ -1,0 +1,155 @@
+Partial Public Class Appfunc_log
+
+    '''<summary>
+    '''dbGrid1 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents dbGrid1 As Global.System.Web.UI.WebControls.DataGrid
+
+    '''<summary>
+    '''lblRecordNum 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents lblRecordNum As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''btnFirst 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents btnFirst As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''lblFirst 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents lblFirst As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''btnPre 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents btnPre As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''lblPre 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents lblPre As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''btnNext 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents btnNext As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''lblNext 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents lblNext As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''btnLast 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents btnLast As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''lblLast 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents lblLast As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''lblCurPage 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents lblCurPage As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''lblPageNum 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents lblPageNum As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''txtCurPage 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents txtCurPage As Global.System.Web.UI.WebControls.TextBox
+
+    '''<summary>
+    '''btnGo 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents btnGo As Global.System.Web.UI.WebControls.Button
+
+    '''<summary>
+    '''txtSortField 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents txtSortField As Global.System.Web.UI.HtmlControls.HtmlInputHidden
+
+    '''<summary>
+    '''panelMain 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents panelMain As Global.System.Web.UI.WebControls.Panel
+
+    '''<summary>
+    '''form1 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成。
+    '''修改它将需要将它的声明从设计器文件移动到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+End Class

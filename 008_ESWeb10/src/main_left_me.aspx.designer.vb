@@ -1,0 +1,21 @@
+Partial Public Class main_left_me
+Protected WithEvents Form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+
+'''<summary>
+'''Profile property.
+'''</summary>
+Protected ReadOnly Property Profile() As Global.System.Web.Profile.DefaultProfile
+    Get
+        Return CType(Me.Context.Profile,Global.System.Web.Profile.DefaultProfile)
+    End Get
+End Property
+
+'''<summary>
+'''ApplicationInstance property.
+'''</summary>
+Protected ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
+    Get
+        Return CType(Me.Context.ApplicationInstance,Global.ASP.global_asax)
+    End Get
+End Property
+End Class
