@@ -3,7 +3,7 @@ Option Explicit On
 Imports System.Collections
 Imports privoTiaWeb10
 
-Class RequestUrl_customLogin
+Public Class RequestUrl_customLogin
     Inherits ESBasePage
     Implements System.Web.SessionState.IRequiresSessionState
 

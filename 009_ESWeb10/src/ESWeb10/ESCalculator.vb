@@ -391,7 +391,7 @@ Public Class ESCalculator
     ''' txt. Otherwise the block's template is filled with current values, evaluated, formatted, and
     ''' stored back into moArrV.
     ''' </summary>
-    Private Sub Calculate(Sheet As String, r As Integer, c As Integer, ByRef v As String, ByRef txt As String, Optional rm As Resources.ResourceManager = Nothing)
+    Private Sub Calculate(Sheet As String, r As Integer, c As Integer, ByRef v As String, ByRef txt As String, Optional rm As System.Resources.ResourceManager = Nothing)
         Dim col, row As Integer
         Dim arrcol, arrrow As ArrayList
         Dim hCellAtt As Hashtable

@@ -19,7 +19,7 @@ Public Class ExcelView
         End Select
         Return tdStyle
     End Function
-    Shared Function MakeImg(ByRef oCell As Hashtable, ByVal sheetNo As Integer, ByVal r As Long, ByVal c As Long, ByVal arrT As ArrayList, ByVal mRm As Resources.ResourceManager) As String
+    Shared Function MakeImg(ByRef oCell As Hashtable, ByVal sheetNo As Integer, ByVal r As Long, ByVal c As Long, ByVal arrT As ArrayList, ByVal mRm As System.Resources.ResourceManager) As String
         Dim sVal As String
         If getProp(oCell, "v", "") = "" Then Return ""
         If Not oCell.ContainsKey("src") Then Return ""

@@ -31,6 +31,20 @@ Namespace Excel
         xlThisMonth = 9
     End Enum
 
+    Friend Enum XlIMEMode
+        xlIMEModeNoControl = 0
+        xlIMEModeOn = 1
+        xlIMEModeOff = 2
+        xlIMEModeDisable = 3
+        xlIMEModeHiragana = 4
+        xlIMEModeKatakana = 5
+        xlIMEModeKatakanaHalf = 6
+        xlIMEModeAlphaFull = 7
+        xlIMEModeAlpha = 8
+        xlIMEModeHangulFull = 9
+        xlIMEModeHangul = 10
+    End Enum
+
     Friend Enum XlContainsOperator
         xlContains = 0
         xlDoesNotContain = 1

@@ -1,0 +1,118 @@
+' Stand-in for ESCore's templates (ESTmp), records (ESRepCase) and work items (ESWorkItem),
+' read from the server stand-in's store.
+Imports ESCommon
+
+Public Class ESTmp
+    Protected mState As CESType_ConnState
+    Protected mRow As DataRow
+    Protected mErrNumber As Integer
+    Protected mErrDesc As String = ""
+
+    Public Sub conn(ByVal state As CESType_ConnState, Optional ByVal conn As dhRichClient3.cConnection = Nothing)
+        mState = state
+    End Sub
+
+    ''' <summary>Finds a template by id (mode 1) or by name (mode 2).</summary>
+    Public Function GetOne(ByVal key As String, ByVal mode As Integer) As Boolean
+        Dim t As DataTable = Store.Query("select * from tmps where " & If(mode = 2, "name", "rtId") & " = @p0", key)
+        If t.Rows.Count = 0 Then
+            mErrNumber = vbObjectError + 101
+            mErrDesc = "模板 " & key & " 不存在。"
+            Return False
+        End If
+        mRow = t.Rows(0)
+        Return True
+    End Function
+
+    Public ReadOnly Property rtId() As String
+        Get
+            Return CStr(mRow("rtId"))
+        End Get
+    End Property
+
+    Public ReadOnly Property rtName() As String
+        Get
+            Return CStr(mRow("name"))
+        End Get
+    End Property
+
+    Public ReadOnly Property errNumber() As Integer
+        Get
+            Return mErrNumber
+        End Get
+    End Property
+
+    Public ReadOnly Property errDescription() As String
+        Get
+            Return mErrDesc
+        End Get
+    End Property
+End Class
+
+Public Class ESTmpClass_2
+    Inherits ESTmp
+End Class
+
+Public Class ESRepCase
+    Private mState As CESType_ConnState
+    Private mErrDesc As String = ""
+
+    Public Sub connect(ByVal state As CESType_ConnState)
+        mState = state
+    End Sub
+
+    ''' <summary>Checks that a record exists; rtId receives its template.</summary>
+    Public Function checkState(ByVal rcId As String, Optional ByVal p2 As Object = Nothing, Optional ByRef rtId As String = "") As Boolean
+        Dim t As DataTable = Store.Query("select rtId from cases where rcId = @p0", rcId)
+        If t.Rows.Count = 0 Then
+            mErrDesc = "记录 " & rcId & " 不存在。"
+            Return False
+        End If
+        rtId = CStr(t.Rows(0)(0))
+        Return True
+    End Function
+
+    Public ReadOnly Property errDescription() As String
+        Get
+            Return mErrDesc
+        End Get
+    End Property
+End Class
+
+Public Class ESWorkItem
+    Private mState As CESType_ConnState
+    Private mRow As DataRow
+    Private mErrDesc As String = ""
+
+    Public Sub connect(ByVal state As CESType_ConnState)
+        mState = state
+    End Sub
+
+    Public Function GetOne(ByVal wiId As String, Optional ByVal p2 As Object = Nothing) As Boolean
+        Dim t As DataTable = Store.Query("select w.*, c.rtId from workItems w join cases c on c.rcId = w.rcId where w.wiId = @p0", wiId)
+        If t.Rows.Count = 0 Then
+            mErrDesc = "工作项 " & wiId & " 不存在。"
+            Return False
+        End If
+        mRow = t.Rows(0)
+        Return True
+    End Function
+
+    Public ReadOnly Property rtId() As String
+        Get
+            Return CStr(mRow("rtId"))
+        End Get
+    End Property
+
+    Public ReadOnly Property RcId() As String
+        Get
+            Return CStr(mRow("rcId"))
+        End Get
+    End Property
+
+    Public ReadOnly Property errDescription() As String
+        Get
+            Return mErrDesc
+        End Get
+    End Property
+End Class
