@@ -1,5 +1,6 @@
 ' Stand-in for the server that the site talks to: its state lives in one SQLite database
-' (appSetting ServerStore), created on first use from the seed script (appSetting ServerSeed).
+' (appSetting ServerStore), created on first use from the seed scripts (*.sql of the folder
+' that appSetting ServerSeed names, in name order).
 Imports System.Configuration
 Imports System.IO
 Imports Mono.Data.Sqlite
@@ -25,13 +26,16 @@ Public NotInheritable Class Store
                 mPath = MapPath(ConfigurationManager.AppSettings("ServerStore"))
                 If Not File.Exists(mPath) Then
                     Directory.CreateDirectory(Path.GetDirectoryName(mPath))
-                    Dim seed As String = File.ReadAllText(MapPath(ConfigurationManager.AppSettings("ServerSeed")))
+                    Dim seeds() As String = Directory.GetFiles(MapPath(ConfigurationManager.AppSettings("ServerSeed")), "*.sql")
+                    Array.Sort(seeds, StringComparer.Ordinal)
                     Using cn As New SqliteConnection("Data Source=" & mPath & ";Version=3;")
                         cn.Open()
-                        Using cmd As SqliteCommand = cn.CreateCommand()
-                            cmd.CommandText = seed
-                            cmd.ExecuteNonQuery()
-                        End Using
+                        For Each seed As String In seeds
+                            Using cmd As SqliteCommand = cn.CreateCommand()
+                                cmd.CommandText = File.ReadAllText(seed)
+                                cmd.ExecuteNonQuery()
+                            End Using
+                        Next
                     End Using
                 End If
             End If

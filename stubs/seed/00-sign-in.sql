@@ -1,4 +1,5 @@
--- Seed of the server stand-in's store (see Store.vb): run once when the database file is made.
+-- Seed of the server stand-in's store (see ESCommon/Store.vb), run once when the database file is made:
+-- what signing in needs.
 -- Passwords are kept as SHA-256 hex digests.
 CREATE TABLE home (id INTEGER PRIMARY KEY, CompanyName TEXT, Address TEXT, Zip TEXT, Tel TEXT, Fax TEXT,
   Email TEXT, WebUrl TEXT, BankName TEXT, BankAccount TEXT, TaxNo TEXT, jPerson TEXT, acctDay INTEGER,

@@ -1,0 +1,100 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Net
+Imports System.Linq
+Imports System.Net.Http
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>The site as the README starts it, on a fresh server store; one for all HTTP tests.</summary>
+Public Class SiteFixture
+    Implements IDisposable
+    ''' <summary>The port of the test site: ESWEB_TEST_PORT, else 8080.</summary>
+    Public Shared ReadOnly Port As Integer = CInt(If(Environment.GetEnvironmentVariable("ESWEB_TEST_PORT"), "8080"))
+    Public Shared ReadOnly Root As String = FindRoot()
+    Public ReadOnly BaseUrl As String = "http://127.0.0.1:" & Port & "/"
+
+    Private Shared Function FindRoot() As String
+        Dim d As String = AppDomain.CurrentDomain.BaseDirectory
+        While Not File.Exists(Path.Combine(d, "start.sh"))
+            d = Path.GetDirectoryName(d.TrimEnd("/"c))
+        End While
+        Return d
+    End Function
+
+    Public Sub New()
+        Run("stop " & Port)
+        Dim store As String = Path.Combine(Root, "site", "App_Data", "server.db3")
+        If File.Exists(store) Then File.Delete(store)
+        Run(CStr(Port))
+    End Sub
+
+    Private Shared Sub Run(ByVal args As String)
+        Dim p As Process = Process.Start(New ProcessStartInfo("bash", Path.Combine(Root, "start.sh") & " " & args) With {.UseShellExecute = False})
+        p.WaitForExit()
+        If p.ExitCode <> 0 Then Throw New Exception("start.sh " & args & " failed")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Run("stop " & Port)
+    End Sub
+End Class
+
+<CollectionDefinition("site")>
+Public Class SiteCollection
+    Implements ICollectionFixture(Of SiteFixture)
+End Class
+
+''' <summary>A browser of one user: its own cookies (and so its own session).</summary>
+Public Class Browser
+    Private ReadOnly mClient As HttpClient
+    Private ReadOnly mBase As String
+
+    Public Sub New(ByVal site As SiteFixture)
+        mBase = site.BaseUrl
+        mClient = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer, .AllowAutoRedirect = False})
+    End Sub
+
+    Public Function [Get](ByVal url As String, Optional ByVal referrer As String = Nothing) As String
+        Dim m As New HttpRequestMessage(HttpMethod.Get, mBase & url)
+        If referrer IsNot Nothing Then m.Headers.Referrer = New Uri(referrer)
+        Return Send(m)
+    End Function
+
+    ''' <summary>Posts form fields (name, value, name, value ...).</summary>
+    Public Function Post(ByVal url As String, ByVal ParamArray fields() As String) As String
+        Return PostFrom(url, Nothing, fields)
+    End Function
+
+    Public Function PostFrom(ByVal url As String, ByVal referrer As String, ByVal ParamArray fields() As String) As String
+        Dim l As New List(Of KeyValuePair(Of String, String))
+        For i As Integer = 0 To fields.Length - 1 Step 2
+            l.Add(New KeyValuePair(Of String, String)(fields(i), fields(i + 1)))
+        Next
+        Dim m As New HttpRequestMessage(HttpMethod.Post, mBase & url) With {.Content = New FormUrlEncodedContent(l)}
+        m.Headers.Add("xh-id", "1")
+        If referrer IsNot Nothing Then m.Headers.Referrer = New Uri(referrer)
+        Return Send(m)
+    End Function
+
+    ''' <summary>Opens a WebForms page and posts it back as a click on button, with the page's own fields.</summary>
+    Public Function Submit(ByVal url As String, ByVal button As String, ByVal ParamArray fields() As String) As String
+        Dim page As String = [Get](url)
+        Dim f As New Dictionary(Of String, String)
+        For Each m As Match In Regex.Matches(page, "<input[^>]*type=""hidden""[^>]*>")
+            Dim n As Match = Regex.Match(m.Value, "name=""([^""]*)""")
+            Dim v As Match = Regex.Match(m.Value, "value=""([^""]*)""")
+            If n.Success Then f(n.Groups(1).Value) = WebUtility.HtmlDecode(v.Groups(1).Value)
+        Next
+        f("__EVENTTARGET") = button
+        For i As Integer = 0 To fields.Length - 1 Step 2
+            f(fields(i)) = fields(i + 1)
+        Next
+        Return Post(url, f.SelectMany(Function(kv) {kv.Key, kv.Value}).ToArray())
+    End Function
+
+    Private Function Send(ByVal m As HttpRequestMessage) As String
+        Dim r As HttpResponseMessage = mClient.SendAsync(m).Result
+        Return r.Content.ReadAsStringAsync().Result
+    End Function
+End Class
