@@ -3,7 +3,7 @@
 Imports System.Text
 Imports System.Text.RegularExpressions
 
-Public Class Calculator
+Partial Public Class Calculator
     ''' <summary>
     ''' Evaluates an Excel formula whose cell references were replaced by values; #date# literals
     ''' become date serials. Returns the result as text.
@@ -26,6 +26,6 @@ Public Class Calculator
     End Function
 End Class
 
-Public Class CalculatorClass
+Partial Public Class CalculatorClass
     Inherits Calculator
 End Class

@@ -1,6 +1,6 @@
 ' Stand-in for ESCommon.IRecordset, the server's record set: rows of a query, read
 ' forwards (EOF, moveNext, Fields) or by position (RowFields). Field indexes are 0-based.
-Public Class IRecordset
+Partial Public Class IRecordset
     Private mT As DataTable
     Private mRow As Integer
     Private mTotal As Integer

@@ -2,7 +2,7 @@
 ' working on the server stand-in's store.
 Imports ESCommon
 
-Public Class ESM
+Partial Public Class ESM
     Private mState As CESType_ConnState
     Private mConn As dhRichClient3.cConnection
     Private mErrNumber As Integer
@@ -47,12 +47,12 @@ Public Class ESM
     End Function
 End Class
 
-Public Class ESMClass
+Partial Public Class ESMClass
     Inherits ESM
 End Class
 
 ''' <summary>Automatic numbers handed out to open records.</summary>
-Public Class ESStdAutoId
+Partial Public Class ESStdAutoId
     Private mState As CESType_ConnState
 
     Public Sub conn(ByVal state As CESType_ConnState)
@@ -66,7 +66,7 @@ Public Class ESStdAutoId
 End Class
 
 ''' <summary>Deputies: who may work on whose behalf.</summary>
-Public Class ESAgentSet
+Partial Public Class ESAgentSet
     Private mState As CESType_ConnState
 
     Public Sub conn(ByVal state As CESType_ConnState)

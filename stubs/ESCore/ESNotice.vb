@@ -5,7 +5,7 @@ Public Enum CESType_Notice_Type
     notice_module = 1
 End Enum
 
-Public Class ESNotice
+Partial Public Class ESNotice
     Friend mRow As DataRow
 
     Public ReadOnly Property Id() As String
@@ -39,12 +39,12 @@ Public Class ESNotice
     End Property
 End Class
 
-Public Class ESNoticeClass
+Partial Public Class ESNoticeClass
     Inherits ESNotice
 End Class
 
 ''' <summary>The notices still valid, newest first, 1-based.</summary>
-Public Class ESNoticeList
+Partial Public Class ESNoticeList
     Private mState As CESType_ConnState
     Private mItems As New List(Of ESNotice)
 

@@ -2,7 +2,7 @@
 ' read from the server stand-in's store.
 Imports ESCommon
 
-Public Class ESTmp
+Partial Public Class ESTmp
     Protected mState As CESType_ConnState
     Protected mRow As DataRow
     Protected mErrNumber As Integer
@@ -49,11 +49,11 @@ Public Class ESTmp
     End Property
 End Class
 
-Public Class ESTmpClass_2
+Partial Public Class ESTmpClass_2
     Inherits ESTmp
 End Class
 
-Public Class ESRepCase
+Partial Public Class ESRepCase
     Private mState As CESType_ConnState
     Private mErrDesc As String = ""
 
@@ -79,7 +79,7 @@ Public Class ESRepCase
     End Property
 End Class
 
-Public Class ESWorkItem
+Partial Public Class ESWorkItem
     Private mState As CESType_ConnState
     Private mRow As DataRow
     Private mErrDesc As String = ""

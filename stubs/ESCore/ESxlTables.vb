@@ -14,7 +14,7 @@ Public Structure CESType_FilterXlTable
     Public excludeHidden As Boolean
 End Structure
 
-Public Class ESxlTable
+Partial Public Class ESxlTable
     Friend mRow As DataRow
 
     Public ReadOnly Property Id() As Integer
@@ -43,7 +43,7 @@ Public Class ESxlTable
 End Class
 
 ''' <summary>The tables of a template, 1-based.</summary>
-Public Class ESxlTables
+Partial Public Class ESxlTables
     Implements IEnumerable
     Private mState As CESType_ConnState
     Private mItems As New List(Of ESxlTable)

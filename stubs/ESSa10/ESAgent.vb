@@ -4,7 +4,7 @@ Imports System.Security.Cryptography
 Imports System.Text
 Imports ESCommon
 
-Public Class ESAgent
+Partial Public Class ESAgent
     Private mErrDesc As String = ""
 
     Public ReadOnly Property errDescription() As String
@@ -81,6 +81,6 @@ Public Class ESAgent
     End Function
 End Class
 
-Public Class ESAgentClass
+Partial Public Class ESAgentClass
     Inherits ESAgent
 End Class

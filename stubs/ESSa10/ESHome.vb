@@ -1,7 +1,7 @@
 ' Stand-in for ESSa10.ESHome: the company profile and sign-in options kept by the server stand-in.
 Imports ESCommon
 
-Public Class ESHome
+Partial Public Class ESHome
     Private mState As CESType_ConnState
 
     Public Sub conn(ByVal m_state As CESType_ConnState)
@@ -31,6 +31,6 @@ Public Class ESHome
     End Property
 End Class
 
-Public Class ESHomeClass
+Partial Public Class ESHomeClass
     Inherits ESHome
 End Class

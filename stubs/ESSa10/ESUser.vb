@@ -8,7 +8,7 @@ Public Structure CESType_UserOption
     Public WiDateNum As Integer
 End Structure
 
-Public Class ESUser
+Partial Public Class ESUser
     Private mState As CESType_ConnState
     Private mErrNumber As Integer
     Private mErrDesc As String = ""
@@ -47,6 +47,6 @@ Public Class ESUser
     End Function
 End Class
 
-Public Class ESUserClass
+Partial Public Class ESUserClass
     Inherits ESUser
 End Class

@@ -2,7 +2,7 @@
 ' kept by the server stand-in as one row a property.
 Imports ESCommon
 
-Public Class DataGridStyle
+Partial Public Class DataGridStyle
     Private mState As CESType_ConnState
     Protected mProps As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     Protected mErrNumber As String = "0"
@@ -289,6 +289,6 @@ Public Class DataGridStyle
     End Property
 End Class
 
-Public Class DataGridStyleClass
+Partial Public Class DataGridStyleClass
     Inherits DataGridStyle
 End Class

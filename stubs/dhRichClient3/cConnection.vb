@@ -2,7 +2,7 @@
 ' handing on to Mono.Data.Sqlite. Only the members that the project calls.
 Imports Mono.Data.Sqlite
 
-Public Class cConnection
+Partial Public Class cConnection
     Private mCn As SqliteConnection
     Private mTrans As New Stack(Of SqliteTransaction)
 
@@ -75,7 +75,7 @@ Public Class cConnection
     End Sub
 End Class
 
-Public Class cRecordset
+Partial Public Class cRecordset
     Private mT As DataTable
 
     Public Sub New(ByVal t As DataTable)
