@@ -264,7 +264,7 @@ Partial Public Class AgentSet
     '''</remarks>
     Protected Shadows ReadOnly Property Profile() As Global.System.Web.Profile.DefaultProfile
         Get
-            Return CType(MyBase.Profile, Global.System.Web.Profile.DefaultProfile)
+            Return CType(Me.Context.Profile, Global.System.Web.Profile.DefaultProfile)
         End Get
     End Property
 
@@ -276,7 +276,7 @@ Partial Public Class AgentSet
     '''</remarks>
     Protected Shadows ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
         Get
-            Return CType(MyBase.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(Me.Context.ApplicationInstance, Global.ASP.global_asax)
         End Get
     End Property
 End Class

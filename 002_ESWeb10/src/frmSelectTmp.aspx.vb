@@ -83,9 +83,6 @@ Public Class frmSelectTmp
 
         Dim iRtTmp As Integer
 
-        Dim oMenu As New ESCore.ESMenuClass()
-        oMenu.item(iRtTmp)
-
         Try
             oRtTmps.conn(thisConn.m_state)
 

@@ -41,7 +41,7 @@ Public Class sa_chgPwd
 		Dim oUser As ESSa10.ESUser
 		oUser = New ESSa10.ESUserClass
 		oUser.conn(thisConn.m_state)
-		oUser.GetOne ( 1 , iif ( ViewState ( "login" ) = "" , thisConn.m_login.userLogin , ViewState ( "login" ) ) )
+		oUser.GetOne ( 3 , iif ( ViewState ( "login" ) = "" , thisConn.m_login.userLogin , ViewState ( "login" ) ) )
 
 		'^o^...如果是数据库管理员登陆，是不能修改密码
 		'      这一点，用户自己是明白的，自己也不愿意修改，
