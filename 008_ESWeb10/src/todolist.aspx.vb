@@ -526,7 +526,7 @@ PerfExit:
 
             End With
 
-        Catch ex As Xml.XmlException
+        Catch ex As System.Xml.XmlException
             errWindow.errDebug(Me, ex.LineNumber, ex.Message, True)
             lblRecordNum.Text = 0
             Me.ViewState("PageCount") = 1
@@ -797,7 +797,7 @@ PerfExit:
 
         If Not (Me.ViewState("thisColIndex") Is Nothing) Then Me.thisColIndex = Me.ViewState("thisColIndex")
         eItem = e.Item
-        Dim theXml As Xml.XmlElement
+        Dim theXml As System.Xml.XmlElement
 
         theXml = Session("goOp")
 

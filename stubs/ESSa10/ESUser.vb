@@ -32,11 +32,13 @@ Partial Public Class ESUser
     ''' <summary>The list options of a user (0: the signed-in user).</summary>
     Public Function GetOption(ByVal userId As Short) As CESType_UserOption
         Dim o As New CESType_UserOption
-        Dim t As DataTable = Store.Query("select showDoneWi, wiDateUnit, wiDateNum from users where id = @p0", If(userId = 0, CInt(mState.userId), userId))
+        Dim t As DataTable = Store.Query("select showDoneWi, wiDateUnit, wiDateNum, dftWin, dftRtId from users where id = @p0", If(userId = 0, CInt(mState.userId), userId))
         If t.Rows.Count > 0 Then
             o.ShowDoneWi = CInt(t.Rows(0)(0))
             o.WiDateUnit = CInt(t.Rows(0)(1))
             o.WiDateNum = CInt(t.Rows(0)(2))
+            o.DftWin = CInt(t.Rows(0)(3))
+            o.DftRtId = CStr(t.Rows(0)(4))
         End If
         Return o
     End Function

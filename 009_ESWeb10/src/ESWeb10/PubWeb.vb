@@ -101,5 +101,10 @@ Public Module PubWeb
         If b Is Nothing Then Return ""
         Return Encoding.UTF8.GetString(b)
     End Function
+
+    ''' <summary>把一项加到以 splitChar 分隔的列表（同 inc.pubfunc 的）</summary>
+    Public Function f_appItemToList(ByVal itemName As String, ByRef itemList As String, Optional ByVal splitChar As String = ",", Optional ByVal ignoreChkRepeat As Boolean = False) As Boolean
+        Return inc.pubfunc.f_appItemToList(itemName, itemList, splitChar, ignoreChkRepeat)
+    End Function
 End Module
 End Namespace

@@ -1,0 +1,126 @@
+' Stand-in for ESCore's work-item lists (ESWorkItems, ESxlTable.GetData) and their states, read
+' from the server stand-in's store. A work item's state: 0 waiting, 1 in progress, 2 done;
+' state1: 1 when the user has taken it (opened it), 0 when free.
+Imports ESCommon
+
+Public Enum CESEnum_wiState
+    estate_Init = 0
+    wi_open_all = 3
+    All = 4
+End Enum
+
+Public Enum CESEnum_wiState1
+    wi_State_Nil = -1
+    estate_Free = 0
+    wi_appoint = 1
+End Enum
+
+Public Enum CESEnum_OrdType
+    esOrdAsc = 1
+    esOrdDesc = 2
+End Enum
+
+Partial Public Class ESWorkItems
+    Private mState As CESType_ConnState
+    Private mErrNumber As Integer
+    Private mErrDesc As String = ""
+
+    Public Sub connect(ByVal state As CESType_ConnState)
+        mState = state
+    End Sub
+
+    Public ReadOnly Property errNumber() As Integer
+        Get
+            Return mErrNumber
+        End Get
+    End Property
+
+    Public ReadOnly Property errDescription() As String
+        Get
+            Return mErrDesc
+        End Get
+    End Property
+
+    ''' <summary>A user's work items in a state (0 waiting, 1 in progress, wi_open_all both), one page of them.</summary>
+    Public Function GetList(ByVal userId As Integer, ByVal state As CESEnum_wiState, Optional ByVal p3 As Object = Nothing,
+            Optional ByVal pageSize As Integer = 0, Optional ByVal pageIndex As Integer = 1, Optional ByVal showFields As String = "",
+            Optional ByVal ordByFld As String = "", Optional ByVal ordBy As CESEnum_OrdType = 0, Optional ByVal replacerId As Integer = 0,
+            Optional ByRef totalCount As Integer = 0, Optional ByVal p11 As Object = Nothing) As IRecordset
+        Return Query(userId, state, CESEnum_wiState1.wi_State_Nil, "", "", "", showFields, ordByFld, ordBy, pageSize, pageIndex, totalCount)
+    End Function
+
+    ' The columns a list may show: the names of the user's column settings and what they read.
+    Private Shared ReadOnly Cols As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+        {"tName", "w.tName"}, {"CreByName", "u.name"}, {"CreDate", "c.creDate"}, {"wiDesc", "w.wiDesc"},
+        {"dlDate", "w.dlDate"}, {"ComDate", "w.comDate"}}
+
+    ''' <summary>
+    ''' Work items with their records: the key columns (_rcId, _wiId, _state1, _first, _dlDate) and the
+    ''' columns of showFields (XML of c elements, named by their fldName), sorted by a shown column.
+    ''' </summary>
+    Friend Shared Function Query(ByVal userId As Integer, ByVal state As CESEnum_wiState, ByVal state1 As CESEnum_wiState1,
+            ByVal rtId As String, ByVal rcId As String, ByVal wiId As String, ByVal showFields As String, ByVal ordByFld As String,
+            ByVal ordBy As Integer, ByVal pageSize As Integer, ByVal pageIndex As Integer, ByRef totalCount As Integer) As IRecordset
+        Dim sel As String = "w.rcId as _rcId, w.wiId as _wiId, w.state1 as _state1, w.isFirst as _first, w.dlDate as _dlDate"
+        Dim names As New List(Of String)
+        Dim order As String = "w.creDate, w.wiId"
+        If showFields <> "" Then
+            Dim x As New System.Xml.XmlDocument
+            x.LoadXml(showFields)
+            For Each c As System.Xml.XmlElement In x.DocumentElement.SelectNodes("c")
+                Dim expr As String = Nothing
+                If Not Cols.TryGetValue(c.InnerText, expr) Then Continue For
+                sel &= ", " & expr & " as c" & names.Count
+                Dim name As String = If(c.GetAttribute("fldName") <> "", c.GetAttribute("fldName"), c.InnerText)
+                If String.Compare(name, ordByFld, True) = 0 Or String.Compare(c.InnerText, ordByFld, True) = 0 Then
+                    order = expr & If(ordBy = CESEnum_OrdType.esOrdDesc, " desc", "") & ", w.wiId"
+                End If
+                names.Add(name)
+            Next
+        End If
+        Dim where As String = " from workItems w join cases c on c.rcId = w.rcId left join users u on u.id = c.creBy" &
+            " where w.userId = @p0 and (@p1 = '' or c.rtId = @p1) and (@p2 = '' or w.rcId = @p2) and (@p3 = '' or w.wiId = @p3)" &
+            " and (@p4 < 0 or w.state1 = @p4) and w.state " &
+            If(state = CESEnum_wiState.wi_open_all, "in (0, 1)", If(state = CESEnum_wiState.All, ">= 0", "= " & CInt(state)))
+        totalCount = CInt(Store.Scalar("select count(*)" & where, userId, rtId, rcId, wiId, CInt(state1)))
+        Dim page As String = ""
+        If pageSize > 0 Then page = " limit " & pageSize & " offset " & (Math.Max(pageIndex, 1) - 1) * pageSize
+        Dim t As DataTable = Store.Query("select " & sel & where & " order by " & order & page, userId, rtId, rcId, wiId, CInt(state1))
+        For i As Integer = 0 To names.Count - 1
+            If Not t.Columns.Contains(names(i)) Then t.Columns("c" & i).ColumnName = names(i)
+        Next
+        Return New IRecordset(t, totalCount)
+    End Function
+End Class
+
+Partial Public Class ESxlTable
+    Private mErrNumber As Integer
+    Private mErrDesc As String = ""
+
+    Public ReadOnly Property errNumber() As Integer
+        Get
+            Return mErrNumber
+        End Get
+    End Property
+
+    Public ReadOnly Property errDescription() As String
+        Get
+            Return mErrDesc
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The records of this table's template that have work items of the user in the given states
+    ''' (a page of them; with rcId or wiId, that record or item). Work items belong to a record's
+    ''' first table; the other tables list none.
+    ''' </summary>
+    Public Function GetData(ByVal userId As Integer, Optional ByVal grpFilter As String = "", Optional ByVal rcId As String = "",
+            Optional ByVal tid As Integer = 0, Optional ByVal pageSize As Integer = 0, Optional ByVal pageIndex As Integer = 1,
+            Optional ByVal cond As String = "", Optional ByVal showFields As String = "", Optional ByVal state As CESEnum_wiState = 0,
+            Optional ByVal state1 As CESEnum_wiState1 = 0, Optional ByVal wiId As String = "", Optional ByRef titleCols As String = "",
+            Optional ByVal ordByFld As String = "", Optional ByVal ordBy As Integer = 0, Optional ByRef totalCount As Integer = 0) As IRecordset
+        Dim rtId As String = CStr(mRow("rtId"))
+        If CInt(Store.Scalar("select min(id) from xlTables where rtId = @p0", rtId)) <> Id Then Return New IRecordset()
+        Return ESWorkItems.Query(userId, state, state1, rtId, If(rcId, ""), If(wiId, ""), showFields, ordByFld, ordBy, pageSize, pageIndex, totalCount)
+    End Function
+End Class

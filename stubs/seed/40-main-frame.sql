@@ -1,0 +1,42 @@
+-- Seed of the server stand-in's store: what the main frame, its menus and the to-do list need.
+
+-- Work items: state 0 waiting, 1 in progress, 2 done; state1 1 once the user has taken (opened) it;
+-- isFirst 2 on a record's first step (deleting it deletes the record).
+ALTER TABLE workItems ADD COLUMN tName TEXT NOT NULL DEFAULT '';
+ALTER TABLE workItems ADD COLUMN wiDesc TEXT NOT NULL DEFAULT '';
+ALTER TABLE workItems ADD COLUMN creDate TEXT;
+ALTER TABLE workItems ADD COLUMN dlDate TEXT;
+ALTER TABLE workItems ADD COLUMN comDate TEXT;
+ALTER TABLE workItems ADD COLUMN state1 INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE workItems ADD COLUMN isFirst INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE workItems ADD COLUMN openTime TEXT;
+
+INSERT INTO cases (rcId, rtId, lockedBy, creBy, creDate) VALUES ('RC0001', '1', NULL, 3, '2026-12-10 09:30:00');
+INSERT INTO workItems (wiId, rcId, userId, state, tName, wiDesc, creDate, dlDate, comDate, isFirst) VALUES
+  ('WI0001', 'RC0001', 3, 2, '填报', '差旅费报销', '2026-12-10 09:30:00', NULL, '2026-12-10 09:30:00', 2),
+  ('WI0002', 'RC0001', 2, 0, '财务审核', '李四的差旅费报销，请审核', '2026-12-10 09:30:00', '2027-01-31 18:00:00', NULL, 0);
+
+-- Users: noAgent (may name no deputies), mgrId (manager), the window opened at sign-in (dftWin 4:
+-- a new record of template dftRtId).
+ALTER TABLE users ADD COLUMN noAgent INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE users ADD COLUMN mgrId INTEGER;
+ALTER TABLE users ADD COLUMN dftWin INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE users ADD COLUMN dftRtId TEXT NOT NULL DEFAULT '';
+UPDATE users SET mgrId = 3 WHERE id = 4;
+
+-- zhangsan has named lisi as deputy; a deputy's session works on behalf of the user in onBehalfOf.
+INSERT INTO agents (clientId, agentUserId, sphere, tmpIds, beginTime, dueTime, createTime, style, state) VALUES
+  (2, 3, 0, '', '2026-12-01 00:00:00', NULL, '2026-12-01 00:00:00', 0, 0);
+ALTER TABLE sessions ADD COLUMN onBehalfOf INTEGER;
+
+-- Links to other sites, and the roles that see them.
+CREATE TABLE outerLinks (id INTEGER PRIMARY KEY, name TEXT NOT NULL, url TEXT NOT NULL, paras TEXT NOT NULL DEFAULT '',
+  classFullName TEXT NOT NULL DEFAULT '', ifShow INTEGER NOT NULL DEFAULT 1, ifOpen INTEGER NOT NULL DEFAULT 0);
+INSERT INTO outerLinks VALUES (1, '公司网站', 'example.com', 'user|1', '常用链接', 1, 1);
+CREATE TABLE outerLinkAcl (linkId INTEGER NOT NULL, roleId INTEGER NOT NULL, PRIMARY KEY (linkId, roleId));
+INSERT INTO outerLinkAcl VALUES (1, 1);
+
+-- Requests to become a user (main/userreq.aspx), for the administrator to accept.
+CREATE TABLE userReqs (id INTEGER PRIMARY KEY AUTOINCREMENT, isOuter INTEGER NOT NULL, name TEXT NOT NULL,
+  login TEXT NOT NULL COLLATE NOCASE, pwd TEXT NOT NULL, company TEXT, address TEXT, zip TEXT, tel TEXT, dept TEXT,
+  mobile TEXT, email TEXT, attribute TEXT, reqTime TEXT NOT NULL);
