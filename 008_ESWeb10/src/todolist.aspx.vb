@@ -284,7 +284,7 @@ Public Class Main_todolist
         If ifChecks.Length > 1 Then
             For i As Integer = 1 To ifChecks.Length - 1
                 Dim th1 As Integer = CType(ifChecks(i), Integer)
-                CType(dbGrid1.Items(th1).Cells(0).Controls(0), System.Web.UI.HtmlControls.HtmlInputCheckBox).Checked = True
+                If th1 < dbGrid1.Items.Count Then CType(dbGrid1.Items(th1).Cells(0).Controls(0), System.Web.UI.HtmlControls.HtmlInputCheckBox).Checked = True
             Next
         End If
     End Sub

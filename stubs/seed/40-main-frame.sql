@@ -11,10 +11,13 @@ ALTER TABLE workItems ADD COLUMN state1 INTEGER NOT NULL DEFAULT 0;
 ALTER TABLE workItems ADD COLUMN isFirst INTEGER NOT NULL DEFAULT 0;
 ALTER TABLE workItems ADD COLUMN openTime TEXT;
 
-INSERT INTO cases (rcId, rtId, lockedBy, creBy, creDate) VALUES ('RC0001', '1', NULL, 3, '2026-12-10 09:30:00');
+INSERT INTO cases (rcId, rtId, lockedBy, creBy, creDate) VALUES ('RC0001', '1', NULL, 3, '2026-12-10 09:30:00'),
+  ('RC0002', '1', NULL, 4, '2026-12-12 14:00:00');
 INSERT INTO workItems (wiId, rcId, userId, state, tName, wiDesc, creDate, dlDate, comDate, isFirst) VALUES
   ('WI0001', 'RC0001', 3, 2, '填报', '差旅费报销', '2026-12-10 09:30:00', NULL, '2026-12-10 09:30:00', 2),
-  ('WI0002', 'RC0001', 2, 0, '财务审核', '李四的差旅费报销，请审核', '2026-12-10 09:30:00', '2027-01-31 18:00:00', NULL, 0);
+  ('WI0002', 'RC0001', 2, 0, '财务审核', '李四的差旅费报销，请审核', '2026-12-10 09:30:00', '2027-01-31 18:00:00', NULL, 0),
+  ('WI0003', 'RC0002', 4, 2, '填报', '办公用品报销', '2026-12-12 14:00:00', NULL, '2026-12-12 14:00:00', 2),
+  ('WI0004', 'RC0002', 2, 0, '财务审核', '王五的办公用品报销，请审核', '2026-12-12 14:00:00', '2026-12-14 18:00:00', NULL, 0);
 
 -- Users: noAgent (may name no deputies), mgrId (manager), the window opened at sign-in (dftWin 4:
 -- a new record of template dftRtId).
