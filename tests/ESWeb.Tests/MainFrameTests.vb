@@ -1,0 +1,101 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>The main frame, its menus, the to-do lists and working for another user, over HTTP as a user runs them.</summary>
+<Collection("site")>
+Public Class MainFrameTests
+    Private ReadOnly mSite As SiteFixture
+
+    Public Sub New(ByVal site As SiteFixture)
+        mSite = site
+    End Sub
+
+    Private Function SignIn(ByVal login As String, ByVal pwd As String) As Browser
+        Dim b As New Browser(mSite)
+        Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/customlogin.aspx", "uLogin", login, "uPwd", pwd))
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub FramesetShowsTheMenusOfTheUsersRole()
+        Dim b As Browser = SignIn("zhangsan", "123456")
+        Assert.Contains("<title>欢迎您，[张三]</title>", b.Get("main/frameset.aspx"))
+        Dim head As String = b.Get("main/head.aspx")
+        Assert.Contains("left_me.aspx", head)
+        Assert.DoesNotContain("left_sys.aspx", head)
+        Dim tree As String = b.Get("main/left_begin.aspx")
+        Assert.Contains("href=""../main/todolist.aspx?tid1=1&amp;repref=1"" target=""main"">费用报销单 (财务报表)</a>", tree)
+        Assert.Contains("href=""http://example.com?user=zhangsan"" target=""_blank"">公司网站</a>", tree)
+        Assert.Contains("<a href=""../sa/chgpwd.aspx"" target=""main"">修改密码</a>", b.Get("main/left_me.aspx"))
+        Assert.Contains("<option value=""1"">费用报销单</option>", b.Get("main/left_log.aspx"))
+        Assert.Equal("", b.Get("main/left_sys.aspx"))
+        Dim admin As Browser = SignIn("admin", "admin")
+        Assert.Contains("left_sys.aspx", admin.Get("main/head.aspx"))
+        Assert.Contains("<a href=""../sys/sysUsersSet.aspx"" target=""main"">用户管理</a>", admin.Get("main/left_sys.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub TodoListShowsTheWaitingItemAndOpensItsRecord()
+        Dim b As Browser = SignIn("zhangsan", "123456")
+        Assert.Contains("李四的差旅费报销，请审核", b.Get("main/todolist.aspx"))
+        Dim r As String = b.Submit("main/todolist.aspx", "dbGrid1$ctl01$ctl01")
+        Assert.Contains("Appfunc/main.aspx?repref=&rcId=RC0001&wiId=WI0002&aepUrl=../Main/todolist.aspx&tid1=0&isReadOnly=0", r)
+        ' The opened item can be given back.
+        Assert.Contains("放弃处理", b.Get("main/todolist.aspx"))
+        Assert.Contains("MsgBox space(5) & ""执行[放弃处理]操作""", b.Submit("main/todolist.aspx", "dbGrid1$ctl01$ctl03"))
+    End Sub
+
+    <Fact>
+    Public Sub TodoListSortsByAColumn()
+        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim page As String = b.Submit("main/todolist.aspx", "dbGrid1$ctl00$ctl09")
+        Assert.True(page.IndexOf("王五的办公用品报销") < page.IndexOf("李四的差旅费报销"))
+    End Sub
+
+    <Theory>
+    <InlineData("main/todolist.aspx?tid1=1&repref=1")>
+    <InlineData("main/todoViews.aspx?tid1=1&repref=1")>
+    Public Sub BatchHandsTheTickedItemsToTheBatchPage(ByVal list As String)
+        Dim b As Browser = SignIn("zhangsan", "123456")
+        ' Whichever free item comes first: an item taken by another test leaves the template's list.
+        Assert.Matches("BatchDowiClick\('todoBatch.aspx\?tid=1&rtid=1&swiIds=WI000\d&srcIds=RC000\d'\)",
+                       b.Submit(list, "btnBatchDowi", "dbGrid1$ctl01$chkSel", "on"))
+        Dim none As String = b.Submit(list, "btnBatchDowi")
+        Assert.DoesNotContain("BatchDowiClick('", none)
+        Assert.Contains("showError.aspx?errMessage=" & Web.HttpUtility.UrlEncode("没有可以处理的工作。"), none)
+    End Sub
+
+    <Fact>
+    Public Sub WorkListViewOpensAnItemReadOnly()
+        Dim b As Browser = SignIn("zhangsan", "123456")
+        Assert.Contains("window.open('../Appfunc/main.aspx?repref=&rcId=RC0001&wiId=WI0002&aepUrl=../Main/todoViews.aspx&tid1=0&isReadOnly=1','_blank')",
+                        b.Submit("main/todoViews.aspx", "dbGrid1$ctl01$ctl03"))
+    End Sub
+
+    <Fact>
+    Public Sub ADeputyWorksForTheUserWhoNamedHim()
+        Dim b As Browser = SignIn("lisi", "123456")
+        Assert.Contains("<option value=""2"">张三</option>", b.Get("main/selectReplacer.aspx"))
+        Assert.Contains("<title>欢迎您，[李四]</title>", b.Get("main/FrameSet.aspx?conid=4"))
+        Assert.Contains("<title>代理登录 -- [李四]正在代理[张三]工作</title>", b.Get("main/Frameset.aspx?conid=2"))
+        Assert.Contains("李四的差旅费报销，请审核", b.Get("main/todolist.aspx"))
+        Assert.DoesNotContain("left_me.aspx", b.Get("main/head.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub RegistrationRequestIsKeptOnce()
+        Dim b As New Browser(mSite)
+        Dim fields() As String = {"btnSubmit", "提交", "txtName", "赵六", "txtLogin", "zhaoliu", "txtPwd", "x", "txtDept", "销售部"}
+        Assert.Contains("注册申请已提交", b.Submit("main/userreq.aspx", "", fields))
+        Assert.Contains("alert('登录名 zhaoliu 已被使用。')", b.Submit("main/userreq.aspx", "", fields))
+        Assert.Contains("请输入姓名。", b.Submit("main/userreq.aspx", "", "btnSubmit", "提交", "txtLogin", "x"))
+    End Sub
+
+    <Fact>
+    Public Sub ErrorPopupAndOuterFrameShowWhatTheyAreGiven()
+        Dim b As Browser = SignIn("zhangsan", "123456")
+        Assert.Contains("<span id=""lblError"">a&lt;b<br><br>c</span>", b.Get("main/showError.aspx?errNumber=5&errMessage=" & Uri.EscapeDataString("a<b" & vbCrLf & "c")))
+        Assert.Contains("src=""../Appfunc/main.aspx?repref=1&rcId=RC0001&wiId=WI0002&aepUrl=preMain.aspx&isReadOnly=0&flag=B""",
+                        b.Get("main/Framemain.aspx?op=dowi&repref=1&rcId=RC0001&wiId=WI0002"))
+    End Sub
+End Class
