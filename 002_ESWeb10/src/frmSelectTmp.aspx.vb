@@ -83,6 +83,9 @@ Public Class frmSelectTmp
 
         Dim iRtTmp As Integer
 
+        Dim oMenu As New ESCore.ESMenuClass()
+        oMenu.item(iRtTmp)
+
         Try
             oRtTmps.conn(thisConn.m_state)
 

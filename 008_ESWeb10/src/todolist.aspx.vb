@@ -284,7 +284,7 @@ Public Class Main_todolist
         If ifChecks.Length > 1 Then
             For i As Integer = 1 To ifChecks.Length - 1
                 Dim th1 As Integer = CType(ifChecks(i), Integer)
-                CType(dbGrid1.Items(th1).Cells(0).Controls(0), System.Web.UI.HtmlControls.HtmlInputCheckBox).Checked = True
+                If th1 < dbGrid1.Items.Count Then CType(dbGrid1.Items(th1).Cells(0).Controls(0), System.Web.UI.HtmlControls.HtmlInputCheckBox).Checked = True
             Next
         End If
     End Sub
@@ -526,7 +526,7 @@ PerfExit:
 
             End With
 
-        Catch ex As Xml.XmlException
+        Catch ex As System.Xml.XmlException
             errWindow.errDebug(Me, ex.LineNumber, ex.Message, True)
             lblRecordNum.Text = 0
             Me.ViewState("PageCount") = 1
@@ -797,7 +797,7 @@ PerfExit:
 
         If Not (Me.ViewState("thisColIndex") Is Nothing) Then Me.thisColIndex = Me.ViewState("thisColIndex")
         eItem = e.Item
-        Dim theXml As Xml.XmlElement
+        Dim theXml As System.Xml.XmlElement
 
         theXml = Session("goOp")
 

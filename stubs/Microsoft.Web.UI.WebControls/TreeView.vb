@@ -1,24 +1,37 @@
-' Stand-in for the IE web controls' TreeView: the nodes are drawn as a nested list of links.
-' Each link carries its node index ("0", "0.1", ...) in an "index" attribute; the page's own
-' client script (e.g. an onclick on the tree) decides what a click does. The selected node is bold.
+' Stand-in for the IE web controls' TreeView (Microsoft.Web.UI.WebControls): the nodes are drawn as
+' a plain nested list. A node with a NavigateUrl is a link into its Target frame; any other node is a
+' link that carries its index ("0", "0.1", ...) in an "index" attribute, for the page's own script.
+' The selected node is bold.
 Imports System.Web
 Imports System.Web.UI
-Imports System.Web.UI.WebControls
+
+Partial Public Class TreeNode
+    Public Property Text As String = ""
+    Public Property ID As String = ""
+    Public Property Target As String = ""
+    Public Property NavigateUrl As String = ""
+    Public Property ImageUrl As String = ""
+    Public Property ExpandedImageUrl As String = ""
+    Public Property Expanded As Boolean
+    Public ReadOnly Property Nodes As New TreeNodeCollection
+End Class
+
+Partial Public Class TreeNodeCollection
+    Inherits System.Collections.ObjectModel.Collection(Of TreeNode)
+
+    Public Sub AddAt(ByVal index As Integer, ByVal node As TreeNode)
+        Insert(index, node)
+    End Sub
+End Class
 
 Partial Public Class TreeView
-    Inherits WebControl
+    Inherits Global.System.Web.UI.WebControls.WebControl
 
-    Private ReadOnly mNodes As New TreeNodeCollection
-
-    Public Sub New()
-        MyBase.New(HtmlTextWriterTag.Div)
-    End Sub
-
-    Public ReadOnly Property Nodes() As TreeNodeCollection
-        Get
-            Return mNodes
-        End Get
-    End Property
+    Public Property SystemImagesPath As String = ""
+    Public Property Target As String = ""
+    Public Property ImageUrl As String = ""
+    Public Property ExpandedImageUrl As String = ""
+    Public ReadOnly Property Nodes As New TreeNodeCollection
 
     ''' <summary>The index of the selected node, e.g. "0.1" (ViewState keeps it).</summary>
     Public Property SelectedNodeIndex() As String
@@ -30,8 +43,14 @@ Partial Public Class TreeView
         End Set
     End Property
 
+    Protected Overrides ReadOnly Property TagKey As HtmlTextWriterTag
+        Get
+            Return HtmlTextWriterTag.Div
+        End Get
+    End Property
+
     Protected Overrides Sub RenderContents(ByVal w As HtmlTextWriter)
-        RenderNodes(w, mNodes, "")
+        RenderNodes(w, Nodes, "")
     End Sub
 
     Private Sub RenderNodes(ByVal w As HtmlTextWriter, ByVal nodes As TreeNodeCollection, ByVal prefix As String)
@@ -40,33 +59,21 @@ Partial Public Class TreeView
         For i As Integer = 0 To nodes.Count - 1
             Dim n As TreeNode = nodes(i)
             Dim idx As String = prefix & i
+            w.Write("<li>")
+            Dim img As String = If(n.ImageUrl <> "", n.ImageUrl, ImageUrl)
+            If img <> "" Then w.Write("<img src=""" & HttpUtility.HtmlAttributeEncode(img) & """ alt="""" /> ")
             Dim text As String = HttpUtility.HtmlEncode(n.Text)
             If idx = SelectedNodeIndex Then text = "<b>" & text & "</b>"
-            w.Write("<li><a href=""javascript:void(0)"" index=""" & idx & """>" & text & "</a>")
-            If n.Expanded Then RenderNodes(w, n.Nodes, idx & ".")
+            If n.NavigateUrl <> "" Then
+                Dim t As String = If(n.Target <> "", n.Target, Target)
+                w.Write("<a href=""" & HttpUtility.HtmlAttributeEncode(n.NavigateUrl) & """" &
+                        If(t <> "", " target=""" & HttpUtility.HtmlAttributeEncode(t) & """", "") & ">" & text & "</a>")
+            Else
+                w.Write("<a href=""javascript:void(0)"" index=""" & idx & """>" & text & "</a>")
+            End If
+            RenderNodes(w, n.Nodes, idx & ".")
             w.Write("</li>")
         Next
         w.Write("</ul>")
-    End Sub
-End Class
-
-Partial Public Class TreeNode
-    Private ReadOnly mNodes As New TreeNodeCollection
-
-    Public Property Text() As String = ""
-    Public Property Expanded() As Boolean
-
-    Public ReadOnly Property Nodes() As TreeNodeCollection
-        Get
-            Return mNodes
-        End Get
-    End Property
-End Class
-
-Partial Public Class TreeNodeCollection
-    Inherits System.Collections.ObjectModel.Collection(Of TreeNode)
-
-    Public Sub AddAt(ByVal index As Integer, ByVal node As TreeNode)
-        Insert(index, node)
     End Sub
 End Class

@@ -43,7 +43,7 @@ Public Class PersonalTests
 
     <Fact>
     Public Sub DeputiesAreSavedShownAgainAndRevoked()
-        Dim b As Browser = SignedIn("zhangsan", "123456")
+        Dim b As Browser = SignedIn("admin", "admin")
         Assert.Contains("请至少选择一个代理人。", b.Submit("sa/AgentSet.aspx", "btn_save"))
         Assert.Contains("保存成功。", b.Submit("sa/AgentSet.aspx", "btn_save", "hidIds", "3", "hidNames", "李四", "hidSphere", "0",
                                                "hidAllTmpIds", "1", "rdoEnd", "rdoNoDate"))
