@@ -30,17 +30,46 @@ End Structure
 
 
 ''' <summary>
-''' Negative values hide or lock the cell, and zero and above choose an editor. No member uses -2.
+''' Negative values hide or lock the cell, and zero and above choose an editor. Several names share
+''' a value: the parts name the same styles differently.
 ''' </summary>
 Public Enum editStyle
     DisplayNone = -5
+    sHide = -5
+    HideCell = -5
     VisibitiHidden = -4
     hiddenV = -3
+    hidden = -3
+    NoneNoneRow = -3
+    slave = -2
+    MergeCell = -2
     cantEdit = -1
+    disableEdit = -1
+    Normal = -1
     textbox = 0
     dropdown = 1
     tree = 2
     list = 3
+    treeselect = 4
+    newImg = 4
+    searchText = 5
+    canWrite = 5
+    ''' <summary>The depth given to a formula whose order of calculation is unknown: after all others.</summary>
+    SumByM2 = 99
+End Enum
+
+''' <summary>Base type of a cell (bt): how it is shown.</summary>
+Public Enum editType
+    Txt = 2
+    Image = 6
+    Link = 7
+End Enum
+
+''' <summary>Style of a template table (t@s): the direction it grows in.</summary>
+Public Enum esTabStyle
+    ExpandVertical = 2
+    ExpandHorizontal = 3
+    ExpandBoth = 4
 End Enum
 Public Enum CESEnum_CompOp
     opEqual = 1
@@ -73,4 +102,12 @@ Public Enum CesEnum_ShowDoneWiType
     CesShowDoneWiNo = 1
     CesShowDoneWiFilter = 2
 End Enum
+
+''' <summary>Shared enums of the pages: the kinds of data source of a standard tree.</summary>
+Public Class GlobalVar
+    Public Enum CeTreeValType
+        CeTree_valSet = 1
+        CeTree_table = 2
+    End Enum
+End Class
 End Namespace

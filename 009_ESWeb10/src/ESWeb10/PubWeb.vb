@@ -101,5 +101,51 @@ Public Module PubWeb
         If b Is Nothing Then Return ""
         Return Encoding.UTF8.GetString(b)
     End Function
+
+    ''' <summary>删除目录中两天前的文件（图表、下载等临时文件）</summary>
+    Public Sub DeleteOldFileInDir(ByVal path As String)
+        If Not System.IO.Directory.Exists(path) Then Exit Sub
+        For Each f As String In System.IO.Directory.GetFiles(path)
+            Try
+                If System.IO.File.GetLastWriteTime(f) < Now.AddDays(-2) Then System.IO.File.Delete(f)
+            Catch ex As System.IO.IOException
+            End Try
+        Next
+    End Sub
+
+    ''' <summary>列号的字母：1 为 A，27 为 AA</summary>
+    Public Function ColCombiner(ByVal c As Long) As String
+        Dim s As String = ""
+        While c > 0
+            s = Chr(65 + CInt((c - 1) Mod 26)) & s
+            c = (c - 1) \ 26
+        End While
+        Return s
+    End Function
+
+    ''' <summary>单元格地址，如 (3, 2) 为 B3</summary>
+    Public Function CellCombiner(ByVal r As Long, ByVal c As Long) As String
+        Return ColCombiner(c) & r
+    End Function
+
+    ''' <summary>单元格：moAtts 为输出到页面 td 上的属性</summary>
+    Public Class cell
+        Public Shared moAtts() As String = {"s", "fid", "bt", "rowSpan", "colSpan"}
+    End Class
+
+    ''' <summary>页面按名字引入的单元格输出函数（ESWeb10.ExcelView）</summary>
+    Public Class ExcelView
+        Public Shared Function MakeImg(ByRef oCell As Hashtable, ByVal sheetNo As Integer, ByVal r As Long, ByVal c As Long, ByVal arrT As ArrayList, ByVal mRm As System.Resources.ResourceManager) As String
+            Return ESWeb10.ExcelView.MakeImg(oCell, sheetNo, r, c, arrT, mRm)
+        End Function
+
+        Public Shared Function MakeHref(ByRef oCell As Hashtable, ByVal page As System.Web.UI.Page) As String
+            Return ESWeb10.ExcelView.MakeHref(oCell, page)
+        End Function
+
+        Public Shared Function MakeTxt(ByRef oCell As Hashtable, ByVal r As Long, ByVal c As Long, ByVal kk As String) As String
+            Return ESWeb10.ExcelView.MakeTxt(oCell, r, c, kk)
+        End Function
+    End Class
 End Module
 End Namespace

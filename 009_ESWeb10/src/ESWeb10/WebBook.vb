@@ -178,10 +178,10 @@ Namespace ESWeb10
             ' ESRules is 1-based. A rule gets a menu item only if its Op list includes manual and
             ' it is flagged appMenu. The result is "ids|names", two comma lists in the same order.
             For i As Integer = 1 To Me.m_oRuleQrys.Count
-                If PubWeb.f_itemExists(RulesType.manual, Me.m_oRuleQrys.item(i).Op, ",") Then
+                If inc.pubfunc.f_itemExists(RulesType.manual, Me.m_oRuleQrys.item(i).Op, ",") Then
                     If CType(Me.m_oRuleQrys.item(i), ESCore.ESRuleQry).appMenu Then
-                        PubWeb.f_appItemToList(Me.m_oRuleQrys.item(i).RuleId, sIds, ",")
-                        PubWeb.f_appItemToList(Me.m_oRuleQrys.item(i).RuleName, sNames, ",")
+                        inc.pubfunc.f_appItemToList(Me.m_oRuleQrys.item(i).RuleId, sIds, ",")
+                        inc.pubfunc.f_appItemToList(Me.m_oRuleQrys.item(i).RuleName, sNames, ",")
                     End If
                 End If
             Next

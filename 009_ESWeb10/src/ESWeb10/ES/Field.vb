@@ -98,6 +98,12 @@ Public Class Field
             End If
         End Get
     End Property
+    ''' <summary>The coordinates of the field as read from table tId (coordinatesEx).</summary>
+    Default Public ReadOnly Property Item(ByVal tId As Integer) As String
+        Get
+            Return coordinatesEx(tId)
+        End Get
+    End Property
     Public ReadOnly Property fieldId() As String
         Get
             Return msFieldId
