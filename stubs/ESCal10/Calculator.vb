@@ -9,9 +9,16 @@ Partial Public Class Calculator
     ''' become date serials. Returns the result as text.
     ''' </summary>
     Public Function Calculate(ByVal str1 As String, ByVal iBaseType As Integer, ByVal p3 As Boolean) As String
+        If String.IsNullOrWhiteSpace(str1) Then Return ""
         Dim expr As String = Regex.Replace(str1, "#([^#""]+)#", Function(m) CDate(m.Groups(1).Value).ToOADate().ToString(Globalization.CultureInfo.InvariantCulture))
         If expr.StartsWith("=") Then expr = expr.Substring(1)
-        Dim v As Object = ClosedXML.Excel.XLWorkbook.EvaluateExpr(expr)
+        Dim v As Object
+        Try
+            v = ClosedXML.Excel.XLWorkbook.EvaluateExpr(expr)
+        Catch ex As ClosedXML.Excel.CalcEngine.ExpressionParseException
+            ' An operand left out (an empty cell put into the formula) gives an empty result.
+            Return ""
+        End Try
         If TypeOf v Is Double Then Return CDbl(v).ToString("R", Globalization.CultureInfo.InvariantCulture)
         If TypeOf v Is Boolean Then Return If(CBool(v), "TRUE", "FALSE")
         Return Convert.ToString(v, Globalization.CultureInfo.InvariantCulture)

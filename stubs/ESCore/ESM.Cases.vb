@@ -116,7 +116,7 @@ Partial Public Class ESM
             ByRef sYears As String, ByRef sFieldsChanged As String, ByRef wiIsTempSaved As Boolean, ByVal isFirst As Integer, ByRef logoutAfterCommit As Boolean,
             ByRef saveRetData As Boolean) As Boolean
         If String.IsNullOrEmpty(rcId) AndAlso wiId <> "" Then rcId = CStr(Store.Scalar("select rcId from workItems where wiId = @p0", wiId))
-        Dim t As DataTable = Store.Query("select c.rtId, c.lockedBy, u.name from cases c left join users u on u.id = c.lockedBy where c.rcId = @p0", rcId)
+        Dim t As DataTable = Store.Query("select c.rtId, c.lockedBy, ifnull(u.name, '') as name from cases c left join users u on u.id = c.lockedBy where c.rcId = @p0", rcId)
         If t.Rows.Count = 0 Then Return Fail("记录 " & rcId & " 不存在。")
         rtId = CStr(t.Rows(0)("rtId"))
         If Not isReadOnly Then

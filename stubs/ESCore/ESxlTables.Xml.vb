@@ -97,7 +97,7 @@ Partial Public Class ESxlTables
                 Next
                 f.SetAttribute("s", CStr(fr("std")))
                 f.SetAttribute("hm", CStr(fr("hm")))
-                If CInt(fr("notNull")) <> 0 Then f.SetAttribute("nn", "1")
+                If CInt(fr("required")) <> 0 Then f.SetAttribute("nn", "1")
                 For Each a As String In {"rules", "tree", "tpara"}
                     If CStr(fr(a)) <> "" Then f.SetAttribute(a, CStr(fr(a)))
                 Next

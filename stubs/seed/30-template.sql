@@ -36,14 +36,14 @@ UPDATE xlTables SET sh = 1, r1 = 2, c1 = 1, r2 = 10, c2 = 6 WHERE id = 1;
 UPDATE xlTables SET sh = 1, r1 = 5, c1 = 1, r2 = 7, c2 = 6 WHERE id = 2;
 
 -- Fields: bt base type (1 number, 2 text, 3 date), std display type (1 text, 2 number, 3 drop-down,
--- 4 tree, 8 date), hm (0 plain, 1 row / 2 column of a cross table), notNull, fillProp (filled when a
+-- 4 tree, 8 date), hm (0 plain, 1 row / 2 column of a cross table), required, fillProp (filled when a
 -- record is made: user, date), ops (drop-down items), rules (rule ids run when the field changes).
 CREATE TABLE xlFields (id INTEGER PRIMARY KEY, tId INTEGER NOT NULL, name TEXT NOT NULL, sh INTEGER NOT NULL,
   r1 INTEGER NOT NULL, c1 INTEGER NOT NULL, r2 INTEGER NOT NULL, c2 INTEGER NOT NULL, bt INTEGER NOT NULL DEFAULT 2,
-  std INTEGER NOT NULL DEFAULT 1, hm INTEGER NOT NULL DEFAULT 0, notNull INTEGER NOT NULL DEFAULT 0,
+  std INTEGER NOT NULL DEFAULT 1, hm INTEGER NOT NULL DEFAULT 0, required INTEGER NOT NULL DEFAULT 0,
   fillProp TEXT NOT NULL DEFAULT '', ops TEXT NOT NULL DEFAULT '', rules TEXT NOT NULL DEFAULT '',
   linkType INTEGER NOT NULL DEFAULT 0, tree TEXT NOT NULL DEFAULT '', tpara TEXT NOT NULL DEFAULT '');
-INSERT INTO xlFields (id, tId, name, sh, r1, c1, r2, c2, bt, std, notNull, fillProp, ops) VALUES
+INSERT INTO xlFields (id, tId, name, sh, r1, c1, r2, c2, bt, std, required, fillProp, ops) VALUES
   (1, 1, '报销人', 1, 2, 2, 2, 2, 2, 1, 1, 'user', ''),
   (2, 1, '部门', 1, 2, 4, 2, 4, 2, 3, 0, '', '财务部,销售部,总公司'),
   (3, 1, '日期', 1, 2, 6, 2, 6, 3, 8, 1, 'date', ''),

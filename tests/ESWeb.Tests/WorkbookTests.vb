@@ -8,17 +8,23 @@ Imports Xunit
 Public Class WorkbookTests
     Private ReadOnly mConn As connInfo
 
-    Shared Sub New()
-        Try
-            Dim x = System.Configuration.ConfigurationManager.AppSettings("ServerSeed")
-            ESCommon.Store.MapPath(x)
-            Throw New Exception(String.Join(";", System.Configuration.ConfigurationManager.AppSettings.AllKeys) & "[" & System.Configuration.ConfigurationManager.AppSettings("ServerStore") & "][" & x & "][" & System.Web.Hosting.HostingEnvironment.ApplicationPhysicalPath & "]")
-        Catch ex As Exception
-            Throw New Exception(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile & " " & ex.ToString())
-        End Try
-    End Sub
+    ''' <summary>
+    ''' The store settings of this project's App.config (the runner under Mono does not keep them in
+    ''' AppSettings between tests), and a fresh store for the first test.
+    ''' </summary>
+    Private Shared mFresh As Boolean
 
     Public Sub New()
+        Dim cfg As New XmlDocument
+        cfg.Load(GetType(WorkbookTests).Assembly.Location & ".config")
+        ESCommon.Store.MapPath("~/")
+        Dim st As Specialized.NameValueCollection = System.Configuration.ConfigurationManager.AppSettings
+        GetType(Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(st, False)
+        For Each a As XmlElement In cfg.SelectNodes("configuration/appSettings/add")
+            st.Set(a.GetAttribute("key"), a.GetAttribute("value"))
+        Next
+        If Not mFresh Then File.Delete(ESCommon.Store.MapPath(st("ServerStore")))
+        mFresh = True
         mConn.m_state.userId = "2"
         mConn.m_state.sesId = Guid.NewGuid().ToString("N")
         localDB.NewDB(mConn, "")
@@ -33,14 +39,8 @@ Public Class WorkbookTests
             trans = New Hashtable From {{"F7", New ArrayList(qty)}, {"<F8>", New ArrayList(price)}}
             bp.hasTransData = True
         End If
-        Dim book As BaseBook
-        Try
-            book = wb.NewBook(bp, 0, "", "", trans)
-        Catch ex As Exception
-            Throw New Exception(ex.ToString())
-        End Try
-        If book Is Nothing Then Throw New Exception("nothing: " & wb.errNumber & " " & wb.errDesc)
-        Assert.True(wb.errNumber = 0, wb.errDesc)
+        Dim book As BaseBook = wb.NewBook(bp, 0, "", "", trans)
+        Assert.Equal("", wb.errDesc)
         Return book
     End Function
 

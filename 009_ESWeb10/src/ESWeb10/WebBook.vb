@@ -347,7 +347,7 @@ Namespace ESWeb10
 
             ' Returns the column at index 1 of the first matching row, or "" when the template has
             ' no row.
-            If Not rst.EOF Then sRtRcField = rst.Fields(1).Value
+            If Not rst.EOF Then sRtRcField = rst.Fields(1)
 
             Return sRtRcField
         End Function
