@@ -71,6 +71,11 @@ Public Class WorkbookTests
         Assert.Equal(6, Cell(book, 1, 1)("colSpan"))
         Assert.Equal("交通,住宿,餐饮,办公", String.Join(",", CType(localDB.getOpsHash(mConn.conn, book.BookProp.kk)("5"), ArrayList).ToArray()))
         Assert.Equal("1|设置预算", book.BookProp.RulesManul)
+
+        Dim chart As XmlElement = book.moChartsRoot.SelectSingleNode("chart")
+        chart.SetAttribute("fileName", Path.GetTempFileName())
+        Assert.True(chartCLs.setChart(chart, book.ArrV))
+        Assert.Equal(320, System.Drawing.Image.FromFile(chart.GetAttribute("fileName")).Width)
     End Sub
 
     <Fact>
@@ -116,7 +121,11 @@ Public Class WorkbookTests
         book.moCalculator.appFmtCondition(fcs, book.mhResult)
         Assert.Equal("xwarn", Cell(book, 8, 5)("css"))
         Assert.Equal((1.5).ToString("p1"), Cell(book, 9, 4)("txt"))
-        Edit(book, 9, 2, "100")
+        book.moRulesInputsRoot.SelectSingleNode("InputVars[@id=1]/InputVar[@name='预算']").InnerText = "100"
+        Dim rule As New Rules
+        Assert.True(rule.Rule_Apply("manualApply", "1", Nothing, mConn, Nothing, book, False, False, False, -1, -1, -1, -1, -1))
+        Assert.Equal("100", Cell(book, 9, 2)("v"))
+        Assert.Equal((0.15).ToString("p1"), Cell(book, 9, 4)("txt"))
         book.moCalculator.appFmtCondition(fcs, book.mhResult)
         Assert.Equal("x3", Cell(book, 8, 5)("css"))
 
