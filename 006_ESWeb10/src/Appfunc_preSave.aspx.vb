@@ -439,7 +439,7 @@ Public Class Appfunc_preSave
             Dim i, iItemCount As Integer
             iItemCount = Me.GridUser.Items.Count
             For i = 0 To iItemCount - 1
-                PubWeb.f_appItemToList(CType(Me.GridUser.Items(i).FindControl("txtTId"), System.Web.UI.HtmlControls.HtmlInputHidden).Value & "-" & CType(Me.GridUser.Items(i).FindControl("txtUser"), System.Web.UI.HtmlControls.HtmlInputHidden).Value, user, "|")
+                inc.pubfunc.f_appItemToList(CType(Me.GridUser.Items(i).FindControl("txtTId"), System.Web.UI.HtmlControls.HtmlInputHidden).Value & "-" & CType(Me.GridUser.Items(i).FindControl("txtUser"), System.Web.UI.HtmlControls.HtmlInputHidden).Value, user, "|")
             Next
             sRet = user
         End If

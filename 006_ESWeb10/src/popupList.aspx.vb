@@ -466,7 +466,7 @@ Partial Class popupList
         For i = 0 To UBound(sFilArr)
             sRtfId = Split(sFilArr(i), "->")(0)
             oneFld = Split(sFilArr(i), "->")(1)
-            Call PubWeb.f_appItemToList(oneFld, msFillFlds)
+            Call inc.pubfunc.f_appItemToList(oneFld, msFillFlds)
             If isAddReport Then
                 tF = moTpRoot.SelectSingleNode("ts/t/f[@i=" & oneFld & "]")
                 If tF Is Nothing Then Continue For

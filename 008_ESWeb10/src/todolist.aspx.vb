@@ -1109,8 +1109,8 @@ PerfExit:
                 lDealNum = lDealNum + 1
                 ' Ids of successfully opened rows are appended as comma-separated lists for
                 ' CheckOut and the batch page.
-                PubWeb.f_appItemToList(Wid1, Strid1, ",")
-                PubWeb.f_appItemToList(Rcid1, Strrc1, ",")
+                inc.pubfunc.f_appItemToList(Wid1, Strid1, ",")
+                inc.pubfunc.f_appItemToList(Rcid1, Strrc1, ",")
             End If
         Next
         If HasOperate Then
