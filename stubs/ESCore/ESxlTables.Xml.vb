@@ -33,6 +33,12 @@ Partial Public Class ESxlField
         End Get
     End Property
 
+    Public ReadOnly Property Name() As String
+        Get
+            Return CStr(mRow("name"))
+        End Get
+    End Property
+
     Public ReadOnly Property linkType() As Enum_LinkType
         Get
             Return CType(CInt(mRow("linkType")), Enum_LinkType)

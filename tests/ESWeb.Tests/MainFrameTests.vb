@@ -67,6 +67,15 @@ Public Class MainFrameTests
     End Sub
 
     <Fact>
+    Public Sub BatchPageFillsTheTickedFieldsAndCommitsTheItems()
+        Dim b As Browser = SignIn("admin", "admin")
+        Const url As String = "main/todoBatch.aspx?tid=1&rtid=1&swiIds=WI0008&srcIds=RC0002"
+        Assert.Contains("备注：", b.Get(url))
+        Assert.Contains("window.parent.ReturnDeptsSet(true)", b.Submit(url, "", "btnOk", "确定", "chk14", "on", "txt14", "批量复核"))
+        Assert.DoesNotContain("请复核", b.Get("main/todolist.aspx"))
+    End Sub
+
+    <Fact>
     Public Sub WorkListViewOpensAnItemReadOnly()
         Dim b As Browser = SignIn("zhangsan", "123456")
         Assert.Contains("window.open('../Appfunc/main.aspx?repref=&rcId=RC0001&wiId=WI0002&aepUrl=../Main/todoViews.aspx&tid1=0&isReadOnly=1','_blank')",
