@@ -45,7 +45,7 @@ Partial Public Class getImgCode
         Dim iCodeMode1 As Integer = vfWebCfig.vfMode
         Try
             iOprType = CInt(Request.QueryString("sType"))
-            Dim vaVertityCfig As String = Configuration.ConfigurationManager.AppSettings("verifyCodeAtLogin")
+            Dim vaVertityCfig As String = System.Configuration.ConfigurationManager.AppSettings("verifyCodeAtLogin")
 
             If vaVertityCfig <> Nothing Then
                 Dim s As Array = vaVertityCfig.Split(","c)

@@ -93,7 +93,7 @@ Partial Public Class Appfunc_DoWiCond
     '''</remarks>
     Protected Overloads ReadOnly Property Profile() As Global.System.Web.Profile.DefaultProfile
         Get
-            Return CType(MyBase.Profile, Global.System.Web.Profile.DefaultProfile)
+            Return CType(Context.Profile, Global.System.Web.Profile.DefaultProfile)
         End Get
     End Property
 
@@ -105,7 +105,7 @@ Partial Public Class Appfunc_DoWiCond
     '''</remarks>
     Protected Shadows ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
         Get
-            Return CType(MyBase.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(Context.ApplicationInstance, Global.ASP.global_asax)
         End Get
     End Property
 End Class
