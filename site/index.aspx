@@ -6,12 +6,29 @@
   <title>登录</title>
   <link rel="stylesheet" href="css/site.css" />
   <script type="text/javascript">
-    // The verify code must be filled in before the form posts.
+    // The verify code must be filled in, and the server must accept it, before the form posts.
     function onCheckVfCode() {
       var t = document.getElementById('txtVerifyCode');
-      if (t && t.value.replace(/\s/g, '') === '') { alert('请输入验证码。'); t.focus(); return false; }
+      if (!t) return true;
+      if (t.value.replace(/\s/g, '') === '') { alert('请输入验证码。'); t.focus(); return false; }
+      var r = vfCodeRequest('sType=1&sSendVfCode=' + encodeURIComponent(t.value));
+      if (!r.isOk) { alert(r.errMsg); loadVfCode(); t.focus(); return false; }
       return true;
     }
+    function vfCodeRequest(q) {
+      var x = new XMLHttpRequest();
+      x.open('GET', 'requesturl/getImgCode.aspx?' + q + '&t=' + new Date().getTime(), false);
+      x.send(null);
+      return JSON.parse(x.responseText);
+    }
+    // Asks the server for a new verify-code picture.
+    function loadVfCode() {
+      var img = document.getElementById('imgVerifyCode');
+      if (!img) return;
+      var r = vfCodeRequest('sType=0');
+      if (r.isOk) img.src = r.oImg; else img.alt = r.errMsg;
+    }
+    window.addEventListener('load', loadVfCode);
     // Shows the notice list (appSetting showNews).
     function showMIndex() {
       var p = document.getElementById('pList');
@@ -47,7 +64,7 @@
       </table>
       <asp:Panel ID="pnlVerifyCode" runat="server">
         验证码 <input type="text" id="txtVerifyCode" name="txtVerifyCode" size="6" />
-        <img id="imgVerifyCode" src="requesturl/getImgCode.aspx" alt="" onclick="this.src='requesturl/getImgCode.aspx?'+new Date().getTime()" />
+        <img id="imgVerifyCode" alt="" onclick="loadVfCode()" />
       </asp:Panel>
       <asp:Panel ID="pnlUseOtpAuth" runat="server">
         <asp:CheckBox ID="chkOtpAuth" runat="server" Text="动态密码" onclick="toggleOtp(this)" />

@@ -7,8 +7,7 @@ INSERT INTO logs (logTime, userId, funcName, descr, appNo, logType, rtId) VALUES
   ('2026-12-03 16:00:00', 2, '报表 - 删除', '删除一张费用报销单', 3, 2, '1');
 
 INSERT INTO notices (id, title, content, db, creTime, validDays) VALUES
-  (2, '系统维护通知', '本周六 20:00 起系统停机维护两小时。
-维护期间请勿提交报表。', 'ESApp1', '2026-12-05 08:30:00', 3650),
+  (2, '系统维护通知', '本周六 20:00 起系统停机维护两小时。' || char(13, 10) || '维护期间请勿提交报表。', 'ESApp1', '2026-12-05 08:30:00', 3650),
   (3, '旧版模板停用', '旧版费用报销单已停用。', 'ESApp1', '2025-01-01 08:00:00', 30);
 
 -- Messages the server sends to a user (new work items, notices ...).
