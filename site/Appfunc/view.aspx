@@ -8,7 +8,7 @@
     <asp:LinkButton ID="btnGotoCond" runat="server" Text="条件" />
     <span id="export" runat="server"><a href="exportView.aspx" target="_blank">导出</a></span>
     <asp:Label ID="lbl1" runat="server" />
-    <asp:DataGrid ID="dbGrid1" runat="server" AllowSorting="true" OnSortCommand="dataGridSort" />
+    <asp:DataGrid ID="dbGrid1" runat="server" AllowSorting="true" OnSortCommand="dataGridSort" EnableViewState="false" />
     <div class="pager">
       共 <asp:Label ID="lblRecordNum" runat="server" /> 条
       <asp:LinkButton ID="btnFirst" runat="server" Text="首页" CommandArgument="first" OnCommand="PageChange" /><asp:Label ID="lblFirst" runat="server" Text="首页" />
