@@ -39,7 +39,7 @@ Partial Public Class ESQry
 
     ''' <summary>One page (1-based; pageSize 0 = all) of the view's rows, filtered by the conds XML
     ''' of filter and grpFilter (cond f = column name or "F" + 1-based column number), sorted by
-    ''' ordByFld (ordBy 1 = descending). totalCount receives the number of matching rows.</summary>
+    ''' ordByFld (ordBy 1 = ascending, 2 = descending). totalCount receives the number of matching rows.</summary>
     Public Function GetData(ByVal viewId As Integer, ByVal pageSize As Integer, ByVal pageIndex As Integer, ByVal filter As String,
                             ByVal grpFilter As String, ByVal b6 As Boolean, ByRef colNames As String, ByVal ordByFld As String,
                             ByVal ordBy As Integer, ByRef totalCount As Integer) As IRecordset
@@ -66,7 +66,7 @@ Partial Public Class ESQry
         Dim sql As String = "select * from " & src & If(where.Count > 0, " where " & String.Join(" and ", where), "")
         totalCount = CInt(Store.Scalar("select count(*) from (" & sql & ")", args.ToArray()))
         Dim ord As String = ColumnOf(cols, ordByFld)
-        If ord IsNot Nothing Then sql &= " order by """ & ord & """" & If(ordBy = 1, " desc", "")
+        If ord IsNot Nothing Then sql &= " order by """ & ord & """" & If(ordBy = 2, " desc", "")
         If pageSize > 0 Then sql &= " limit " & pageSize & " offset " & (Math.Max(pageIndex, 1) - 1) * pageSize
         Return New IRecordset(Store.Query(sql, args.ToArray()), totalCount)
     End Function
