@@ -20,3 +20,11 @@ CREATE TABLE qrys (id INTEGER PRIMARY KEY, name TEXT NOT NULL, sqlText TEXT NOT 
 INSERT INTO qrys VALUES
   (1, '用户一览', 'select u.login as 登录名, u.name as 姓名, coalesce(d.name, '''') as 部门 from users u left join depts d on d.id = u.deptId', 1),
   (2, '操作日志', 'select l.logTime as 时间, coalesce(u.name, '''') as 操作人, l.descr as 内容 from logs l left join users u on u.id = l.userId', 0);
+
+-- Standard (pop-up) lists: the data table each reads, and its fields (baseType 1 number, 2 text, 3 date, 4 date and time).
+CREATE TABLE stdLists (id INTEGER PRIMARY KEY, name TEXT NOT NULL UNIQUE, dtId INTEGER NOT NULL, dtName TEXT NOT NULL);
+INSERT INTO stdLists VALUES (1, '人员列表', 1, 'users'), (2, '部门列表', 2, 'depts');
+CREATE TABLE stdListFlds (listId INTEGER NOT NULL, seq INTEGER NOT NULL, fldId INTEGER NOT NULL, fldName TEXT NOT NULL,
+  dispName TEXT NOT NULL, baseType INTEGER NOT NULL DEFAULT 2);
+INSERT INTO stdListFlds VALUES (1, 1, 11, 'login', '登录名', 2), (1, 2, 12, 'name', '姓名', 2), (1, 3, 13, 'deptId', '部门编号', 1),
+  (2, 1, 21, 'id', '编号', 1), (2, 2, 22, 'name', '名称', 2);

@@ -99,4 +99,17 @@ Public Class ViewsTests
         Assert.Contains("""errNum"":481", b.Get("requesturl/getImgCode.aspx?sType=1&sSendVfCode=x"))
         Assert.Contains("""errNum"":484", b.Get("requesturl/getImgCode.aspx"))
     End Sub
+
+    <Fact>
+    Public Sub DataFilterKeepsTheConditionsOfAStandardList()
+        Dim b As Browser = SignedIn("zhangsan", "123456")
+        Dim url As String = "Appfunc/dataFilter.aspx?tbName=" & Uri.EscapeDataString("人员列表")
+        ' One row a field of the list; a condition without a value is dropped.
+        Assert.Contains("window.close();", b.Submit(url, "btnOk", "opDll12", "like", "ctl02", "张", "opDll11", "="))
+        Dim page As String = b.Get(url)
+        Assert.Contains("value=""张""", page)
+        Assert.Equal(1, Regex.Matches(page, "<option selected=""selected"" value=""like"">").Count)
+        Assert.Contains(Net.WebUtility.UrlEncode("标准列表 无此列表 不存在。").ToLower(),
+                        b.Get("Appfunc/dataFilter.aspx?tbName=" & Uri.EscapeDataString("无此列表")).ToLower())
+    End Sub
 End Class
