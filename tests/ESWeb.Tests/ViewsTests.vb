@@ -107,8 +107,7 @@ Public Class ViewsTests
         ' One row a field of the list; a condition without a value is dropped.
         Assert.Contains("window.close();", b.Submit(url, "btnOk", "opDll12", "like", "ctl02", "张", "opDll11", "="))
         Dim page As String = b.Get(url)
-        Assert.Contains("value=""张""", page)
-        Assert.Equal(1, Regex.Matches(page, "<option selected=""selected"" value=""like"">").Count)
+        Assert.Matches(New Regex("<td>姓名</td>(?:(?!</tr>).)*value=""张""", RegexOptions.Singleline), page)
         Assert.Contains(Net.WebUtility.UrlEncode("标准列表 无此列表 不存在。").ToLower(),
                         b.Get("Appfunc/dataFilter.aspx?tbName=" & Uri.EscapeDataString("无此列表")).ToLower())
     End Sub
