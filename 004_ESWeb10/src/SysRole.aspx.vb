@@ -359,7 +359,7 @@ Public Class sysRole
                     Exit Sub
                 End If
 
-                If .SetUsers(dba) = False Then
+                If .SetUsers(dba, GetUsers()) = False Then
                     errWindow.errDebug(Me, .errNumber, .errDescription, True)
                     Exit Sub
                 End If

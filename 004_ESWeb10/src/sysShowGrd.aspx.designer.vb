@@ -282,7 +282,7 @@ Partial Public Class sysShowGrd
     '''</remarks>
     Protected Shadows ReadOnly Property [Profile]() As Global.System.Web.Profile.DefaultProfile
         Get
-            Return CType(MyBase.Profile,Global.System.Web.Profile.DefaultProfile)
+            Return CType(Context.Profile,Global.System.Web.Profile.DefaultProfile)
         End Get
     End Property
     
@@ -294,7 +294,7 @@ Partial Public Class sysShowGrd
     '''</remarks>
     Protected Shadows ReadOnly Property [ApplicationInstance]() As Global.ASP.global_asax
         Get
-            Return CType(MyBase.ApplicationInstance,Global.ASP.global_asax)
+            Return CType(Context.ApplicationInstance,Global.ASP.global_asax)
         End Get
     End Property
 End Class

@@ -1,0 +1,132 @@
+' Stand-in for ESCore's template lists, read from the server stand-in's store: the templates (ESTmps,
+' filtered by CESType_FilterTmp) and the template classes (ESTmpClass, items ESTmpClassItem).
+Imports ESCommon
+
+''' <summary>userId with hasData: the templates in which the user has work waiting.</summary>
+Public Structure CESType_FilterTmp
+    Public userId As Integer
+    Public hasData As Integer
+End Structure
+
+Partial Public Class ESTmp
+    Friend Sub Fill(ByVal r As DataRow)
+        mRow = r
+    End Sub
+End Class
+
+''' <summary>Templates, 1-based.</summary>
+Partial Public Class ESTmps
+    Private mState As CESType_ConnState
+    Private mFilter As CESType_FilterTmp
+    Private ReadOnly mItems As New List(Of ESTmp)
+    Private mErrNumber As Integer
+    Private mErrDesc As String = ""
+
+    Public Sub conn(ByVal state As CESType_ConnState)
+        mState = state
+    End Sub
+
+    Public Sub setFilter(ByVal filter As CESType_FilterTmp)
+        mFilter = filter
+    End Sub
+
+    Public Function GetAll() As Boolean
+        Dim sql As String = "select * from tmps"
+        If mFilter.hasData <> 0 Then sql &= " where rtId in (select c.rtId from cases c join workItems w on w.rcId = c.rcId where w.userId = @p0 and w.state = 0)"
+        mItems.Clear()
+        For Each r As DataRow In Store.Query(sql & " order by rtId", mFilter.userId).Rows
+            Dim t As New ESTmp
+            t.Fill(r)
+            mItems.Add(t)
+        Next
+        Return True
+    End Function
+
+    Public ReadOnly Property Count() As Integer
+        Get
+            Return mItems.Count
+        End Get
+    End Property
+
+    Public Function item(ByVal i As Integer) As ESTmp
+        Return mItems(i - 1)
+    End Function
+
+    Public ReadOnly Property errNumber() As Integer
+        Get
+            Return mErrNumber
+        End Get
+    End Property
+
+    Public ReadOnly Property errDescription() As String
+        Get
+            Return mErrDesc
+        End Get
+    End Property
+End Class
+
+Partial Public Class ESTmpsClass
+    Inherits ESTmps
+End Class
+
+''' <summary>A template class; FullName is the path of names from the top, joined by commas.</summary>
+Partial Public Class ESTmpClassItem
+    Public Id As Integer
+    Public Name As String
+    Public FullName As String
+    Public SuperId As Integer
+End Class
+
+''' <summary>Template classes, 1-based, each after its superior.</summary>
+Partial Public Class ESTmpClass
+    Private mState As CESType_ConnState
+    Private ReadOnly mItems As New List(Of ESTmpClassItem)
+    Private mErrNumber As Integer
+    Private mErrDesc As String = ""
+
+    Public Sub conn(ByVal state As CESType_ConnState)
+        mState = state
+    End Sub
+
+    ''' <summary>The classes below superId (0: all of them).</summary>
+    Public Function GetAll(ByVal superId As Integer, ByVal b2 As Boolean) As Boolean
+        mItems.Clear()
+        Add(Store.Query("select * from tmpClasses order by id"), superId, "")
+        Return True
+    End Function
+
+    Private Sub Add(ByVal t As DataTable, ByVal superId As Integer, ByVal path As String)
+        For Each r As DataRow In t.Select("parentId = " & superId)
+            Dim c As New ESTmpClassItem With {.Id = CInt(r("id")), .Name = CStr(r("name")), .SuperId = superId}
+            c.FullName = If(path = "", c.Name, path & "," & c.Name)
+            mItems.Add(c)
+            Add(t, c.Id, c.FullName)
+        Next
+    End Sub
+
+    Public ReadOnly Property Count() As Integer
+        Get
+            Return mItems.Count
+        End Get
+    End Property
+
+    Public Function item(ByVal i As Integer) As ESTmpClassItem
+        Return mItems(i - 1)
+    End Function
+
+    Public ReadOnly Property errNumber() As Integer
+        Get
+            Return mErrNumber
+        End Get
+    End Property
+
+    Public ReadOnly Property errDescription() As String
+        Get
+            Return mErrDesc
+        End Get
+    End Property
+End Class
+
+Partial Public Class ESTmpClassClass
+    Inherits ESTmpClass
+End Class

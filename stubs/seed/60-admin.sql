@@ -1,0 +1,71 @@
+-- Administration (part 004): departments' numbers and kinds, department administrators, designers,
+-- role settings, template rights and fields, user-defined links, design rights, work to hand over.
+-- The top department (number _root) stands for the whole company; outer units would hang under _out.
+ALTER TABLE depts ADD COLUMN no TEXT NOT NULL DEFAULT '';
+ALTER TABLE depts ADD COLUMN isOrg INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE depts ADD COLUMN isOuter INTEGER NOT NULL DEFAULT 0;
+UPDATE depts SET no = '_root', isOrg = 1 WHERE id = 1;
+UPDATE depts SET no = '0101' WHERE id = 2;
+UPDATE depts SET no = '0102' WHERE id = 3;
+CREATE TABLE deptAdmins (deptId INTEGER NOT NULL, userId INTEGER NOT NULL, PRIMARY KEY (deptId, userId));
+
+ALTER TABLE users ADD COLUMN isDesigner INTEGER NOT NULL DEFAULT 0;
+UPDATE users SET isDesigner = 1 WHERE id IN (1, 2, 3);
+-- A second administrator whose lists show two rows a page.
+INSERT INTO users (id, login, name, pwd, deptId, isAdmin) VALUES
+  (60, 'sysadm', '赵六', '8c6976e5b5410415bde908bd4dee15dfb167a9c873fc4bb8a81f6f2ab448a918', 1, 1);
+INSERT INTO gridStyles VALUES (60, 'CInRowNum', '2');
+
+-- Roles: members of the built-in role "Dept Admin" may administer a department.
+ALTER TABLE roles ADD COLUMN builtIn INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE roles ADD COLUMN canAssign INTEGER NOT NULL DEFAULT 1;
+ALTER TABLE roles ADD COLUMN restrictDept INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE roles ADD COLUMN restrictDeptIds TEXT NOT NULL DEFAULT '';
+ALTER TABLE roles ADD COLUMN restrictDeptNames TEXT NOT NULL DEFAULT '';
+ALTER TABLE roles ADD COLUMN hasSuperRole INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE roles ADD COLUMN superRoleId INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE roles ADD COLUMN superRoleName TEXT NOT NULL DEFAULT '';
+ALTER TABLE roles ADD COLUMN superDeptType INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE roles ADD COLUMN superDeptId INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE roles ADD COLUMN creUid INTEGER;
+ALTER TABLE roles ADD COLUMN creUName TEXT;
+ALTER TABLE roles ADD COLUMN updUid INTEGER;
+ALTER TABLE roles ADD COLUMN updUName TEXT;
+INSERT INTO roles (id, name, descr, builtIn, canAssign) VALUES (60, 'Dept Admin', '部门管理员', 1, 0);
+INSERT INTO userRoles VALUES (3, 60);
+
+-- Template rights: authType 1 a user, 2 a role.
+CREATE TABLE tmpAcls (authId INTEGER PRIMARY KEY AUTOINCREMENT, rtId TEXT NOT NULL, authType INTEGER NOT NULL,
+  roleId INTEGER NOT NULL DEFAULT 0, roleName TEXT NOT NULL DEFAULT '', userId INTEGER NOT NULL DEFAULT 0,
+  userName TEXT NOT NULL DEFAULT '', deptIds TEXT NOT NULL DEFAULT '', deptNames TEXT NOT NULL DEFAULT '',
+  deptScope INTEGER NOT NULL DEFAULT 0, c INTEGER NOT NULL DEFAULT 0, u INTEGER NOT NULL DEFAULT 0,
+  d INTEGER NOT NULL DEFAULT 0, r INTEGER NOT NULL DEFAULT 0, prt INTEGER NOT NULL DEFAULT 0,
+  saveLocal INTEGER NOT NULL DEFAULT 0, export INTEGER NOT NULL DEFAULT 0, readScope INTEGER NOT NULL DEFAULT 0,
+  partInProc INTEGER NOT NULL DEFAULT 0, fillBySub INTEGER NOT NULL DEFAULT 0, fillBySuper INTEGER NOT NULL DEFAULT 0,
+  selfUpd INTEGER NOT NULL DEFAULT 0, fldsEditable TEXT NOT NULL DEFAULT '', fldsHidden TEXT NOT NULL DEFAULT '',
+  byFlds TEXT NOT NULL DEFAULT '', expSpec TEXT NOT NULL DEFAULT '', expDesc TEXT NOT NULL DEFAULT '');
+INSERT INTO tmpAcls (rtId, authType, roleId, roleName, c, u, r, prt) VALUES ('1', 2, 1, '财务', 1, 1, 1, 1);
+
+-- Fields of the template tables; baseType 1 is text.
+CREATE TABLE xlFields (id INTEGER PRIMARY KEY, tableId INTEGER NOT NULL, name TEXT NOT NULL, baseType INTEGER NOT NULL DEFAULT 1);
+INSERT INTO xlFields VALUES (1, 1, '报销人', 1), (2, 1, '报销部门', 1), (3, 1, '金额', 2), (4, 2, '摘要', 1);
+
+-- User-defined links and the roles (within departments) that may use them.
+CREATE TABLE outerLinks (id INTEGER PRIMARY KEY, name TEXT NOT NULL, url TEXT NOT NULL DEFAULT '', descr TEXT NOT NULL DEFAULT '',
+  classId INTEGER NOT NULL DEFAULT 0, className TEXT NOT NULL DEFAULT '', classFullName TEXT NOT NULL DEFAULT '',
+  ifShow INTEGER NOT NULL DEFAULT 1, ifOpen INTEGER NOT NULL DEFAULT 0, paras TEXT NOT NULL DEFAULT '',
+  creUid INTEGER, creUName TEXT, creTime TEXT);
+CREATE TABLE outerLinkAcls (linkId INTEGER NOT NULL, roleId INTEGER NOT NULL, roleName TEXT NOT NULL DEFAULT '',
+  deptIds TEXT NOT NULL DEFAULT '', deptNames TEXT NOT NULL DEFAULT '');
+INSERT INTO outerLinks (id, name, url, descr, classId, className, classFullName, ifShow, ifOpen, paras, creUid, creUName, creTime)
+  VALUES (1, '报销制度', 'http://example.com/rules', '公司报销制度', 1, '财务报表', '财务报表', 1, 1, 'uid|1', 1, '系统管理员', '2026-12-01 09:00:00');
+INSERT INTO outerLinkAcls VALUES (1, 1, '财务', '', '');
+
+-- Design rights: objType tmp, std, dd, dt or qry; a null flag is a right the object does not have.
+CREATE TABLE designAcls (userId INTEGER NOT NULL, objType TEXT NOT NULL, name TEXT NOT NULL, cre INTEGER NOT NULL DEFAULT 0,
+  dgn INTEGER, qry INTEGER, rewrite INTEGER, map INTEGER);
+INSERT INTO designAcls VALUES (2, 'tmp', '费用报销单', 1, 1, NULL, NULL, NULL), (2, 'qry', '报销查询', 1, NULL, 1, NULL, NULL);
+
+-- A record of template 1 whose work waits for lisi.
+INSERT INTO cases (rcId, rtId, creBy, creDate) VALUES ('R60-1', '1', 3, '2026-12-02 10:00:00');
+INSERT INTO workItems (wiId, rcId, userId, state) VALUES ('W60-1', 'R60-1', 3, 0);
