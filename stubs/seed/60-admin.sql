@@ -10,10 +10,13 @@ UPDATE depts SET no = '0102' WHERE id = 3;
 CREATE TABLE deptAdmins (deptId INTEGER NOT NULL, userId INTEGER NOT NULL, PRIMARY KEY (deptId, userId));
 
 ALTER TABLE users ADD COLUMN isDesigner INTEGER NOT NULL DEFAULT 0;
-UPDATE users SET isDesigner = 1 WHERE id IN (1, 2, 3);
--- A second administrator whose lists show two rows a page.
-INSERT INTO users (id, login, name, pwd, deptId, isAdmin) VALUES
-  (60, 'sysadm', '赵六', '8c6976e5b5410415bde908bd4dee15dfb167a9c873fc4bb8a81f6f2ab448a918', 1, 1);
+-- A second administrator (password admin) whose lists show two rows a page, a locked user and one more
+-- (password 123456).
+INSERT INTO users (id, login, name, pwd, deptId, isAdmin, locked) VALUES
+  (60, 'sysadm', '赵六', '8c6976e5b5410415bde908bd4dee15dfb167a9c873fc4bb8a81f6f2ab448a918', 1, 1, 0),
+  (61, 'zhouqi', '周七', '8d969eef6ecad3c29a3a629280e686cf0c3f5d5a86aff3ca12020c923adc6c92', 1, 0, 1),
+  (62, 'wuba', '吴八', '8d969eef6ecad3c29a3a629280e686cf0c3f5d5a86aff3ca12020c923adc6c92', 1, 0, 0);
+UPDATE users SET isDesigner = 1 WHERE id IN (1, 2, 3, 60, 61);
 INSERT INTO gridStyles VALUES (60, 'CInRowNum', '2');
 
 -- Roles: members of the built-in role "Dept Admin" may administer a department.
@@ -31,8 +34,8 @@ ALTER TABLE roles ADD COLUMN creUid INTEGER;
 ALTER TABLE roles ADD COLUMN creUName TEXT;
 ALTER TABLE roles ADD COLUMN updUid INTEGER;
 ALTER TABLE roles ADD COLUMN updUName TEXT;
-INSERT INTO roles (id, name, descr, builtIn, canAssign) VALUES (60, 'Dept Admin', '部门管理员', 1, 0);
-INSERT INTO userRoles VALUES (3, 60);
+INSERT INTO roles (id, name, descr, builtIn, canAssign) VALUES (60, 'Dept Admin', '部门管理员', 1, 0), (61, '审计', '审计人员', 0, 1);
+INSERT INTO userRoles VALUES (61, 60);
 
 -- Template rights: authType 1 a user, 2 a role.
 CREATE TABLE tmpAcls (authId INTEGER PRIMARY KEY AUTOINCREMENT, rtId TEXT NOT NULL, authType INTEGER NOT NULL,
@@ -64,8 +67,8 @@ INSERT INTO outerLinkAcls VALUES (1, 1, '财务', '', '');
 -- Design rights: objType tmp, std, dd, dt or qry; a null flag is a right the object does not have.
 CREATE TABLE designAcls (userId INTEGER NOT NULL, objType TEXT NOT NULL, name TEXT NOT NULL, cre INTEGER NOT NULL DEFAULT 0,
   dgn INTEGER, qry INTEGER, rewrite INTEGER, map INTEGER);
-INSERT INTO designAcls VALUES (2, 'tmp', '费用报销单', 1, 1, NULL, NULL, NULL), (2, 'qry', '报销查询', 1, NULL, 1, NULL, NULL);
+INSERT INTO designAcls VALUES (60, 'tmp', '费用报销单', 1, 1, NULL, NULL, NULL), (60, 'qry', '报销查询', 1, NULL, 1, NULL, NULL);
 
--- A record of template 1 whose work waits for lisi.
-INSERT INTO cases (rcId, rtId, creBy, creDate) VALUES ('R60-1', '1', 3, '2026-12-02 10:00:00');
-INSERT INTO workItems (wiId, rcId, userId, state) VALUES ('W60-1', 'R60-1', 3, 0);
+-- A record of template 1 whose work waits for zhouqi.
+INSERT INTO cases (rcId, rtId, creBy, creDate) VALUES ('R60-1', '1', 61, '2026-12-02 10:00:00');
+INSERT INTO workItems (wiId, rcId, userId, state) VALUES ('W60-1', 'R60-1', 61, 0);
