@@ -275,7 +275,7 @@ Public Class sysHandOverDesign
         Try
             oDoc.connect(thisConn.m_state, Nothing, True)
 
-            If selUser.SelectedIndex <> 0 Then
+            If selUser.SelectedIndex >= 0 Then
                 If Not oDoc.HandOverDesign(Me.ViewState("userId"), selUser.Items(selUser.SelectedIndex).Value) Then
                     errWindow.errDebug(Me, oDoc.errNumber, oDoc.errDescription, True)
                     Exit Sub

@@ -128,6 +128,34 @@ Public Class sysRoleUser
             CType(e.Item.Cells(0).Controls(1), HtmlInputCheckBox).Disabled = True
         End If
     End Sub
+    Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
+        '表格中列出的用户即角色的成员
+        Dim oRole As New ESSa10.ESRole
+        Dim dba As ESCommon.IDBAccessor
+        Dim i As Integer
+        Dim strId As String = ""
+        Try
+            oRole.conn(thisConn.m_state)
+            If Not oRole.GetOne(1, ViewState("roleId"), False) Then
+                errWindow.errDebug(Me, oRole.errNumber, oRole.errDescription, True)
+                Exit Sub
+            End If
+            For i = 0 To grd.Items.Count - 1
+                strId += "," + grd.Items(i).Cells(1).Text
+            Next
+            dba = New ESCommon.DBPub().CreateDBA(thisConn.m_state)
+            If Not oRole.SetUsers(dba, Mid(strId, 2)) Then
+                errWindow.errDebug(Me, oRole.errNumber, oRole.errDescription, True)
+                Exit Sub
+            End If
+            dba.CommitTrans()
+            Response.Write("<script>window.parent.AfterRoleUser();</script>")
+        Catch ex As Exception
+            errWindow.errDebug(Me, -3001, ex.Message, True)
+        Finally
+            oRole = Nothing
+        End Try
+    End Sub
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Response.Write("<script>window.parent.AfterRoleUser();</script>")
     End Sub

@@ -469,6 +469,29 @@ Public Class sysTmpAuth
         Next
     End Sub
 
+    Private Sub linkSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles linkSave.Click
+        '客户端把 tbAcl 的每一行按 grd_col 的顺序用 "|" 连接，行与行之间换行，放在 hidData 里
+        Dim Tmp As New ESCore.ESTmp
+        Dim Acl As New ESCore.ESTmpAcl
+        Dim sRow As String
+        Try
+            For Each sRow In Split(Replace(hidData.Value, vbCr, ""), vbLf)
+                If sRow <> "" Then Acl.Add(GetAciFromTable(sRow))
+            Next
+            Tmp.conn(thisConn.m_state, Nothing)
+            Tmp.Acl = Acl
+            If Not Tmp.SetAcl(ViewState("rtId"), Nothing) Then
+                errWindow.errDebug(Me, CStr(Tmp.errNumber), Tmp.errDescription, True)
+            End If
+        Catch ex As Exception
+            errWindow.errDebug(Me, CStr(-3001), ex.Message, True)
+        Finally
+            Tmp = Nothing
+        End Try
+        '回发时页面不重建权限表，这里按保存后的权限重建
+        BuiltGrid()
+    End Sub
+
     Private Function GetAciFromTable(ByVal s As String) As ESCore.ESTmpAci
         Dim a() As String
         Dim aci As New ESCore.ESTmpAci
