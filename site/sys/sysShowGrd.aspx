@@ -12,13 +12,14 @@
     // The data cells of a grid row (row 0 is the header).
     function cell(row, i) { var r = $('grd').rows[row]; return r ? r.cells[i].innerText.replace(/^\s+|\s+$/g, '') : ''; }
     function curRow() { return parseInt($('hidCurruntRow').value || '0', 10) + 1; }
-    // Marks row rowNo as the current one.
+    // Marks row rowNo as the current one; the row's own script may hide Delete again afterwards.
     function setRow(rowNo, selColor, outColor) {
       rowNo = parseInt(rowNo, 10);
       var t = $('grd');
-      if (!t) return;
+      if (!t || rowNo < 1) return;
       for (var i = 1; i < t.rows.length; i++) t.rows[i].style.backgroundColor = (i == rowNo ? selColor : outColor);
       $('hidCurruntRow').value = rowNo - 1;
+      $('btnDelete').style.display = '';
     }
     // Ticked rows (or the current row) as "id|name,...".
     function selIds() {
