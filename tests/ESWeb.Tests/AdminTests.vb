@@ -15,6 +15,8 @@ Public Class AdminTests
     Private Function SignIn(ByVal login As String, ByVal pwd As String) As Browser
         Dim b As New Browser(mSite)
         Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/customlogin.aspx", "uLogin", login, "uPwd", pwd))
+        ' customlogin closes its answer before the session is stored: give the store a moment.
+        Threading.Thread.Sleep(100)
         Return b
     End Function
 
