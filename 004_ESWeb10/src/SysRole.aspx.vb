@@ -221,7 +221,7 @@ Public Class sysRole
                 Else
                     obj.GetAllInUsers(hidAclUsers.Value, Nothing)
                 End If
-                script = "showState(2)"
+                script = "showState(3)"
                 errWindow.innerScript(Me, script, "JavaScript", "showMsgClientScript", True, 1)
             ElseIf lId <> 0 Then
                 obj.GetAllInRole(lId, "")
@@ -359,7 +359,7 @@ Public Class sysRole
                     Exit Sub
                 End If
 
-                If .SetUsers(dba) = False Then
+                If .SetUsers(dba, GetUsers()) = False Then
                     errWindow.errDebug(Me, .errNumber, .errDescription, True)
                     Exit Sub
                 End If

@@ -15,7 +15,7 @@
       var a = e.target.closest('a');
       if (!a) return;
       location.href = 'frmSelectTmp.aspx?row=' + encodeURIComponent($('hidRow').value) + '&Ids=' + encodeURIComponent($('hidIds').value) +
-        '&Names=' + encodeURIComponent($('txtNames').value) + '&tmpName=' + encodeURIComponent(a.textContent) + '&index=' + a.getAttribute('index');
+        '&Names=' + encodeURIComponent($('txtNames').value) + '&tmpName=' + encodeURIComponent(a.textContent) + '&index=' + a.getAttribute('data-index');
     }
 
     // Keeps the ticked templates of the list in hidIds and txtNames (ids and names joined by ",").

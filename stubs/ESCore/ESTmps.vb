@@ -1,8 +1,18 @@
-' Stand-in for ESCore's template lists: all templates (ESTmps) and the template classes
-' (ESTmpClass), read from the server stand-in's store.
+' Stand-in for ESCore's template lists, read from the server stand-in's store: the templates (ESTmps,
+' filtered by CESType_FilterTmp) and the template classes (ESTmpClass, items ESTmpClassItem).
 Imports ESCommon
 
+''' <summary>userId with hasData: the templates in which the user has work waiting.</summary>
+Public Structure CESType_FilterTmp
+    Public userId As Integer
+    Public hasData As Integer
+End Structure
+
 Partial Public Class ESTmp
+    Friend Sub Fill(ByVal r As DataRow)
+        mRow = r
+    End Sub
+
     ''' <summary>The name of the template's class.</summary>
     Public ReadOnly Property ClassName() As String
         Get
@@ -11,64 +21,30 @@ Partial Public Class ESTmp
     End Property
 End Class
 
-''' <summary>All templates, 1-based.</summary>
+''' <summary>Templates, 1-based.</summary>
 Partial Public Class ESTmps
     Private mState As CESType_ConnState
-    Private mIds As New List(Of String)
+    Private mFilter As CESType_FilterTmp
+    Private ReadOnly mItems As New List(Of ESTmp)
+    Private mErrNumber As Integer
+    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal state As CESType_ConnState)
         mState = state
+    End Sub
+
+    Public Sub setFilter(ByVal filter As CESType_FilterTmp)
+        mFilter = filter
     End Sub
 
     Public Function GetAll() As Boolean
-        mIds.Clear()
-        For Each r As DataRow In Store.Query("select rtId from tmps order by classId, rtId").Rows
-            mIds.Add(CStr(r(0)))
-        Next
-        Return True
-    End Function
-
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return mIds.Count
-        End Get
-    End Property
-
-    Public Function item(ByVal index As Integer) As ESTmp
-        Dim t As New ESTmp
-        t.conn(mState)
-        t.GetOne(mIds(index - 1), 1)
-        Return t
-    End Function
-End Class
-
-Partial Public Class ESTmpsClass
-    Inherits ESTmps
-End Class
-
-''' <summary>The template classes, 1-based; FullName is the path of class names from the top, joined by ",".</summary>
-Partial Public Class ESTmpClass
-    Private mState As CESType_ConnState
-    Private mItems As New List(Of ESTmpClassItem)
-
-    Public Sub conn(ByVal state As CESType_ConnState)
-        mState = state
-    End Sub
-
-    ''' <summary>Loads all classes (every caller asks from the top, superId 0).</summary>
-    Public Function GetAll(ByVal superId As Integer, ByVal b2 As Boolean) As Boolean
-        Dim t As DataTable = Store.Query("select id, name, parentId from tmpClasses order by id")
+        Dim sql As String = "select * from tmps"
+        If mFilter.hasData <> 0 Then sql &= " where rtId in (select c.rtId from cases c join workItems w on w.rcId = c.rcId where w.userId = @p0 and w.state = 0)"
         mItems.Clear()
-        For Each r As DataRow In t.Rows
-            Dim path As String = CStr(r("name"))
-            Dim p As Integer = CInt(r("parentId"))
-            While p <> 0
-                Dim pr() As DataRow = t.Select("id = " & p)
-                If pr.Length = 0 Then Exit While
-                path = CStr(pr(0)("name")) & "," & path
-                p = CInt(pr(0)("parentId"))
-            End While
-            mItems.Add(New ESTmpClassItem(CStr(r("name")), path))
+        For Each r As DataRow In Store.Query(sql & " order by rtId", mFilter.userId).Rows
+            Dim t As New ESTmp
+            t.Fill(r)
+            mItems.Add(t)
         Next
         Return True
     End Function
@@ -79,33 +55,85 @@ Partial Public Class ESTmpClass
         End Get
     End Property
 
-    Public Function item(ByVal index As Integer) As ESTmpClassItem
-        Return mItems(index - 1)
+    Public Function item(ByVal i As Integer) As ESTmp
+        Return mItems(i - 1)
     End Function
+
+    Public ReadOnly Property errNumber() As Integer
+        Get
+            Return mErrNumber
+        End Get
+    End Property
+
+    Public ReadOnly Property errDescription() As String
+        Get
+            Return mErrDesc
+        End Get
+    End Property
+End Class
+
+Partial Public Class ESTmpsClass
+    Inherits ESTmps
+End Class
+
+''' <summary>A template class; FullName is the path of names from the top, joined by commas.</summary>
+Partial Public Class ESTmpClassItem
+    Public Id As Integer
+    Public Name As String
+    Public FullName As String
+    Public SuperId As Integer
+End Class
+
+''' <summary>Template classes, 1-based, each after its superior.</summary>
+Partial Public Class ESTmpClass
+    Private mState As CESType_ConnState
+    Private ReadOnly mItems As New List(Of ESTmpClassItem)
+    Private mErrNumber As Integer
+    Private mErrDesc As String = ""
+
+    Public Sub conn(ByVal state As CESType_ConnState)
+        mState = state
+    End Sub
+
+    ''' <summary>The classes below superId (0: all of them).</summary>
+    Public Function GetAll(ByVal superId As Integer, ByVal b2 As Boolean) As Boolean
+        mItems.Clear()
+        Add(Store.Query("select * from tmpClasses order by id"), superId, "")
+        Return True
+    End Function
+
+    Private Sub Add(ByVal t As DataTable, ByVal superId As Integer, ByVal path As String)
+        For Each r As DataRow In t.Select("parentId = " & superId)
+            Dim c As New ESTmpClassItem With {.Id = CInt(r("id")), .Name = CStr(r("name")), .SuperId = superId}
+            c.FullName = If(path = "", c.Name, path & "," & c.Name)
+            mItems.Add(c)
+            Add(t, c.Id, c.FullName)
+        Next
+    End Sub
+
+    Public ReadOnly Property Count() As Integer
+        Get
+            Return mItems.Count
+        End Get
+    End Property
+
+    Public Function item(ByVal i As Integer) As ESTmpClassItem
+        Return mItems(i - 1)
+    End Function
+
+    Public ReadOnly Property errNumber() As Integer
+        Get
+            Return mErrNumber
+        End Get
+    End Property
+
+    Public ReadOnly Property errDescription() As String
+        Get
+            Return mErrDesc
+        End Get
+    End Property
 End Class
 
 Partial Public Class ESTmpClassClass
     Inherits ESTmpClass
-End Class
-
-Partial Public Class ESTmpClassItem
-    Private ReadOnly mName As String
-    Private ReadOnly mFullName As String
-
-    Public Sub New(ByVal name As String, ByVal fullName As String)
-        mName = name
-        mFullName = fullName
-    End Sub
-
-    Public ReadOnly Property Name() As String
-        Get
-            Return mName
-        End Get
-    End Property
-
-    Public ReadOnly Property FullName() As String
-        Get
-            Return mFullName
-        End Get
-    End Property
 End Class

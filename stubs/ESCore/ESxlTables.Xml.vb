@@ -39,6 +39,12 @@ Partial Public Class ESxlField
         End Get
     End Property
 
+    Public ReadOnly Property BaseType() As CESEnum_BaseType
+        Get
+            Return CType(CInt(mRow("bt")), CESEnum_BaseType)
+        End Get
+    End Property
+
     Public ReadOnly Property linkType() As Enum_LinkType
         Get
             Return CType(CInt(mRow("linkType")), Enum_LinkType)

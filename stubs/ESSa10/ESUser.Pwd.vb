@@ -1,4 +1,4 @@
-' Stand-in for ESSa10.ESUser: a user's department and kind, and the change of its password.
+' Stand-in for ESSa10.ESUser: a user's kind, and the change of its password.
 Imports ESCommon
 
 ''' <summary>The kind of a user; the built-in account that comes with the database is its administrator.</summary>
@@ -8,12 +8,6 @@ Public Enum CESEnum_UserType
 End Enum
 
 Partial Public Class ESUser
-    Public ReadOnly Property deptName() As String
-        Get
-            Return If(TypeOf mRow("deptName") Is DBNull, "", CStr(mRow("deptName")))
-        End Get
-    End Property
-
     Public ReadOnly Property uType() As CESEnum_UserType
         Get
             If mRow IsNot Nothing AndAlso CInt(mRow("builtIn")) <> 0 Then Return CESEnum_UserType.esUT_DB_ADMIN

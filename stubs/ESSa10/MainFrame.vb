@@ -16,22 +16,15 @@ Partial Public Structure CESType_UserOption
     Public DftRtId As String
 End Structure
 
-Public Structure CESType_FilterUser
-    Public mgrId As Object
-End Structure
-
 Public Structure CESType_UserRole
     Public roleId As Integer
 End Structure
 
 Partial Public Class ESUser
-    Friend mRow As DataRow
-
     ''' <summary>Finds a user by id (mode 1) or by login name.</summary>
     Public Function GetOne(ByVal mode As Integer, ByVal key As Object, Optional ByVal p3 As Object = Nothing, Optional ByVal b4 As Boolean = False,
             Optional ByVal b5 As Boolean = False, Optional ByVal b6 As Boolean = False, Optional ByVal b7 As Boolean = False) As Boolean
-        Dim t As DataTable = Store.Query("select u.*, d.name as deptName from users u left join depts d on d.id = u.deptId where " &
-                                         If(mode = 1, "u.id", "u.login") & " = @p0", key)
+        Dim t As DataTable = Store.Query("select * from (" & SelectSql & ") where " & If(mode = 1, "id", "login") & " = @p0", key)
         If t.Rows.Count = 0 Then
             mErrNumber = vbObjectError + 301
             mErrDesc = "用户 " & CStr(key) & " 不存在。"
@@ -41,33 +34,9 @@ Partial Public Class ESUser
         Return True
     End Function
 
-    Public ReadOnly Property Id() As String
-        Get
-            Return CStr(mRow("id"))
-        End Get
-    End Property
-
-    Public ReadOnly Property Name() As String
-        Get
-            Return CStr(mRow("name"))
-        End Get
-    End Property
-
-    Public ReadOnly Property login() As String
-        Get
-            Return CStr(mRow("login"))
-        End Get
-    End Property
-
     Public ReadOnly Property isAdministrator() As Boolean
         Get
             Return CInt(mRow("isAdmin")) <> 0
-        End Get
-    End Property
-
-    Public ReadOnly Property isDeptAdmin() As Boolean
-        Get
-            Return False
         End Get
     End Property
 
@@ -97,53 +66,6 @@ Partial Public Class ESUser
     End Property
 End Class
 
-''' <summary>Users found by a filter, 1-based.</summary>
-Partial Public Class ESUsers
-    Private mState As CESType_ConnState
-    Private mFilter As CESType_FilterUser
-    Private mItems As New List(Of ESUser)
-
-    Public Sub conn(ByVal m_state As CESType_ConnState)
-        mState = m_state
-    End Sub
-
-    Public Sub setFilter(ByRef filter As CESType_FilterUser)
-        mFilter = filter
-    End Sub
-
-    ''' <summary>The users of the filter (mgrId: those whose manager that user is).</summary>
-    Public Function GetAll() As Boolean
-        mItems.Clear()
-        For Each r As DataRow In Store.Query("select * from users where (@p0 is null or mgrId = @p0) order by id", mFilter.mgrId).Rows
-            mItems.Add(New ESUser With {.mRow = r})
-        Next
-        Return True
-    End Function
-
-    Public Function Count() As Integer
-        Return mItems.Count
-    End Function
-
-    Public Function Item(ByVal i As Integer) As ESUser
-        Return mItems(i - 1)
-    End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return 0
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return ""
-        End Get
-    End Property
-End Class
-
-Partial Public Class ESUsersClass
-    Inherits ESUsers
-End Class
 
 ''' <summary>The roles of a user, 1-based.</summary>
 Partial Public Class ESUserRoles
@@ -223,20 +145,6 @@ Partial Public Class ESSessions
 End Class
 
 Partial Public Class ESHome
-    Private mErrDesc As String = ""
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
-
-    Public ReadOnly Property AllowOuter() As Boolean
-        Get
-            Return CInt(Value("AllowOuter")) <> 0
-        End Get
-    End Property
-
     Public ReadOnly Property RegPrompt() As String
         Get
             Return CStr(Value("RegPrompt"))

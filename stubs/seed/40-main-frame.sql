@@ -36,13 +36,6 @@ INSERT INTO agents (clientId, agentUserId, sphere, tmpIds, beginTime, dueTime, c
   (2, 3, 0, '', '2026-12-01 00:00:00', NULL, '2026-12-01 00:00:00', 0, 0);
 ALTER TABLE sessions ADD COLUMN onBehalfOf INTEGER;
 
--- Links to other sites, and the roles that see them.
-CREATE TABLE outerLinks (id INTEGER PRIMARY KEY, name TEXT NOT NULL, url TEXT NOT NULL, paras TEXT NOT NULL DEFAULT '',
-  classFullName TEXT NOT NULL DEFAULT '', ifShow INTEGER NOT NULL DEFAULT 1, ifOpen INTEGER NOT NULL DEFAULT 0);
-INSERT INTO outerLinks VALUES (1, '公司网站', 'example.com', 'user|1', '常用链接', 1, 1);
-CREATE TABLE outerLinkAcl (linkId INTEGER NOT NULL, roleId INTEGER NOT NULL, PRIMARY KEY (linkId, roleId));
-INSERT INTO outerLinkAcl VALUES (1, 1);
-
 -- Requests to become a user (main/userreq.aspx), for the administrator to accept.
 CREATE TABLE userReqs (id INTEGER PRIMARY KEY AUTOINCREMENT, isOuter INTEGER NOT NULL, name TEXT NOT NULL,
   login TEXT NOT NULL COLLATE NOCASE, pwd TEXT NOT NULL, company TEXT, address TEXT, zip TEXT, tel TEXT, dept TEXT,

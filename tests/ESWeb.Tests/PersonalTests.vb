@@ -51,7 +51,7 @@ Public Class PersonalTests
         Assert.Matches("<tr id=""AG3""><td[^>]*>3</td><td[^>]*>1</td><td>销售部</td><td>李四</td>.*'part' selected.*费用报销单", page)
         ' The template picker the row opens lists the class and ticks the row's template.
         page = b.Get("sa/frmSelectTmp.aspx?row=1&Ids=1&Names=" & Uri.EscapeDataString("费用报销单"))
-        Assert.Contains("index=""0.0"">财务报表</a>", page)
+        Assert.Matches("data-index=""0.0""[^>]*>财务报表</a>", page)
         Assert.Matches("checked=""checked"" /></td><td[^>]*>1</td>", page)
         Assert.DoesNotContain("id=""AG3""", b.Submit("sa/AgentSet.aspx", "tbn_revoke"))
         Assert.DoesNotContain("id=""AG3""", b.Get("sa/AgentSet.aspx"))

@@ -74,7 +74,10 @@ Public Class Browser
         Dim m As New HttpRequestMessage(HttpMethod.Post, mBase & url) With {.Content = New FormUrlEncodedContent(l)}
         m.Headers.Add("xh-id", "1")
         If referrer IsNot Nothing Then m.Headers.Referrer = New Uri(referrer)
-        Return Send(m)
+        Dim r As String = Send(m)
+        ' customlogin closes its answer before the host stores the session: give it the moment a browser would.
+        If url.StartsWith("requesturl/customlogin.aspx") Then Threading.Thread.Sleep(150)
+        Return r
     End Function
 
     ''' <summary>Opens a WebForms page and posts it back as a click on button, with the page's own fields.</summary>

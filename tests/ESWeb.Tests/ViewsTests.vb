@@ -70,9 +70,9 @@ Public Class ViewsTests
     <Fact>
     Public Sub ViewPagesSortsAndExportsToAFile()
         Dim b As Browser = SignedIn("admin", "admin")
-        Assert.Equal(4, Rows(b.Get("Appfunc/view.aspx?repref=1")).Count)
+        Assert.Equal(7, Rows(b.Get("Appfunc/view.aspx?repref=1")).Count)
         Dim sorted As List(Of String) = Rows(b.Submit("Appfunc/view.aspx?repref=1", "dbGrid1$ctl00$ctl00"))
-        Assert.Equal({"admin", "lisi", "wangwu", "zhangsan"}, sorted.Select(Function(x) x.Split(" "c)(0)).ToArray())
+        Assert.Equal({"admin", "lisi", "sysadm", "wangwu", "wuba", "zhangsan", "zhouqi"}, sorted.Select(Function(x) x.Split(" "c)(0)).ToArray())
         Dim reply As String = b.Post("requesturl/getexportviewurl.aspx?exportAll=true", "sPath", "exports")
         Dim file As String = Regex.Match(reply, """sRturl"":""http://[^/]*/([^""]*)""").Groups(1).Value
         Assert.Equal("登录名" & vbTab & "姓名" & vbTab & "部门" & vbLf & "admin" & vbTab & "系统管理员" & vbTab & "总公司",
