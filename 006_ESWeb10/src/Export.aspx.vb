@@ -67,10 +67,10 @@ Public Class Export
 
             '2009-11-05 读取cfg中禁止导出配置 Start
             '是否限制导出至本地
-            If Configuration.ConfigurationManager.AppSettings("exprotExlToLocal") IsNot Nothing AndAlso IsNumeric(Configuration.ConfigurationManager.AppSettings("exprotExlToLocal")) Then
+            If System.Configuration.ConfigurationManager.AppSettings("exprotExlToLocal") IsNot Nothing AndAlso IsNumeric(System.Configuration.ConfigurationManager.AppSettings("exprotExlToLocal")) Then
                 ' Export stays refused unless the setting exists and is numeric and non-zero. For
                 ' example, "0" refuses and "1" allows.
-                mbCanExport = (Configuration.ConfigurationManager.AppSettings("exprotExlToLocal") <> 0)
+                mbCanExport = (System.Configuration.ConfigurationManager.AppSettings("exprotExlToLocal") <> 0)
             End If
             '检测是否允许导出到本地 '2009-11-05
             Dim bCanExport, bCanPrint As Boolean

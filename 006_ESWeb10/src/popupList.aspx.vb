@@ -21,9 +21,9 @@ Partial Class popupList
     Dim msParas As String = "" '查询参数
     Dim msTaskName As String = "" '流程'名用于定位方案
 
-    Dim moTpXml As New Xml.XmlDocument '模板xml对象
-    Dim moTpRoot As Xml.XmlElement '模板xml根对象
-    Dim moRcXml As New Xml.XmlDocument() '临时xml，表示“要填入的内容”
+    Dim moTpXml As New System.Xml.XmlDocument '模板xml对象
+    Dim moTpRoot As System.Xml.XmlElement '模板xml根对象
+    Dim moRcXml As New System.Xml.XmlDocument() '临时xml，表示“要填入的内容”
 
     Private a_oList As ESCore.ESStdList
     Private m_sExpSpec As String
@@ -191,7 +191,7 @@ Partial Class popupList
         msParas = Request.QueryString("paras")
 
         Dim np As Integer, nR As Integer
-        Dim mcrd As Xml.XmlElement
+        Dim mcrd As System.Xml.XmlElement
         If isAddReport Then
             '实现模板treexml对象，并获取控件信息
             Dim sXml As String = PubWeb.Decrypt(thisBookData.TpXml, PubWeb.esSec_op.kos_clnConvert)
@@ -268,7 +268,7 @@ Partial Class popupList
     Private Sub getParasD()
         Dim i As Integer, isHL As Boolean
         Dim tParas, paras
-        Dim tParaF As Xml.XmlElement, f As Xml.XmlElement, t As Xml.XmlElement, d As Xml.XmlElement, r As Xml.XmlElement, newF As Xml.XmlElement
+        Dim tParaF As System.Xml.XmlElement, f As System.Xml.XmlElement, t As System.Xml.XmlElement, d As System.Xml.XmlElement, r As System.Xml.XmlElement, newF As System.Xml.XmlElement
         Dim tN As String, fN As String, paraValue() As Object, paraValues As String
         d = moRcXml.CreateElement("d")
         tParaF = moTpRoot.SelectSingleNode("ts/t/f[@i='" & msRtfId & "']")
@@ -409,7 +409,7 @@ Partial Class popupList
                 If g.AllowSorting Then publicCls.setGridHeaderText(g, ViewState("sort" & g.ID))
                 .Attributes.Add("style", "border:1px;margin-top: 20px;margin-bottom: 10px;border-top:1px #666 solid;border-right:1px #666 solid;border-left:1px #666 solid;")
             End With
-        Catch xmlexc As Xml.XmlException
+        Catch xmlexc As System.Xml.XmlException
             errWindow.errDebug(Me, xmlexc.LineNumber, xmlexc.Message)
             lblRecordNum.Text = "0"
             ViewState("PageCount") = 1
@@ -442,7 +442,7 @@ Partial Class popupList
         Dim sFillflds As String = f.ListFill
         Dim sFilArr() As String, i As Integer, j As Integer
         Dim sJs As String
-        Dim tF As Xml.XmlElement, h As Hashtable
+        Dim tF As System.Xml.XmlElement, h As Hashtable
         If Len(sFillflds) = 0 Then
             For j = 1 To a_oList.CountListFld() '用第一个作关链码列
                 If a_oList.ListFld(j).isReturnText = True Then
@@ -569,13 +569,13 @@ Partial Class popupList
         arrOP = Nothing
     End Sub
 
-    Private Sub dropDownList_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Protected Sub dropDownList_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim idx As Object = Mid(CType(sender, DropDownList).ID, 11)
         setOpDll(idx)
     End Sub
 
     '对任意一个文本框的改变，空文本少于两个时显示添加下一行
-    Private Sub textBox_Changed(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Protected Sub textBox_Changed(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim iC As Integer, i As Integer, iNullC As Integer
         iNullC = 0
         iC = moSName.Count
@@ -737,7 +737,7 @@ Partial Class popupList
     End Sub
 
     Protected Sub tv_SelectedNodeChanged(ByVal sender As Object, ByVal e As EventArgs) Handles tv.SelectedNodeChanged
-        Dim xml As New Xml.XmlDocument, cnd As Xml.XmlElement, oConds As Xml.XmlElement
+        Dim xml As New System.Xml.XmlDocument, cnd As System.Xml.XmlElement, oConds As System.Xml.XmlElement
         Dim s() As String, k As String(), sNode As New TreeNode, mk As Integer
         If Not GetListObj() Then Exit Sub
         oConds = xml.CreateElement("conds")

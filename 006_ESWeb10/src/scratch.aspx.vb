@@ -48,10 +48,10 @@ Public Class Scratch
 
     Private m_lNodeCount As Long        '生成的节点数
 
-    Private moTpXml As New Xml.XmlDocument
-    Private moTpRoot As Xml.XmlElement
+    Private moTpXml As New System.Xml.XmlDocument
+    Private moTpRoot As System.Xml.XmlElement
 
-    Private moRcXml As New Xml.XmlDocument   'par
+    Private moRcXml As New System.Xml.XmlDocument   'par
     Private r As Long        ' 行号,
     Private c As Long        ' 列号
 
@@ -558,7 +558,7 @@ PROC_EXIT:
         If oTree.multiSelect = False Then
             Exit Sub
         End If
-        Dim oField As Xml.XmlElement
+        Dim oField As System.Xml.XmlElement
         oField = moTpRoot.SelectSingleNode("ts/t/f[@i='" & msRtfId & "']")
         If oField Is Nothing Then
             Exit Sub
@@ -599,14 +599,14 @@ PROC_EXIT:
         Dim vParas As Object
         Dim vParasMy As Object
         Dim i As Integer
-        Dim oTmp As Xml.XmlElement
-        Dim oField As Xml.XmlElement
-        Dim oTable As Xml.XmlElement
-        Dim oRow As Xml.XmlElement
-        Dim tRc As Xml.XmlElement
+        Dim oTmp As System.Xml.XmlElement
+        Dim oField As System.Xml.XmlElement
+        Dim oTable As System.Xml.XmlElement
+        Dim oRow As System.Xml.XmlElement
+        Dim tRc As System.Xml.XmlElement
         tRc = moRcXml.CreateElement("d")
 
-        Dim oTab As Xml.XmlElement
+        Dim oTab As System.Xml.XmlElement
         oField = moTpRoot.SelectSingleNode("ts/t/f[@i='" & Me.msRtfId & "']")
         If Not (oField.Attributes.GetNamedItem("tpara") Is Nothing) Then
 

@@ -11,4 +11,8 @@ Partial Public Class IRecordset
     Public Function get_Fields(ByVal i As Integer, Optional ByVal row As Object = "") As Object
         Return Fields(i, row)
     End Function
+
+    Public Function get_RowFields(ByVal row As Integer, ByVal i As Integer) As Object
+        Return RowFields(row, i)
+    End Function
 End Class

@@ -57,11 +57,16 @@ Partial Public Class ESMenu
         Return path
     End Function
 
+    ''' <summary>1 when the template has grouping fields (the tree's group nodes).</summary>
+    Private Shared Function HasGrp(ByVal rtId As Object) As Integer
+        Return If(CInt(Store.Scalar("select count(*) from xlFields where grp > 0 and tId in (select id from xlTables where rtId = @p0)", rtId)) > 0, 1, 0)
+    End Function
+
     ''' <summary>The templates the user fills in (itmType TRW: new records, read, write).</summary>
     Public Function GetAll(ByVal userId As Integer, ByVal replacerId As Integer, ByVal b3 As Boolean, ByVal p4 As Object) As Boolean
         mItems.Clear()
         For Each r As DataRow In Store.Query("select rtId, name, classId from tmps order by classId, name").Rows
-            mItems.Add(New CESType_ESMenuItem With {.Id = CStr(r("rtId")), .Name = CStr(r("name")), .menuPath = ClassPath(r("classId")), .itmType = "TRW"})
+            mItems.Add(New CESType_ESMenuItem With {.Id = CStr(r("rtId")), .Name = CStr(r("name")), .menuPath = ClassPath(r("classId")), .itmType = "TRW", .hasGrp = HasGrp(r("rtId"))})
         Next
         Return True
     End Function
@@ -78,12 +83,12 @@ Partial Public Class ESMenu
             If IsDate(f(i)) Then f(i) = CDate(f(i)).ToString("yyyy-MM-dd HH:mm:ss")
         Next
         Dim t As DataTable = Store.Query("select c.rtId, t.name, t.classId, coalesce((select min(x.id) from xlTables x where x.rtId = c.rtId), 0) as tId," &
-            " case when w.state = 2 then 2 else 0 end as menu from workItems w join cases c on c.rcId = w.rcId join tmps t on t.rtId = c.rtId" &
-            " where w.userId = @p0 and (w.state = 0 or (w.state = 2 and @p1 <> 'no' and (@p1 = '' or w.comDate between @p1 and @p2)))" &
-            " group by c.rtId, menu order by menu, t.name", userId, f(0), f(1))
+            " case when w.state = 2 then 2 when w.state = 1 then 1 else 0 end as menu from workItems w join cases c on c.rcId = w.rcId join tmps t on t.rtId = c.rtId" &
+            " where w.userId = @p0 and (w.state = 1 and @p3 = 1 or @p3 <> 1 and (w.state = 0 or (w.state = 2 and @p1 <> 'no' and (@p1 = '' or w.comDate between @p1 and @p2))))" &
+            " group by c.rtId, menu order by menu, t.name", userId, f(0), f(1), CInt(state))
         For Each r As DataRow In t.Rows
             mItems.Add(New CESType_ESMenuItem With {.Id = r("rtId") & "/" & r("tId") & "-" & r("menu"), .Name = CStr(r("name")),
-                       .menuPath = ClassPath(r("classId")), .menu = CInt(r("menu"))})
+                       .menuPath = ClassPath(r("classId")), .menu = CInt(r("menu")), .hasGrp = HasGrp(r("rtId"))})
         Next
         Return True
     End Function

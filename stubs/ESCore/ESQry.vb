@@ -63,7 +63,7 @@ Partial Public Class ESQry
                 args.Add(c.GetAttribute("v"))
             Next
         Next
-        Dim sql As String = "select * from " & src & If(where.Count > 0, " where " & String.Join(" and ", where), "")
+        Dim sql As String = "select " & If(b6 AndAlso CStr(mRow("grpCols")) <> "", "distinct " & CStr(mRow("grpCols")), "*") & " from " & src & If(where.Count > 0, " where " & String.Join(" and ", where), "")
         totalCount = CInt(Store.Scalar("select count(*) from (" & sql & ")", args.ToArray()))
         Dim ord As String = ColumnOf(cols, ordByFld)
         If ord IsNot Nothing Then sql &= " order by """ & ord & """" & If(ordBy = 2, " desc", "")

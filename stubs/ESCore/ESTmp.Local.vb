@@ -26,6 +26,7 @@ Partial Public Class ESTmp
         mProp.LockFormula = CInt(mRow("lockFormula"))
         mProp.PromptPrint = CInt(mRow("promptPrint"))
         mProp.NoSaveNoPrint = CInt(mRow("noSaveNoPrint")) <> 0
+        mProp.canDownLoad = CInt(mRow("canDownLoad"))
         Return True
     End Function
 

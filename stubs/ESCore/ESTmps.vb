@@ -37,7 +37,7 @@ Partial Public Class ESTmps
     Public Function item(ByVal index As Integer) As ESTmp
         Dim t As New ESTmp
         t.conn(mState)
-        t.GetOne(mIds(index - 1), 1)
+        t.GetProp_Local(Nothing, mIds(index - 1))
         Return t
     End Function
 End Class

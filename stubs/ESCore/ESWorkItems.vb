@@ -5,6 +5,10 @@ Imports ESCommon
 
 Public Enum CESEnum_wiState
     estate_Init = 0
+    wi_state0 = 0
+    ' Taken out to be filled away from the site (in progress), as the left frame asks for it.
+    esWiState_OnTaskDrive = 1
+    esWiSate_notOnLine = 1
     wi_open_all = 3
     All = 4
 End Enum

@@ -7,6 +7,14 @@ Public Enum CESEnum_TabStyle
     esTbStyle_ColOriented = 3
     esTbStyle_CrossSheet = 4
     estRefData = 5
+    ' The same styles as the pickers name them (a unit a row, a column, a cross table), and as fill styles.
+    kesOneRowUnit = 2
+    kesOneColUnit = 3
+    kesOneR1CntLvlDown = 4
+    CeTab_None = 1
+    CeTab_Row = 2
+    CeTab_Col = 3
+    CeTab_AllRegion = 4
 End Enum
 
 Public Structure CESType_FilterXlTable
@@ -69,7 +77,7 @@ Partial Public Class ESxlTables
 
     ''' <summary>Keeps the tables the user may see of a template.</summary>
     Public Function setUserAuthData(ByVal rtId As String, ByVal userId As Integer, ByVal tId As Integer, ByVal b4 As Boolean) As Boolean
-        If tId <> 0 Then mItems.RemoveAll(Function(t) t.Id <> tId)
+        If tId > 0 Then mItems.RemoveAll(Function(t) t.Id <> tId)
         Return True
     End Function
 

@@ -479,7 +479,7 @@ Public Class publicCls
             value = keys.Current
             If getName = "hashtable" Then
                 key = value.key
-                value = value.value
+                value = If(value.value, "") ' a cell without a value has no "v"
                 key = toJSON_toString(key, needESC)
                 strB.Append(key & ":")
             End If
