@@ -63,7 +63,7 @@ Public Class getDloadRtUrl
             .conn(thisConn.m_state, Nothing)
 
             If .GetTmpFile(Request("sTid").Trim, sFilePathForClientx, "", Nothing, Nothing, sFileExt, True, True) = False Then
-                errDebug(Me, .errNumber - vbObjectError, .errDescription, True)
+                errWindow.ResponseErr(Me, .errNumber - vbObjectError, .errDescription)
                 emlTmp = Nothing
                 Exit Sub
             End If

@@ -79,7 +79,7 @@ Public Class getExportUrl
 		qry.conn(thisConn.m_state, Nothing)
 		'导出文本文件
 		If Not qry.GetTmpFile(sTid, sFilePath, "", Nothing, Nothing, sFile, True, True) Then
-			errWindow.errDebug(Me, qry.errNumber - vbObjectError, qry.errDescription, True)
+			errWindow.ResponseErr(Me, qry.errNumber - vbObjectError, qry.errDescription)
 			qry = Nothing
 			Exit Sub
 		End If

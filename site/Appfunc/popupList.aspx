@@ -71,7 +71,7 @@
           每页 <asp:TextBox ID="txtPageSize" runat="server" Columns="3" AutoPostBack="true" /> 条
           <input type="button" value="条件…" onclick="openFilter()" /> <asp:Button ID="btnSearch" runat="server" Text="查询" />
         </asp:Panel>
-        <asp:DataGrid ID="dtGrid" runat="server" AllowSorting="true" OnSortCommand="dataGridSort" EnableViewState="false" CssClass="grid" />
+        <asp:DataGrid ID="dtGrid" runat="server" AllowSorting="true" OnSortCommand="dataGridSort" CssClass="grid" />
       </td>
     </tr></table>
     <asp:HiddenField ID="hidCond" runat="server" />

@@ -70,9 +70,10 @@ Partial Public Class ESStdList
                 Dim f As ESStdListFld = mFlds.Find(Function(x) CStr(x.FldId) = c.GetAttribute("rtfId") OrElse x.FldName = c.GetAttribute("f"))
                 If f Is Nothing Then Continue For
                 Dim col As String = """" & f.FldName & """", p As String = "@p" & args.Count
-                Select Case If(c.HasAttribute("op1"), c.GetAttribute("op1"), "=")
+                Dim op As String = If(c.HasAttribute("op1"), c.GetAttribute("op1"), c.GetAttribute("op"))
+                Select Case op
                     Case "=", "<>", ">", ">=", "<", "<="
-                        where.Add(col & " " & c.GetAttribute("op1") & " " & p)
+                        where.Add(col & " " & op & " " & p)
                         args.Add(If(c.HasAttribute("v1"), c.GetAttribute("v1"), c.GetAttribute("v")))
                     Case "between"
                         where.Add(col & " between " & p & " and @p" & (args.Count + 1))

@@ -57,7 +57,7 @@ Partial Public Class ESTmp
                 Next
                 For Each c As Xml.XmlElement In sh.SelectNodes("cells/c")
                     Dim r1 As Integer = CInt(c.GetAttribute("r")), c1 As Integer = CInt(c.GetAttribute("c"))
-                    ws.Cell(r1, c1).Value = c.GetAttribute("v")
+                    If c.HasAttribute("v") Then ws.Cell(r1, c1).Value = c.GetAttribute("v")
                     Dim rs As Integer = If(c.HasAttribute("rs"), CInt(c.GetAttribute("rs")), 1), cs As Integer = If(c.HasAttribute("cs"), CInt(c.GetAttribute("cs")), 1)
                     If rs > 1 OrElse cs > 1 Then ws.Range(r1, c1, r1 + rs - 1, c1 + cs - 1).Merge()
                 Next

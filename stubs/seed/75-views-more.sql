@@ -3,6 +3,10 @@
 -- Templates the users may download as a workbook; lisi may not export template 1.
 ALTER TABLE tmps ADD COLUMN canDownLoad INTEGER NOT NULL DEFAULT 1;
 INSERT INTO tmpAcl (rtId, userId, canPrint, canExport) VALUES ('1', 3, 1, 0);
+INSERT INTO tmpClasses VALUES (81, '行政报表', 0);
+INSERT INTO tmps (rtId, name, classId, version, css) VALUES ('81', '差旅申请单', 81, 1,
+  '<WebContent><bk><sh i="1" n="申请单" r1="1" c1="1" rn="3" cn="4"><cols><c i="1" w="80pt"/><c i="2" w="160pt"/></cols>
+   <cells><c r="1" c="1" v="差旅申请单" cs="4"/><c r="2" c="1" v="申请人"/><c r="3" c="1" v="目的地"/></cells></sh></bk></WebContent>');
 
 -- Fields: grp (the template's records are grouped by the fields with grp > 0, in that order),
 -- multiSel (pick several rows of a list), treeSep (a tree fills from the picked cell only),
@@ -15,7 +19,8 @@ ALTER TABLE xlFields ADD COLUMN listFill TEXT NOT NULL DEFAULT '';
 ALTER TABLE xlFields ADD COLUMN stdFilter TEXT NOT NULL DEFAULT '';
 ALTER TABLE xlFields ADD COLUMN stdFilterSpec TEXT NOT NULL DEFAULT '';
 UPDATE xlFields SET grp = 1 WHERE id = 2;
-UPDATE xlFields SET tree = '部门人员', tpara = '2', stdFilter = 'dept = {F2}', listFill = '12->1,14->2' WHERE id = 1;
+UPDATE xlFields SET tpara = '2', stdFilter = 'dept = {F2}', listFill = '12->1,14->2' WHERE id = 1;
+UPDATE xlFields SET tree = '部门人员', tpara = '2', stdFilter = 'dept = {F2}' WHERE id = 4;
 UPDATE xlFields SET tree = '费用科目' WHERE id = 5;
 INSERT INTO caseData (rcId, tId, rowNo, fldId, v) VALUES ('RC0001', 1, 1, 2, '销售部'), ('RC0002', 1, 1, 2, '销售部'),
   ('RC0003', 1, 1, 2, '财务部');
