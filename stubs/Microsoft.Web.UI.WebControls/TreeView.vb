@@ -70,7 +70,7 @@ Partial Public Class TreeView
                 w.Write("<a href=""" & HttpUtility.HtmlAttributeEncode(n.NavigateUrl) & """" &
                         If(t <> "", " target=""" & HttpUtility.HtmlAttributeEncode(t) & """", "") & ">" & text & "</a>")
             Else ' its ID in "nodeid"
-                w.Write("<a href=""javascript:void(0)"" index=""" & idx & """ nodeid=""" & HttpUtility.HtmlAttributeEncode(n.ID) & """>" & text & "</a>")
+                w.Write("<a href=""javascript:void(0)"" nodeid=""" & HttpUtility.HtmlAttributeEncode(n.ID) & """ index=""" & idx & """>" & text & "</a>")
             End If
             RenderNodes(w, n.Nodes, idx & ".")
             w.Write("</li>")

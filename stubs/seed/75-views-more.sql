@@ -52,6 +52,6 @@ CREATE TABLE stdTreeVals (treeId INTEGER NOT NULL, seq INTEGER NOT NULL, k TEXT 
 INSERT INTO stdTreeVals VALUES (1, 1, '01', '差旅费', ''), (1, 2, '0101', '交通', '01'), (1, 3, '0102', '住宿', '01'),
   (1, 4, '02', '办公费', ''), (1, 5, '0201', '办公用品', '02');
 
--- A work item zhangsan has taken out to fill away from the site (in progress).
+-- A work item the administrator has taken out to fill away from the site (in progress).
 INSERT INTO workItems (wiId, rcId, userId, state, tName, wiDesc, creDate, dlDate, comDate, isFirst) VALUES
-  ('WI0009', 'RC0003', 2, 1, '填报', '培训费报销补充材料', '2026-12-13 10:00:00', NULL, NULL, 0);
+  ('WI0009', 'RC0001', 1, 1, '归档', '差旅费报销归档', '2026-12-14 10:00:00', NULL, NULL, 0);
