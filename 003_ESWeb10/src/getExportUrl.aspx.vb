@@ -44,6 +44,7 @@ Public Class getExportUrl
 			Response.Write(exportUrl)
 			Response.Flush()
 			Response.Close()
+			Exit Sub
 		End If
 		sTid = Request("sTid").Trim
 		sPath = Request("sPath").Trim

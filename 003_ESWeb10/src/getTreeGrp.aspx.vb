@@ -24,10 +24,12 @@ Partial Public Class getTreeGrp
             Response.Close()
             Exit Sub
         End If
-        If Request.QueryString("flag") Is Nothing Or Request.QueryString("flag") Is Nothing Then
+        If Request.QueryString("flag") Is Nothing Or Request.QueryString("rtId") Is Nothing Then
             Response.Write("<TREENODES/>")
+            Exit Sub
         ElseIf Request.QueryString("url") Is Nothing Then
             Response.Write("<TREENODES/>")
+            Exit Sub
         End If
         ' Flag 3 means view mode. It is then treated as flag 0, so the rest of the page sees no
         ' flow.

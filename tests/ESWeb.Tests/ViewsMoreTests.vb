@@ -37,8 +37,9 @@ Public Class ViewsMoreTests
         Assert.Contains("NavigateUrl=""rcFrame.aspx?repref=1&amp;fldId=%e9%83%a8%e9%97%a8_$&amp;fldV=%e8%b4%a2%e5%8a%a1%e9%83%a8_$""", grp)
         Assert.Equal({"销售部"}, Texts(b.Get("requesturl/getTreeGrp.aspx?flag=1&rtId=1_1&url=x"), "Text=""([^""]*)"""))
         Assert.Contains("fldId=F3_$", b.Get("requesturl/getTreeGrp.aspx?flag=3&rtId=1&url=view.aspx"))
-        ' A flow without its task id gives no nodes.
+        ' A flow without its task id, or a call without its flag, gives no nodes.
         Assert.Equal("<TREENODES/>", b.Get("requesturl/getTreeGrp.aspx?flag=1&rtId=1&url=x"))
+        Assert.Equal("<TREENODES/>", b.Get("requesturl/getTreeGrp.aspx?rtId=1&url=x"))
         ' The item taken out to fill away from the site: the administrator has one, zhangsan none.
         Assert.Equal("{""text"":""empty"",""isOk"":true,""url"":""empty""}", b.Post("requesturl/getTreeProp.aspx?tid="))
         Assert.Contains("""url"":""../main/todolist.aspx?tid1=1&repref=1""", SignedIn("admin", "admin").Post("requesturl/getTreeProp.aspx?tid="))
@@ -67,6 +68,10 @@ Public Class ViewsMoreTests
         Assert.StartsWith("PK", b.Get(Regex.Match(reply, """sRturl"":""http://[^/]*/([^""]*)""").Groups(1).Value))
         ' The folder is remembered for the next export.
         Assert.Contains("value=""D:\报表""", b.Get("Appfunc/Export.aspx?t=1"))
+        ' Without a session nothing is written.
+        Dim chart As String = Path.Combine(SiteFixture.Root, "site", "chart"), n As Integer = Directory.GetFiles(chart).Length
+        Assert.Contains("""errNum"":-2", New Browser(mSite).Post("requesturl/getExportUrl.aspx", "sTid", "1", "sPath", "x"))
+        Assert.True(Directory.GetFiles(chart).Length <= n)
         ' No right on template 81; lisi may not export template 1.
         Assert.Equal("您没有导出此报表的权限。", b.Get("Appfunc/Export.aspx?t=81"))
         Assert.Equal("您没有导出此报表的权限。", SignedIn("lisi", "123456").Get("Appfunc/Export.aspx?t=1"))
