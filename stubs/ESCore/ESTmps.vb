@@ -2,10 +2,11 @@
 ' filtered by CESType_FilterTmp) and the template classes (ESTmpClass, items ESTmpClassItem).
 Imports ESCommon
 
-''' <summary>userId with hasData: the templates in which the user has work waiting.</summary>
+''' <summary>userId with hasData: the templates in which the user has work waiting; canFill -1: any template.</summary>
 Public Structure CESType_FilterTmp
-    Public userId As Integer
+    Public userId As Object
     Public hasData As Integer
+    Public canFill As Integer
 End Structure
 
 Partial Public Class ESTmp
@@ -44,6 +45,7 @@ Partial Public Class ESTmps
         For Each r As DataRow In Store.Query(sql & " order by rtId", mFilter.userId).Rows
             Dim t As New ESTmp
             t.Fill(r)
+            t.GetProp_Local(Nothing, CStr(r("rtId")))
             mItems.Add(t)
         Next
         Return True
