@@ -1139,7 +1139,7 @@ lableEnd:
     Private Sub lockApp(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.CommandEventArgs)
         Dim repRef As String = ""
         Dim opDesc As String = ""
-        Dim xmlDoc As New Xml.XmlDocument
+        Dim xmlDoc As New System.Xml.XmlDocument
         repRef = e.CommandArgument
         If e.CommandName = "lock" Then
             opDesc = rmFunc(mRm.GetString("S00299"), repRef)

@@ -21,6 +21,7 @@ Partial Public Class ESTmp
             Return False
         End If
         mRow = t.Rows(0)
+        mProp.WebFillable = CInt(mRow("webFillable"))
         Return True
     End Function
 
@@ -61,14 +62,24 @@ Partial Public Class ESRepCase
         mState = state
     End Sub
 
-    ''' <summary>Checks that a record exists; rtId receives its template.</summary>
-    Public Function checkState(ByVal rcId As String, Optional ByVal p2 As Object = Nothing, Optional ByRef rtId As String = "") As Boolean
-        Dim t As DataTable = Store.Query("select rtId from cases where rcId = @p0", rcId)
+    ''' <summary>
+    ''' Checks that a record exists; rtId receives its template. repearable: a work item of its
+    ''' process is still waiting (raiserName: who started it); desc: the record for the log;
+    ''' marked: nobody else holds the record for editing.
+    ''' </summary>
+    Public Function checkState(ByVal rcId As String, Optional ByVal p2 As Object = Nothing, Optional ByRef rtId As String = "",
+            Optional ByVal p4 As Object = Nothing, Optional ByRef repearable As Boolean = False, Optional ByRef raiserName As String = "",
+            Optional ByRef desc As String = "", Optional ByVal userId As Integer = 0, Optional ByRef marked As Boolean = False) As Boolean
+        Dim t As DataTable = Store.Query("select c.rtId, c.lockedBy, ifnull(u.name, '') as raiser, (select count(*) from workItems w where w.rcId = c.rcId and w.state < 2) as waiting from cases c left join users u on u.id = c.creBy where c.rcId = @p0", rcId)
         If t.Rows.Count = 0 Then
             mErrDesc = "记录 " & rcId & " 不存在。"
             Return False
         End If
         rtId = CStr(t.Rows(0)(0))
+        repearable = CInt(t.Rows(0)("waiting")) > 0
+        raiserName = CStr(t.Rows(0)("raiser"))
+        desc = "记录 " & rcId
+        marked = IsDBNull(t.Rows(0)("lockedBy")) OrElse userId = 0 OrElse CInt(t.Rows(0)("lockedBy")) = userId
         Return True
     End Function
 

@@ -4,12 +4,14 @@
 Imports ESCommon
 
 Public Enum CESEnum_wiState
+    wistateNothing = -1
     estate_Init = 0
     wi_open_all = 3
     All = 4
 End Enum
 
 Public Enum CESEnum_wiState1
+    ws1None = -1
     wi_State_Nil = -1
     estate_Free = 0
     wi_appoint = 1
@@ -120,6 +122,7 @@ Partial Public Class ESxlTable
             Optional ByVal state1 As CESEnum_wiState1 = 0, Optional ByVal wiId As String = "", Optional ByRef titleCols As String = "",
             Optional ByVal ordByFld As String = "", Optional ByVal ordBy As Integer = 0, Optional ByRef totalCount As Integer = 0) As IRecordset
         Dim rtId As String = CStr(mRow("rtId"))
+        If state = CESEnum_wiState.wistateNothing Then Return Records(userId, rcId, showFields, ordByFld, ordBy, pageSize, pageIndex, totalCount)
         If CInt(Store.Scalar("select min(id) from xlTables where rtId = @p0", rtId)) <> Id Then Return New IRecordset()
         Return ESWorkItems.Query(userId, state, state1, rtId, If(rcId, ""), If(wiId, ""), showFields, ordByFld, ordBy, pageSize, pageIndex, totalCount)
     End Function

@@ -1,0 +1,25 @@
+-- Seed of the server stand-in's store: what the record list and the links between records read.
+-- cases.lockState: 1 when an administrator has locked the record; tmps.webFillable: records of the
+-- template may be filled in on the web (the list's Add button).
+ALTER TABLE cases ADD COLUMN lockState INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE tmps ADD COLUMN webFillable INTEGER NOT NULL DEFAULT 1;
+
+-- A field's link (linkType 1 a record, 2 a URL): linkRtId the template it opens, linkPara the values
+-- it hands on (name=field id[:key:hand on], comma separated), linkEditMode (0 read-only, 1 edit, 2 and
+-- above a new record that takes the values), linkUrl.
+ALTER TABLE xlFields ADD COLUMN linkRtId TEXT NOT NULL DEFAULT '';
+ALTER TABLE xlFields ADD COLUMN linkPara TEXT NOT NULL DEFAULT '';
+ALTER TABLE xlFields ADD COLUMN linkEditMode INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE xlFields ADD COLUMN linkUrl TEXT NOT NULL DEFAULT '';
+
+-- The values of the seed's records.
+INSERT INTO caseData (rcId, tId, rowNo, fldId, v) VALUES
+  ('RC0001', 1, 1, 1, '李四'), ('RC0001', 1, 1, 2, '销售部'), ('RC0001', 1, 1, 3, '2026-12-10'), ('RC0001', 1, 1, 4, '上海出差'),
+  ('RC0001', 2, 1, 5, '交通'), ('RC0001', 2, 1, 6, '高铁'), ('RC0001', 2, 1, 7, '2'), ('RC0001', 2, 1, 8, '550'), ('RC0001', 2, 1, 9, '1100'),
+  ('RC0001', 1, 1, 11, '1100'),
+  ('RC0002', 1, 1, 1, '王五'), ('RC0002', 1, 1, 2, '销售部'), ('RC0002', 1, 1, 3, '2026-12-12'), ('RC0002', 1, 1, 4, '办公用品'),
+  ('RC0002', 2, 1, 5, '办公'), ('RC0002', 2, 1, 6, '打印纸'), ('RC0002', 2, 1, 7, '10'), ('RC0002', 2, 1, 8, '25'), ('RC0002', 2, 1, 9, '250'),
+  ('RC0002', 1, 1, 11, '250'),
+  ('RC0003', 1, 1, 1, '张三'), ('RC0003', 1, 1, 2, '财务部'), ('RC0003', 1, 1, 3, '2026-12-13'), ('RC0003', 1, 1, 4, '培训'),
+  ('RC0003', 2, 1, 5, '住宿'), ('RC0003', 2, 1, 6, '培训酒店'), ('RC0003', 2, 1, 7, '2'), ('RC0003', 2, 1, 8, '300'), ('RC0003', 2, 1, 9, '600'),
+  ('RC0003', 1, 1, 11, '600');
