@@ -15,7 +15,7 @@ Public Enum Enum_TmpAcl
 End Enum
 
 Partial Public Structure CESType_TmpProp
-    Public WebFillable As Integer
+    Public WebFillable As Boolean
 End Structure
 
 Partial Public Class ESxlField

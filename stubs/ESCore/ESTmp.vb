@@ -21,7 +21,7 @@ Partial Public Class ESTmp
             Return False
         End If
         mRow = t.Rows(0)
-        mProp.WebFillable = CInt(mRow("webFillable"))
+        mProp.WebFillable = CInt(mRow("webFillable")) <> 0
         Return True
     End Function
 
