@@ -38,6 +38,7 @@ Public Class FileUpload : Inherits ESBasePage : Implements System.Web.SessionSta
             If Request.Form("ExtraParas") IsNot Nothing Then
                 Me.ExtraParas.Value = Request.Form("ExtraParas")
             End If
+            If Request.Form("hidFldId") IsNot Nothing Then Me.hidFldId.Value = Request.Form("hidFldId")
         End If
         sRandomFileName = Me.ExtraParas.Value.Split("|")(0)
 

@@ -73,7 +73,9 @@ Partial Public Class ESRepCase
         Return False
     End Function
 
+    ''' <summary>Reads a record; its date and user read empty when there is none.</summary>
     Public Function GetOne(ByVal rcId As String) As Boolean
+        mCase = Nothing
         Dim t As DataTable = Store.Query("select c.*, ifnull(u.name, '') as fillUser from cases c left join users u on u.id = c.creBy where c.rcId = @p0", rcId)
         If t.Rows.Count = 0 Then Return NoCase(rcId)
         mCase = t.Rows(0)
@@ -88,12 +90,14 @@ Partial Public Class ESRepCase
 
     Public ReadOnly Property fillDate() As Date
         Get
+            If mCase Is Nothing Then Return Nothing
             Return CDate(mCase("creDate"))
         End Get
     End Property
 
     Public ReadOnly Property FillUser() As String
         Get
+            If mCase Is Nothing Then Return ""
             Return CStr(mCase("fillUser"))
         End Get
     End Property
