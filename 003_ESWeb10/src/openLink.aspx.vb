@@ -179,10 +179,10 @@ goon:
                     url = url & "?"
                 End If
                 For i = 0 To j
-                    url = url & arrV(0, i) & "=" & arrV(2, i)
+                    url = url & IIf(i > 0, "&", "") & arrV(0, i) & "=" & Server.UrlEncode(arrV(2, i))
                 Next
 
-                Server.Transfer("openLinkBlank.aspx?newUrl=" & url)
+                Server.Transfer("openLinkBlank.aspx?newUrl=" & Server.UrlEncode(url))
                 Exit Sub
             End If
 

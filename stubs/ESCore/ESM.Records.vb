@@ -44,9 +44,9 @@ Partial Public Class ESxlField
         End Get
     End Property
 
-    Public ReadOnly Property BaseType() As Integer
+    Public ReadOnly Property BaseType() As CESEnum_BaseType
         Get
-            Return CInt(mRow("bt"))
+            Return CType(CInt(mRow("bt")), CESEnum_BaseType)
         End Get
     End Property
 

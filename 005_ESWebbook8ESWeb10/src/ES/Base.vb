@@ -1,6 +1,7 @@
 Imports System.Xml
 Imports dhRichClient3
 
+#If COPIES_OF_009 Then
 Namespace ES
     ''' <summary>
     ''' Wraps a table element of the form template; its category comes from attribute "s" and is
@@ -158,6 +159,7 @@ Namespace ES
     End Class
 
 End Namespace
+#End If
 
 ''' <param name="r1"></param>
 ''' <param name="c1"></param>
@@ -438,6 +440,7 @@ End Class
 Public Class ESObjects
 End Class
 
+#If COPIES_OF_009 Then
 ''' <summary>
 ''' Negative values mark hidden or read-only styles; 0 and above are edit controls.
 ''' </summary>
@@ -451,3 +454,4 @@ Public Enum editStyle As Integer
     tree = 2
     list = 3
 End Enum
+#End If
