@@ -1,0 +1,31 @@
+Imports System.Xml
+Imports Xunit
+
+''' <summary>Part 005's public call for outside callers: a new record of a template, saved on the server.</summary>
+Public Class ESWebBookTests
+    Public Sub New()
+        ' The store settings of this project's App.config, as WorkbookTests reads them.
+        Dim cfg As New XmlDocument
+        ESCommon.Store.MapPath("~/")
+        cfg.Load(GetType(ESWebBookTests).Assembly.Location & ".config")
+        Dim st As Specialized.NameValueCollection = System.Configuration.ConfigurationManager.AppSettings
+        GetType(Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(st, False)
+        For Each a As XmlElement In cfg.SelectNodes("configuration/appSettings/add")
+            st.Set(a.GetAttribute("key"), a.GetAttribute("value"))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub NewCaseSavesANewRecordOfTheTemplate()
+        Dim wb As New ESWebbook8.ESWeb10.ESWebBook
+        Assert.True(wb.conn("127.0.0.1", 0))
+        Dim before As Integer = CInt(ESCommon.Store.Scalar("select count(*) from cases"))
+        Assert.True(wb.NewCase("ESApp1", "1", 3))
+        Assert.Equal(0, wb.errNumber())
+        Dim rcId As String = CStr(ESCommon.Store.Scalar("select rcId from cases order by rowid desc limit 1"))
+        Assert.Equal(before + 1, CInt(ESCommon.Store.Scalar("select count(*) from cases")))
+        Assert.Equal("李四", ESCommon.Store.Scalar("select v from caseData where rcId = @p0 and fldId = 1", rcId))
+        Assert.False(wb.NewCase("ESApp1", "9", 3))
+        Assert.Equal("模板 9 不存在。", wb.errDesc())
+    End Sub
+End Class
