@@ -1,6 +1,9 @@
 Imports System.Xml
 Imports Xunit
 
+' The store settings are one set for the whole test process (WorkbookTests sets them too): test classes run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Part 005's public call for outside callers: a new record of a template, saved on the server.</summary>
 Public Class ESWebBookTests
     Public Sub New()
