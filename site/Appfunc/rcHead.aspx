@@ -4,7 +4,9 @@
 <head><meta charset="utf-8" /><title></title><link rel="stylesheet" href="../css/site.css" />
 <script type="text/javascript">
   // 2: a new record of the template (a query form for flag Q); 4: the template's record list.
+  // The server emits the call ahead of the form: it then waits for the page.
   function clkMenu(n) {
+    if (document.readyState == 'loading') { document.addEventListener('DOMContentLoaded', function () { clkMenu(n); }); return; }
     var rt = encodeURIComponent(document.getElementById('hidRepRef').value), flag = document.getElementById('hidFlag').value;
     var url = n == 2 ? 'main.aspx?repref=' + rt + '&aepUrl=rcFrame.aspx&flag=' + flag + '&isReadOnly=0' : 'dataQuery.aspx';
     if (parent.frames.rcMain) parent.frames.rcMain.location.href = url; else location.href = url;
