@@ -153,7 +153,8 @@ Partial Public Class ESM
     ''' <summary>
     ''' The record of template linkRtId that a link opens: the one whose fields, named as arrV row 0,
     ''' hold the values of row 2 for the parameters flagged in row 3 (0 .. lastCol). rcId stays empty
-    ''' when none matches.
+    ''' when none matches or no parameter is a key. Row 5 receives the key of each named field there
+    ''' ("F" and its id), under which a new record takes the handed-on values.
     ''' </summary>
     Public Function GetLinkCaseRcId(ByVal linkVal As String, ByVal arrV As Object(,), ByVal lastCol As Integer, ByVal linkRtId As String,
             ByRef rcId As String, ByRef openReadonly As Boolean, ByVal linkEditMode As Integer) As Boolean
@@ -161,6 +162,7 @@ Partial Public Class ESM
         Dim sql As String = "select c.rcId from cases c where c.rtId = @p0"
         Dim args As New List(Of Object) From {linkRtId}
         For j As Integer = 0 To lastCol
+            arrV(5, j) = "F" & CStr(Store.Scalar("select f.id from xlFields f join xlTables t on t.id = f.tId where t.rtId = @p0 and f.name = @p1", linkRtId, CStr(arrV(0, j))))
             If CStr(arrV(3, j)) <> "1" Then Continue For
             sql &= " and exists (select 1 from caseData d join xlFields f on f.id = d.fldId join xlTables t on t.id = f.tId" &
                    " where d.rcId = c.rcId and t.rtId = @p0 and f.name = @p" & args.Count & " and d.v = @p" & (args.Count + 1) & ")"
@@ -168,7 +170,7 @@ Partial Public Class ESM
             args.Add(CStr(arrV(2, j)))
         Next
         Dim t2 As DataTable = Store.Query(sql & " order by c.rcId limit 1", args.ToArray())
-        rcId = If(t2.Rows.Count = 0, "", CStr(t2.Rows(0)(0)))
+        rcId = If(t2.Rows.Count = 0 OrElse args.Count = 1, "", CStr(t2.Rows(0)(0)))
         openReadonly = False
         Return True
     End Function
