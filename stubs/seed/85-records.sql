@@ -12,14 +12,15 @@ ALTER TABLE xlFields ADD COLUMN linkPara TEXT NOT NULL DEFAULT '';
 ALTER TABLE xlFields ADD COLUMN linkEditMode INTEGER NOT NULL DEFAULT 0;
 ALTER TABLE xlFields ADD COLUMN linkUrl TEXT NOT NULL DEFAULT '';
 
--- The values of the seed's records.
-INSERT INTO caseData (rcId, tId, rowNo, fldId, v) VALUES
+-- The values of the seed's records (unless an earlier seed gave them).
+INSERT INTO caseData (rcId, tId, rowNo, fldId, v) SELECT * FROM (VALUES
   ('RC0001', 1, 1, 1, '李四'), ('RC0001', 1, 1, 2, '销售部'), ('RC0001', 1, 1, 3, '2026-12-10'), ('RC0001', 1, 1, 4, '上海出差'),
-  ('RC0001', 2, 1, 5, '交通'), ('RC0001', 2, 1, 6, '高铁'), ('RC0001', 2, 1, 7, '2'), ('RC0001', 2, 1, 8, '550'), ('RC0001', 2, 1, 9, '1100'),
-  ('RC0001', 1, 1, 11, '1100'),
+  ('RC0001', 2, 1, 5, '交通'), ('RC0001', 2, 1, 6, '往返机票'), ('RC0001', 2, 1, 7, '2'), ('RC0001', 2, 1, 8, '800'), ('RC0001', 2, 1, 9, '1600'),
+  ('RC0001', 1, 1, 11, '1600'),
   ('RC0002', 1, 1, 1, '王五'), ('RC0002', 1, 1, 2, '销售部'), ('RC0002', 1, 1, 3, '2026-12-12'), ('RC0002', 1, 1, 4, '办公用品'),
   ('RC0002', 2, 1, 5, '办公'), ('RC0002', 2, 1, 6, '打印纸'), ('RC0002', 2, 1, 7, '10'), ('RC0002', 2, 1, 8, '25'), ('RC0002', 2, 1, 9, '250'),
   ('RC0002', 1, 1, 11, '250'),
-  ('RC0003', 1, 1, 1, '张三'), ('RC0003', 1, 1, 2, '财务部'), ('RC0003', 1, 1, 3, '2026-12-13'), ('RC0003', 1, 1, 4, '培训'),
-  ('RC0003', 2, 1, 5, '住宿'), ('RC0003', 2, 1, 6, '培训酒店'), ('RC0003', 2, 1, 7, '2'), ('RC0003', 2, 1, 8, '300'), ('RC0003', 2, 1, 9, '600'),
-  ('RC0003', 1, 1, 11, '600');
+  ('RC0003', 1, 1, 1, '张三'), ('RC0003', 1, 1, 2, '财务部'), ('RC0003', 1, 1, 3, '2026-12-13'), ('RC0003', 1, 1, 4, '财务培训'),
+  ('RC0003', 2, 1, 5, '办公'), ('RC0003', 2, 1, 6, '培训费'), ('RC0003', 2, 1, 7, '1'), ('RC0003', 2, 1, 8, '1200'), ('RC0003', 2, 1, 9, '1200'),
+  ('RC0003', 1, 1, 11, '1200'))
+WHERE NOT EXISTS (SELECT 1 FROM caseData WHERE rcId IN ('RC0001', 'RC0002', 'RC0003'));
