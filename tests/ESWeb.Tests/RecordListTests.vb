@@ -86,7 +86,7 @@ Public Class RecordListTests
         For Each rc As String In {"RC0201", "RC0202"}
             AddRecord(rc, "李四", 3)
             StoreExec("insert into workItems (wiId, rcId, userId, state, tName, creDate, comDate, isFirst) values ('W" & rc & "a', '" & rc & "', 3, 2, '填报', '2026-12-14 10:00:00', '2026-12-14 10:00:00', 2);" &
-                      "insert into workItems (wiId, rcId, userId, state, state1, tName, creDate) values ('W" & rc & "b', '" & rc & "', 2, 0, " & If(rc = "RC0201", 0, 1) & ", '财务审核', '2026-12-14 10:00:00')")
+                      "insert into workItems (wiId, rcId, userId, state, state1, tName, creDate) values ('W" & rc & "b', '" & rc & "', 4, 0, " & If(rc = "RC0201", 0, 1) & ", '财务审核', '2026-12-14 10:00:00')")
         Next
         b.Get("Appfunc/rcFrame.aspx?repref=1&flag=TRWC")
         Dim list As String = b.Get("Appfunc/dataQuery.aspx")
