@@ -4,12 +4,6 @@
 <html>
 <head><meta charset="utf-8" /><title></title><link rel="stylesheet" href="../css/site.css" />
 <script type="text/javascript">
-  // The ticked records (column 0) as a comma list, for the export of the list.
-  function checkedRcIds() {
-    var ids = [], boxes = document.querySelectorAll('#dbGrid1 input[type=checkbox]');
-    for (var i = 0; i < boxes.length; i++) if (boxes[i].checked) ids.push(boxes[i].value);
-    return ids.join(',');
-  }
   // A click on a row shows the row's actions that sit in hidden cells (lock/open, delete process).
   document.onclick = function (e) {
     var m = document.getElementById('rowMenu'), tr = e.target.closest ? e.target.closest('#dbGrid1 tr') : null;
@@ -28,7 +22,7 @@
   <form id="Form1" runat="server">
     <asp:Label ID="lbl1" runat="server" />
     <asp:LinkButton ID="btnGotoCond" runat="server" Text="条件查询" />
-    <span id="export" runat="server"><a href="#" onclick="alert(checkedRcIds()); return false;">导出</a></span>
+    <span id="export" runat="server" title="勾选的记录由表格客户端导出">导出</span>
     <asp:DataGrid ID="dbGrid1" runat="server" AutoGenerateColumns="true" AllowSorting="true" CellPadding="3" OnSortCommand="dataGridSort">
       <Columns>
         <asp:TemplateColumn><ItemTemplate><input type="checkbox" value='<%# DataBinder.Eval(Container.DataItem, "_rcId") %>' /></ItemTemplate></asp:TemplateColumn>
