@@ -3,11 +3,6 @@
 ' never committed changes nothing.
 Imports Mono.Data.Sqlite
 
-''' <summary>A field's base type (xlFields.bt: 1 number, 2 text, 3 date).</summary>
-Public Enum CESEnum_BaseType
-    estpString = 2
-End Enum
-
 Partial Public Class DBPub
     Public Function CreateDBA(ByVal state As CESType_ConnState) As IDBAccessor
         Return New IDBAccessor
