@@ -1416,7 +1416,7 @@ TryAgain:
             If oESRules.GetAll(False) Then
                 Dim i As Integer
                 For i = 1 To oESRules.Count
-                    f_appItemToList(oESRules.item(i).RuleId, rulesStr, ",")
+                    inc.pubfunc.f_appItemToList(oESRules.item(i).RuleId, rulesStr, ",")
                 Next
 
             End If

@@ -119,6 +119,8 @@ Partial Public Class ESM
         Dim t As DataTable = Store.Query("select c.rtId, c.lockedBy, ifnull(u.name, '') as name from cases c left join users u on u.id = c.lockedBy where c.rcId = @p0", rcId)
         If t.Rows.Count = 0 Then Return Fail("记录 " & rcId & " 不存在。")
         rtId = CStr(t.Rows(0)("rtId"))
+        Dim task As DataRow = If(wiId <> "", TaskOf(wiId), Nothing)
+        If task IsNot Nothing Then wftId = CInt(task("id")) : wftName = CStr(task("name"))
         If Not isReadOnly Then
             If Not IsDBNull(t.Rows(0)("lockedBy")) AndAlso CStr(t.Rows(0)("lockedBy")) <> CStr(mState.userId) Then
                 Return Fail("记录 " & rcId & " 正由 " & CStr(t.Rows(0)("name")) & " 编辑。")
@@ -172,6 +174,7 @@ Partial Public Class ESM
             Next
             tr.Commit()
         End Using
+        If Not AdvanceWorkItem(wiId, rcId, nextWfts, saveTempWi) Then Return False
         updId = rcId
         result = rcId
         Return True

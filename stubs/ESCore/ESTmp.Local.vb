@@ -3,7 +3,7 @@
 Imports ESCommon
 
 ''' <summary>The properties of a template that a record page uses.</summary>
-Public Structure CESType_TmpProp
+Partial Public Structure CESType_TmpProp
     Public makeWeb As Integer
     Public LockFormula As Integer
     Public PromptPrint As Integer
@@ -31,6 +31,7 @@ Partial Public Class ESTmp
 
     Public ReadOnly Property Prop() As CESType_TmpProp
         Get
+            ReadSaveProps()
             Return mProp
         End Get
     End Property
