@@ -2,7 +2,7 @@ Imports privoTiaWeb10
 Imports System.Data
 Imports System.Collections
 
-Class delFile
+Public Class delFile
     Inherits ESBasePage
     Implements System.Web.SessionState.IRequiresSessionState
 

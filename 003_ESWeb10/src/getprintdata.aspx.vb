@@ -6,7 +6,7 @@ Imports System.Web
 Imports ESWeb10.inc
 Imports privoTiaWeb10
 
-Class getPrintData
+Public Class getPrintData
     Inherits ESBasePage
     Implements System.Web.SessionState.IRequiresSessionState
 

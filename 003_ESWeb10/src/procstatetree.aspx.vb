@@ -4,7 +4,7 @@ Imports System.Xml
 
 Imports privoTiaWeb10
 
-Class ProcStateTree1
+Public Class ProcStateTree1
     Inherits ESBasePage
     Implements System.Web.SessionState.IRequiresSessionState
 

@@ -4,7 +4,7 @@ Imports System.Collections
 
 Imports privoTiaWeb10
 
-Class RequestUrl_verify
+Public Class RequestUrl_verify
     Inherits ESBasePage
     Implements System.Web.SessionState.IRequiresSessionState
 

@@ -1271,7 +1271,7 @@ TryAgain:
     End Sub
 
     Public Sub bindAppRulesGrid()
-        If moBaseBook.BookProp.RulesManul.Length = 0 Then Exit Sub
+        If Len(moBaseBook.BookProp.RulesManul) = 0 Then Exit Sub
         '手动规则
         Dim dtRule As New DataTable
         Dim dcRule As DataColumn
@@ -1314,7 +1314,7 @@ TryAgain:
 
 
         '自动规则
-        If moBaseBook.BookProp.RulesMenu.Length = 0 Then Exit Sub
+        If Len(moBaseBook.BookProp.RulesMenu) = 0 Then Exit Sub
         tmpIds = moBaseBook.BookProp.RulesMenu.Split("|")(0).Split(",")
         tmpNames = moBaseBook.BookProp.RulesMenu.Split("|")(1).Split(",")
         Dim j As Integer = 0

@@ -1,7 +1,7 @@
 ' Stand-in for the IE web controls' TreeView (Microsoft.Web.UI.WebControls): the nodes are drawn as
 ' a plain nested list. A node with a NavigateUrl is a link into its Target frame; any other node is a
 ' link that carries its index ("0", "0.1", ...) in an "index" attribute, for the page's own script.
-' The selected node is bold.
+' The selected node is bold; a node with a check box gets one carrying its ID.
 Imports System.Web
 Imports System.Web.UI
 
@@ -62,6 +62,7 @@ Partial Public Class TreeView
             w.Write("<li>")
             Dim img As String = If(n.ImageUrl <> "", n.ImageUrl, ImageUrl)
             If img <> "" Then w.Write("<img src=""" & HttpUtility.HtmlAttributeEncode(img) & """ alt="""" /> ")
+            If n.CheckBox Then w.Write("<input type=""checkbox"" value=""" & HttpUtility.HtmlAttributeEncode(n.ID) & """ /> ")
             Dim text As String = HttpUtility.HtmlEncode(n.Text)
             If idx = SelectedNodeIndex Then text = "<b>" & text & "</b>"
             If n.NavigateUrl <> "" Then

@@ -1,0 +1,360 @@
+// 表单页(Appfunc/main.aspx)及其保存对话框共用的客户端脚本：服务器端代码输出的调用在这里落地。
+// 单元格的修改即时送到 requestCal.aspx 重算，会话中的表单因此总是最新的；保存先经 rtlverify.aspx
+// 校验，再在隐藏的 iframe 中打开 preSave.aspx。
+var ES = window.ES || {};
+ES.ActiveBook = ES.ActiveBook || {};
+ES.chart = ES.chart || { moveChart: function () { }, initChartMenu: function () { } };
+var dirtyBuffer = { bufferSize: 50 };
+var ops = {};
+var toolbar1 = { items: { get: function (id) { return document.getElementById(id) || { focus: function () { } }; } } };
+ES.xhId = 0;
+
+if (!document.createStyleSheet) {
+  document.createStyleSheet = function (href) {
+    var l = document.createElement('link');
+    l.rel = 'stylesheet';
+    l.href = href;
+    document.getElementsByTagName('head')[0].appendChild(l);
+  };
+}
+
+// 服务器的回答：JSON、转义过的 JSON 或脚本对象字面量
+ES.parse = function (t) {
+  try { return JSON.parse(t); } catch (e) { }
+  try { return JSON.parse(JSON.parse('"' + t + '"')); } catch (e) { }
+  try { return (new Function('return (' + t + ');'))(); } catch (e) { }
+  return { isOk: false, errMsg: t };
+};
+
+// POST 表单字段到请求页；带 xh-id 头，回答带回同一个 xh-id
+ES.post = function (url, fields, done) {
+  var x = new XMLHttpRequest(), body = [];
+  for (var k in fields) body.push(encodeURIComponent(k) + '=' + encodeURIComponent(fields[k]));
+  x.open('POST', url, true);
+  x.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded; charset=utf-8');
+  x.setRequestHeader('xh-id', String(++ES.xhId));
+  x.onreadystatechange = function () {
+    if (x.readyState != 4) return;
+    done(ES.parse(x.responseText || '{"isOk":false}'));
+  };
+  x.send(body.join('&'));
+};
+
+ES.msg = function (html) {
+  var m = document.getElementById('bookMsg');
+  if (m) m.innerHTML = html;
+};
+ES.hidWaiting = function (b) { ES.msg(b ? '请稍候…' : ''); };
+function getNotifier() { return { hide: function () { }, show: function (s) { ES.msg(s); } }; }
+function feedback(s) { ES.msg(s); }
+function openError() { ES.ActiveBook.pageLoadError = true; ES.msg('表单未能打开。'); }
+
+function addActiveBookProp(name, v) {
+  try { ES.ActiveBook[name] = typeof v == 'string' ? JSON.parse(v) : v; } catch (e) { ES.ActiveBook[name] = v; }
+}
+
+ES.kk = function () { return document.getElementById('hidCssFile').value; };
+ES.grid = function (t) { return document.getElementById('Grid' + t); };
+ES.cell = function (t, r, c) {
+  var g = ES.grid(t);
+  return g ? g.querySelector('td[x="' + r + '"][y="' + c + '"]') : null;
+};
+
+// 表格初始化：n 为工作表数
+function WorkBook_init(n) {
+  ES.ActiveBook.sheetCount = n;
+  for (var t = 0; t < n; t++) {
+    var g = ES.grid(t);
+    if (!g) continue;
+    (function (t) {
+      g.addEventListener('click', function (e) {
+        var td = e.target.closest ? e.target.closest('td') : e.target;
+        if (!td || td.getAttribute('x') == null) return;
+        document.getElementById('hidCurR').value = td.getAttribute('x');
+        document.getElementById('hidCurC').value = td.getAttribute('y');
+        if (!ES.ActiveBook.readonly && td.getAttribute('fid') && parseInt(td.getAttribute('s'), 10) >= 0) ES.edit(t, td);
+      });
+    })(t);
+  }
+  var cur = document.getElementById('txtCurSheet');
+  clkSheet(parseInt(cur && cur.value || '0', 10), 0);
+  ES.loadRows();
+  if (ES.ActiveBook.readonly) {
+    var tb = document.getElementById('bookToolbar');
+    if (tb) tb.className = 'readonly';
+  }
+  var m = window.thisMenu || {};
+  for (var id in m) {
+    var b = document.getElementById(id == 'btnSaveTempWi' ? 'tbtn_saveTemp' : id == 'btnUntreadWi' ? 'tbtn_untread' : id);
+    if (b && m[id] == 'hidden') b.style.display = 'none';
+    if (b && m[id] == 'disable') b.disabled = true;
+  }
+}
+
+// 单元格编辑：文本框，或有下拉项(ops)时的下拉框
+ES.edit = function (t, td) {
+  if (td.querySelector('input,select')) return;
+  var fid = td.getAttribute('fid'), old = td.getAttribute('v') || '', ed;
+  var items = ops[fid];
+  if (items && parseInt(td.getAttribute('s'), 10) == 1) {
+    ed = document.createElement('select');
+    ed.appendChild(new Option('', ''));
+    for (var i = 0; i < items.length; i++) ed.appendChild(new Option(items[i], items[i]));
+  } else {
+    ed = document.createElement('input');
+    ed.type = 'text';
+  }
+  ed.value = old;
+  ed.className = 'cellEditor';
+  td.innerHTML = '';
+  td.appendChild(ed);
+  ed.focus();
+  var done = false;
+  var finish = function () {
+    if (done) return;
+    done = true;
+    var v = ed.value;
+    td.removeChild(ed);
+    td.textContent = td.getAttribute('txt') || old;
+    if (v != old) ES.setCell(t, parseInt(td.getAttribute('x'), 10), parseInt(td.getAttribute('y'), 10), v);
+  };
+  ed.addEventListener('blur', finish);
+  ed.addEventListener('change', finish);
+  ed.addEventListener('keydown', function (e) { if (e.keyCode == 13) { e.preventDefault(); finish(); } });
+};
+
+ES.show = function (td, v, txt) {
+  if (!td) return;
+  td.setAttribute('v', v == null ? '' : v);
+  var s = (txt != null && txt !== '') ? txt : (v == null ? '' : v);
+  td.setAttribute('txt', s);
+  td.textContent = s;
+};
+
+// 写入一个单元格并请服务器重算(公式、规则、图表、条件格式、数据有效性)
+ES.setCell = function (t, r, c, v) {
+  ES.show(ES.cell(t, r, c), v, v);
+  ES.pending = (ES.pending || 0) + 1;
+  ES.post('../requesturl/requestCal.aspx?k=' + ES.kk(), {
+    data: JSON.stringify([{ t: t, r: r, c: c, v: v }]), auto: 31, t: t, r: r, c: c
+  }, function (o) {
+    ES.pending--;
+    ES.applyResult(o);
+  });
+};
+
+ES.applyResult = function (o) {
+  if (!o.isOk) { ES.msg(o.errMsg || '错误'); return; }
+  if (o.expand) { ES.reload(); return; }
+  var res = o.res || [];
+  for (var i = 0; i < res.length; i++) {
+    var it = res[i], td = ES.cell(it.t, it.r, it.c);
+    ES.show(td, it.v, it.txt);
+    if (td && it.css) td.className = it.css;
+    if (td && it.style != null) td.style.cssText = it.style;
+    if (td && it.err != null) td.title = it.err;
+  }
+  if (o.ops) ops = o.ops;
+  if (o.charts) {
+    for (var j = 0; j < o.charts.length; j++) {
+      var img = document.getElementById(o.charts[j]);
+      if (img) img.src = img.src.split('?')[0] + '?' + new Date().getTime();
+    }
+  }
+};
+
+// 回发本页，由会话中的表单重新画出
+ES.reload = function () { document.getElementById('Form1').submit(); };
+
+// 其余的行：工作表的行多于首次载入的行时，用 getRows.aspx 取回
+ES.loadRows = function () {
+  var info = ES.ActiveBook.sheetInfo || [];
+  for (var t = 0; t < info.length; t++) {
+    (function (t) {
+      var sh = info[t], g = ES.grid(t);
+      if (!g || sh.rowsLoaded >= sh.rows) return;
+      var x = new XMLHttpRequest();
+      x.open('GET', '../requesturl/getRows.aspx?k=' + ES.kk() + '&sheetNo=' + t + '&begin=' + (sh.rowsLoaded + 1) +
+        '&n=' + (sh.rows - sh.rowsLoaded) + '&header=' + (sh.DisplayHeader ? 1 : 0), true);
+      x.onreadystatechange = function () {
+        if (x.readyState != 4) return;
+        var o = ES.parse(x.responseText);
+        if (!o.isOk) return;
+        var body = g.tBodies[g.tBodies.length - 1] || g;
+        body.insertAdjacentHTML('beforeend', o.main);
+        sh.rowsLoaded = sh.rows;
+      };
+      x.send();
+    })(t);
+  }
+};
+
+// 工作表标签
+function clkSheet(no, btnNo) {
+  for (var i = 0; ; i++) {
+    var p = document.getElementById('Panel' + i);
+    if (!p) break;
+    p.style.display = i == no ? '' : 'none';
+  }
+  document.getElementById('txtCurSheet').value = no;
+  document.getElementById('txtCurBtn').value = btnNo;
+}
+function clkSheetPos(where, maxNo) {
+  var cur = parseInt(document.getElementById('txtCurBtn').value || '0', 10), n = maxNo == null ? (ES.ActiveBook.sheetCount || 1) - 1 : maxNo;
+  var to = where == 'begin' ? 0 : where == 'end' ? n : where == 'left' ? Math.max(0, cur - 1) : Math.min(n, cur + 1);
+  clkSheet(to, to);
+}
+
+// 规则列表的全选
+function selectAll(gridId) {
+  var g = document.getElementById(gridId || 'GridRules');
+  if (!g) return;
+  var boxes = g.querySelectorAll('input[type=checkbox]'), all = true;
+  for (var i = 0; i < boxes.length; i++) all = all && boxes[i].checked;
+  for (var j = 0; j < boxes.length; j++) boxes[j].checked = !all;
+}
+
+// 执行选中的手动规则；输入变量逐一询问
+ES.applyRules = function () {
+  var g = document.getElementById('GridRules'), ids = [], input = [];
+  if (!g) return;
+  var rows = g.querySelectorAll('tr');
+  for (var i = 0; i < rows.length; i++) {
+    var c = rows[i].querySelector('input[type=checkbox]'), h = rows[i].querySelector('input[type=hidden]');
+    if (c && h && c.checked) ids.push(h.value);
+  }
+  if (!ids.length) return;
+  var vars = document.getElementById('hidInputVars').value.replace(/&lt;/g, '<').replace(/&gt;/g, '>');
+  var doc = vars ? new DOMParser().parseFromString(vars, 'text/xml') : null;
+  var list = doc ? doc.getElementsByTagName('InputVars') : [];
+  for (var j = 0; j < list.length; j++) {
+    if (ids.indexOf(list[j].getAttribute('id')) < 0) continue;
+    var vs = list[j].getElementsByTagName('InputVar');
+    for (var k = 0; k < vs.length; k++) {
+      var v = window.prompt(list[j].getAttribute('rulename') + ' - ' + vs[k].getAttribute('name'), '');
+      if (v == null) return;
+      input.push(list[j].getAttribute('id') + ',' + vs[k].getAttribute('name') + ',' + v);
+    }
+  }
+  ES.post('../requesturl/applyRules.aspx?k=' + ES.kk(), {
+    data: '[]', t: 'Grid' + document.getElementById('txtCurSheet').value,
+    r: document.getElementById('hidCurR').value || -1, c: document.getElementById('hidCurC').value || -1,
+    rules: ids.join(','), input: input.join(';')
+  }, ES.applyResult);
+};
+
+// 插入/删除行列：在选中的单元格处，由本页的服务器按钮完成
+ES.rowCol = function (btn) {
+  if (!document.getElementById('hidCurR').value) { ES.msg('请先选择一个单元格。'); return; }
+  if (btn.indexOf('Del') >= 0 && !window.confirm('删除选中的行(列)？')) return;
+  __doPostBack(btn, '');
+};
+
+// 明细表末尾追加行(expendForm.aspx)
+ES.addRows = function (num) {
+  var r = document.getElementById('hidCurR').value, c = document.getElementById('hidCurC').value;
+  if (!r) { ES.msg('请先选择明细表中的一个单元格。'); return; }
+  ES.post('../requesturl/expendForm.aspx?k=' + ES.kk(), {
+    data: '[]', cs: document.getElementById('txtCurSheet').value, cr: r, cc: c, num: num || 1, fillnum: 0, flds: ''
+  }, function (o) { if (o.isOk) ES.reload(); else ES.msg(o.errMsg); });
+};
+
+// 保存：先校验必填，再打开保存对话框；submit 为 btnSaveTempWi(存草稿)或 btnUntreadWi(退回)
+ES.save = function (submit) {
+  if (ES.pending > 0) { setTimeout(function () { ES.save(submit); }, 200); return; }
+  var go = function () {
+    var f = document.getElementById('saveFrame');
+    f.src = ES.ActiveBook.saveUrl + (submit ? '&submit=' + submit : '');
+  };
+  if (submit == 'btnUntreadWi') { go(); return; }
+  ES.hidWaiting(true);
+  ES.post('../requesturl/rtlverify.aspx?k=' + ES.kk(), { data: '[]', verifynull: submit == 'btnSaveTempWi' ? 'false' : 'true' }, function (o) {
+    if (!o.isOk) {
+      ES.msg(o.errMsg || '错误');
+      if (o.errSheetNo != null && o.errSheetNo >= 0) clkSheet(o.errSheetNo, o.errSheetNo);
+      return;
+    }
+    go();
+  });
+};
+
+// 保存对话框(preSave.aspx)调用的函数
+function preSaveDialogIsShow() { document.getElementById('saveFrame').className = 'saveFrame shown'; }
+ES.closeSaveDialog = function () { document.getElementById('saveFrame').className = 'saveFrame'; };
+function handleSaveResponse(aepUrl, msg, updId, mainUrl) {
+  ES.closeSaveDialog();
+  ES.ActiveBook.saved = true;
+  if (updId) ES.ActiveBook.savedRcId = updId;
+  var back = aepUrl && aepUrl.charAt(0) != '?' ? ' <a id="aBack" href="' + aepUrl + '">返回</a>' : '';
+  var next = mainUrl ? ' <a id="aNext" href="' + mainUrl + '">继续填报</a>' : '';
+  ES.msg(msg + back + next);
+  var tb = document.getElementById('bookToolbar');
+  if (tb) tb.className = 'saved';
+}
+function handleSaveOut() {
+  ES.closeSaveDialog();
+  window.top.location.href = '../index.aspx';
+}
+function OpenPrint(aepUrl, msg, updId, mainUrl, popprint, loadcase) {
+  handleSaveResponse(aepUrl, msg, updId, mainUrl);
+  ES.print();
+}
+ES.print = function () { window.print(); };
+function OpenPrintOptions() { window.open('prePrintOptions.aspx', 'printOptions', 'width=420,height=320'); }
+
+// 单元格中的链接、图片
+function GotoLink(fld, r, c, kk) {
+  window.open('../requesturl/openLink.aspx?k=' + encodeURIComponent(kk) + '&fld=' + fld + '&r=' + r + '&c=' + c, '_blank');
+}
+function clickImage() { }
+function createMenu() { }
+
+// 保存对话框(preSave.aspx)中：取消，选择下一步的处理人
+function doCancel() { if (window.parent && parent.ES && parent.ES.closeSaveDialog) parent.ES.closeSaveDialog(); }
+ES.popTarget = null;
+function popUp(userId, userNameId, exceptCom, roles, depts, rtId) {
+  ES.popTarget = [userId, userNameId];
+  window.open('selUser1.aspx?ExceptCom=' + encodeURIComponent(exceptCom) + '&Roles=' + encodeURIComponent(roles) +
+    '&Depts=' + encodeURIComponent(depts) + '&rtId=' + encodeURIComponent(rtId) +
+    '&userIds=' + encodeURIComponent(document.getElementById(userId).value) +
+    '&userNames=' + encodeURIComponent(document.getElementById(userNameId).value), 'selUser', 'width=640,height=420');
+  return false;
+}
+function setSelUsers(ids, names) {
+  document.getElementById(ES.popTarget[0]).value = ids;
+  document.getElementById(ES.popTarget[1]).value = names;
+}
+
+// 处理人选择页(selUser1.aspx)：勾选部门或角色，右侧列出其用户(SelGrid.aspx)，双击加入已选
+ES.pick = {
+  init: function () {
+    var boxes = document.querySelectorAll('#tvTreeView input[type=checkbox]');
+    for (var i = 0; i < boxes.length; i++) boxes[i].addEventListener('change', ES.pick.load);
+    var sel = document.getElementById('lstSelUsers');
+    sel.addEventListener('dblclick', function () { if (sel.selectedIndex >= 0) sel.remove(sel.selectedIndex); });
+  },
+  load: function () {
+    var boxes = document.querySelectorAll('#tvTreeView input[type=checkbox]'), ids = [];
+    for (var i = 0; i < boxes.length; i++) if (boxes[i].checked) ids.push(boxes[i].value.replace(/^T_/, ''));
+    document.getElementById('igrid').src = 'SelGrid.aspx?u=' + ids.join(',') + '&p=' + document.getElementById('cboDR').value +
+      '&m=' + document.getElementById('cboDept').value + '&s=' + document.getElementById('hidExceptCom').value +
+      '&r=' + document.getElementById('hidrtId').value;
+  }
+};
+function addUser(id, name) {
+  var sel = document.getElementById('lstSelUsers');
+  for (var i = 0; i < sel.options.length; i++) if (sel.options[i].value == id) return;
+  sel.appendChild(new Option(name, id));
+}
+function showUsersToList(names, ids) {
+  var n = names ? names.split(',') : [], d = ids ? ids.split(',') : [];
+  for (var i = 0; i < n.length && i < d.length; i++) addUser(d[i], n[i]);
+}
+function initTree() { }
+function pickOk() {
+  var sel = document.getElementById('lstSelUsers'), ids = [], names = [];
+  for (var i = 0; i < sel.options.length; i++) { ids.push(sel.options[i].value); names.push(sel.options[i].text); }
+  if (window.opener && window.opener.setSelUsers) window.opener.setSelUsers(ids.join(','), names.join(','));
+  window.close();
+  return false;
+}
