@@ -3,7 +3,23 @@
 // 校验，再在隐藏的 iframe 中打开 preSave.aspx。
 var ES = window.ES || {};
 ES.ActiveBook = ES.ActiveBook || {};
-ES.chart = ES.chart || { moveChart: function () { }, initChartMenu: function () { } };
+ES.chart = ES.chart || {
+  moveChart: function () { },
+  // 双击图表换图表类型(getChart.aspx 重画图片)
+  initChartMenu: function () {
+    var imgs = document.querySelectorAll('img.chart');
+    for (var i = 0; i < imgs.length; i++) imgs[i].ondblclick = function () {
+      var t = window.prompt('图表类型(编号)', '');
+      if (t) ES.chart.setType(this, t);
+    };
+  },
+  setType: function (img, t) {
+    var src = img.getAttribute('src').split('?')[0];
+    ES.post('../requesturl/getChart.aspx?k=' + ES.kk(), { p: src, t: t, data: '[]' }, function (o) {
+      if (o.isOk) img.src = src + '?' + new Date().getTime(); else ES.msg(o.errMsg);
+    });
+  }
+};
 var dirtyBuffer = { bufferSize: 50 };
 var ops = {};
 var toolbar1 = { items: { get: function (id) { return document.getElementById(id) || { focus: function () { } }; } } };
@@ -299,7 +315,13 @@ function OpenPrint(aepUrl, msg, updId, mainUrl, popprint, loadcase) {
   handleSaveResponse(aepUrl, msg, updId, mainUrl);
   ES.print();
 }
-ES.print = function () { window.print(); };
+// 打印：先取打印数据(getprintdata.aspx，当前工作表)，再由浏览器打印
+ES.print = function () {
+  ES.post('../requesturl/getprintdata.aspx?k=' + ES.kk(), { data: '[]', options: '0,0,1', activesheet: document.getElementById('txtCurSheet').value }, function (o) {
+    if (!o.isOk) { ES.msg(o.errMsg); return; }
+    window.print();
+  });
+};
 function OpenPrintOptions() { window.open('prePrintOptions.aspx', 'printOptions', 'width=420,height=320'); }
 
 // 单元格中的链接、图片

@@ -27,3 +27,13 @@ INSERT INTO caseData (rcId, tId, rowNo, fldId, v) VALUES
   ('RC0003', 1, 1, 1, '张三'), ('RC0003', 1, 1, 2, '财务部'), ('RC0003', 1, 1, 3, '2026-12-13'), ('RC0003', 1, 1, 4, '财务培训'),
   ('RC0003', 2, 1, 5, '办公'), ('RC0003', 2, 1, 6, '培训费'), ('RC0003', 2, 1, 7, '1'), ('RC0003', 2, 1, 8, '1200'), ('RC0003', 2, 1, 9, '1200'),
   ('RC0003', 1, 1, 11, '1200');
+
+-- A record waiting for lisi's approval that nothing else in the seed relies on.
+INSERT INTO cases (rcId, rtId, lockedBy, creBy, creDate) VALUES ('RC0004', '1', NULL, 2, '2026-12-14 11:00:00');
+INSERT INTO workItems (wiId, rcId, userId, state, tName, wiDesc, creDate, dlDate, comDate, isFirst) VALUES
+  ('WI0010', 'RC0004', 2, 2, '填报', '会议费报销', '2026-12-14 11:00:00', NULL, '2026-12-14 11:00:00', 2),
+  ('WI0011', 'RC0004', 3, 0, '部门审批', '张三的会议费报销，请审批', '2026-12-14 11:00:00', '2027-01-20 18:00:00', NULL, 0);
+INSERT INTO caseData (rcId, tId, rowNo, fldId, v) VALUES
+  ('RC0004', 1, 1, 1, '张三'), ('RC0004', 1, 1, 2, '财务部'), ('RC0004', 1, 1, 3, '2026-12-14'), ('RC0004', 1, 1, 4, '年会'),
+  ('RC0004', 2, 1, 5, '餐饮'), ('RC0004', 2, 1, 6, '会议餐'), ('RC0004', 2, 1, 7, '20'), ('RC0004', 2, 1, 8, '50'), ('RC0004', 2, 1, 9, '1000'),
+  ('RC0004', 1, 1, 11, '1000');

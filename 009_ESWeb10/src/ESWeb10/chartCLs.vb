@@ -34,7 +34,7 @@ Partial Public Class chartCLs
         Randomize()
         Dim str As String = Now.ToOADate.ToString & CStr(Rnd()) & ".gif"
         Dim imgSRC As String = relativePath & "/" & str
-        ChartNode.SetAttribute("fileName", absolutePath & "\" & str)
+        ChartNode.SetAttribute("fileName", System.IO.Path.Combine(absolutePath, str))
 
         Dim Panel3 As Panel = CType(page.FindControl("PanelTotal").FindControl("Panel" & CStr(sheet)).FindControl("PanelMain" & CStr(sheet)), System.Web.UI.WebControls.Panel)
 

@@ -1,0 +1,126 @@
+Imports System.Net
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>Filling in and saving a record on Appfunc/main.aspx and the handlers it calls, over HTTP as a user runs them.</summary>
+<Collection("site")>
+Public Class RecordPageTests
+    Private ReadOnly mSite As SiteFixture
+
+    Public Sub New(ByVal site As SiteFixture)
+        mSite = site
+    End Sub
+
+    Private Function SignIn(ByVal login As String, ByVal pwd As String) As Browser
+        Dim b As New Browser(mSite)
+        Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/customlogin.aspx", "uLogin", login, "uPwd", pwd))
+        Return b
+    End Function
+
+    ''' <summary>The book key and the save URL of an opened record page.</summary>
+    Private Shared Function Key(ByVal page As String) As String
+        Return Regex.Match(page, "var sKK = '([0-9a-f]+)'").Groups(1).Value
+    End Function
+
+    Private Shared Function SaveUrl(ByVal page As String) As String
+        Return Regex.Unescape(Regex.Match(page, "ES.ActiveBook.saveUrl = ""\.\./([^""]+)""").Groups(1).Value)
+    End Function
+
+    Private Shared Function Edit(ByVal b As Browser, ByVal k As String, ByVal r As Integer, ByVal c As Integer, ByVal v As String) As String
+        Return b.Post("requesturl/requestCal.aspx?k=" & k, "data", "[{""t"":0,""r"":" & r & ",""c"":" & c & ",""v"":""" & v & """}]",
+                      "auto", "31", "t", "0", "r", CStr(r), "c", CStr(c))
+    End Function
+
+    ''' <summary>Opens a waiting work item from the to-do list (the row with desc) and returns its record page.</summary>
+    Private Shared Function OpenWorkItem(ByVal b As Browser, ByVal desc As String) As String
+        Dim list As String = b.Get("main/todolist.aspx")
+        Dim btn As String = Regex.Matches(list.Substring(0, list.IndexOf(desc)), "__doPostBack\(&#39;(dbGrid1\$ctl\d+\$ctl01)&#39;").Cast(Of Match)().Last().Groups(1).Value
+        Dim url As String = Regex.Match(b.Submit("main/todolist.aspx", btn), "Appfunc/main\.aspx\?[^""']+").Value
+        Return b.Get(WebUtility.HtmlDecode(url))
+    End Function
+
+    <Fact>
+    Public Sub NewRecordIsComputedSavedAndOpensAgainReadOnly()
+        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim page As String = b.Get("Appfunc/main.aspx?repref=1&aepUrl=rcFrame.aspx&flag=TRWC&isReadOnly=0")
+        Assert.Contains("ES.ActiveBook.readonly = false;", page)
+        Assert.Contains("fid=""1"" bt=""2"">张三</td>", page)
+        Dim k As String = Key(page)
+        Edit(b, k, 3, 2, "出差")
+        Edit(b, k, 5, 3, "2")
+        Assert.Contains("{""txt"":""7.00"",""c"":5,""t"":0,""r"":8,""v"":""7""}", Edit(b, k, 5, 4, "3.5"))
+        Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/rtlverify.aspx?k=" & k, "data", "[]"))
+        Dim saved As String = b.Get(SaveUrl(page))
+        Dim rcId As String = Regex.Match(saved, "parent.handleSaveResponse\(""[^""]*"",""保存成功！"",""(\w+)""\)").Groups(1).Value
+        Assert.NotEqual("", rcId)
+        Dim again As String = b.Get("Appfunc/main.aspx?repref=1&rcId=" & rcId & "&flag=R")
+        Assert.Contains("ES.ActiveBook.readonly = true;", again)
+        Assert.Contains(">出差</td>", again)
+        Assert.Contains(">7.00</td>", again)
+    End Sub
+
+    <Fact>
+    Public Sub EmptyRequiredFieldStopsTheSave()
+        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim k As String = Key(b.Get("Appfunc/main.aspx?repref=1&aepUrl=rcFrame.aspx&flag=TRWC&isReadOnly=0"))
+        Edit(b, k, 2, 2, "")
+        Dim r As String = b.Post("requesturl/rtlverify.aspx?k=" & k, "data", "[]")
+        Assert.Contains("isOk\"":false", r)
+        Assert.Contains("B2&nbsp;不能为空", r)
+    End Sub
+
+    <Fact>
+    Public Sub DetailRowsAreInsertedDeletedAndLoaded()
+        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim url As String = "Appfunc/main.aspx?repref=1&aepUrl=rcFrame.aspx&flag=TRWC&isReadOnly=0"
+        Dim page As String = b.Submit(url, "btnInsertRow", "txtCurSheet", "0", "hidCurR", "6", "hidCurC", "2", "hidNumIns", "2")
+        Assert.Contains("<td x=""8"" y=""3"" class=""x2"" s=""0"" fid=""7""", page)
+        Assert.Contains(">合计</td>", page.Substring(page.IndexOf("<th style=""height:18pt;"" x=""10""")))
+        Dim k As String = Key(page)
+        Assert.Contains("<td x=8 y=3 class='x2' s='0' fid='7'", b.Get("requesturl/getRows.aspx?k=" & k & "&sheetNo=0&begin=8&n=1&header=1"))
+        Assert.Contains("""expand"":true", b.Post("requesturl/expendForm.aspx?k=" & k, "data", "[]", "cs", "0", "cr", "5", "cc", "3", "num", "1", "fillnum", "0", "flds", ""))
+        page = b.Submit(url, "btnDelRow", "txtCurSheet", "0", "hidCurR", "6", "hidCurC", "2", "hidNumDel", "1")
+        Assert.Contains(">合计</td>", page.Substring(page.IndexOf("<th style=""height:18pt;"" x=""7"""), 200))
+    End Sub
+
+    <Fact>
+    Public Sub WorkItemGoesToTheNextUserAndIsSentBack()
+        Const desc As String = "张三的会议费报销，请审批"
+        Dim lisi As Browser = SignIn("lisi", "123456")
+        Dim page As String = OpenWorkItem(lisi, desc)
+        Assert.Contains("ES.ActiveBook.readonly = false;", page)
+        Assert.Contains(">年会</td>", page)
+        Dim dialog As String = lisi.Get(SaveUrl(page))
+        Assert.Contains("window.parent.preSaveDialogIsShow();", dialog)
+        Assert.Contains("<td>财务审核</td>", dialog)
+        Assert.Contains("保存成功", lisi.Submit(SaveUrl(page), "btnSave", "GridUser$ctl01$txtUser", "2"))
+        Dim zhangsan As Browser = SignIn("zhangsan", "123456")
+        page = OpenWorkItem(zhangsan, desc)
+        Assert.Contains("退回成功", zhangsan.Get(SaveUrl(page) & "&submit=btnUntreadWi"))
+        Assert.DoesNotContain(desc, zhangsan.Get("main/todolist.aspx"))
+        Assert.Contains(desc, lisi.Get("main/todolist.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub NextUsersArePickedByDepartment()
+        Dim b As Browser = SignIn("zhangsan", "123456")
+        Assert.Contains("<input type=""checkbox"" value=""T_2"" />", b.Get("Appfunc/selUser1.aspx?ExceptCom=0&Roles=1&Depts=2&rtId=1&userIds=&userNames="))
+        Dim users As String = b.Get("Appfunc/SelGrid.aspx?u=3&p=Dept&m=&s=0&r=1")
+        Assert.Contains("<option value=""3"">李四</option>", users)
+        Assert.DoesNotContain("张三", users)
+    End Sub
+
+    <Fact>
+    Public Sub HandlersApplyRulesDrawChartsAndGiveTheSchedule()
+        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim page As String = b.Get("Appfunc/main.aspx?repref=1&aepUrl=rcFrame.aspx&flag=TRWC&isReadOnly=0")
+        Dim k As String = Key(page)
+        Assert.Contains("{""txt"":""500"",""c"":2,""t"":0,""r"":9,""v"":""500""}",
+                        b.Post("requesturl/applyRules.aspx?k=" & k, "data", "[]", "t", "Grid0", "r", "-1", "c", "-1", "rules", "1", "input", "1,预算,500"))
+        Dim chart As String = Regex.Match(page, "src='(\.\./chart/[^']+)'").Groups(1).Value
+        Assert.Equal("{""isOk"":true}", b.Post("requesturl/getChart.aspx?k=" & k, "p", chart, "t", "4", "data", "[]"))
+        Assert.Contains("\""rc\"":", b.Post("requesturl/getprintdata.aspx?k=" & k, "data", "[]", "options", "0,0,1", "activesheet", "0"))
+        Assert.Equal("{""isOk"":true}", b.Post("requesturl/common.aspx?k=" & k, "opType", "flush", "data", "[{""t"":0,""r"":3,""c"":2,""v"":""x""}]"))
+        Assert.Contains("{""wi"":[{""wiId"":""WI0001"",""tName"":""填报"",""userName"":""李四""", b.Get("requesturl/procstatetree.aspx?wiId=WI0002"))
+    End Sub
+End Class
