@@ -170,7 +170,7 @@ Public Class RequestUrl_applyRules
             msErrMsg = ex.Message
         End Try
 
-ERP:    publicCls.SaveBookToSession(Me, moBaseBook)
+ERP:    If moBaseBook IsNot Nothing Then publicCls.SaveBookToSession(Me, moBaseBook)
         Dim ht As New Hashtable
         ht.Add("isOk", Not mbHasError)
         If mbHasError Then

@@ -215,8 +215,8 @@ Public Class RequestUrl_requestCal
             msErrMsg = exp2.Message
         End Try
 subExit:
-        ' Runs on every exit, including the early ones where moBaseBook was never created.
-        publicCls.SaveBookToSession(Me, moBaseBook)
+        ' Runs on every exit; the early ones (no session, unknown key) have no book to save.
+        If moBaseBook IsNot Nothing Then publicCls.SaveBookToSession(Me, moBaseBook)
         Dim lcaJsReturn As String = "{isOk:false,errNum:-29,errMsg:'error'}"
         Dim result As New Hashtable
         result.Add("isOk", Not mbHasError)

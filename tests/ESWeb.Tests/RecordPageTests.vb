@@ -67,6 +67,8 @@ Public Class RecordPageTests
         Dim r As String = b.Post("requesturl/rtlverify.aspx?k=" & k, "data", "[]")
         Assert.Contains("isOk\"":false", r)
         Assert.Contains("B2&nbsp;不能为空", r)
+        ' An edit after the session is gone is answered with the sign-in message.
+        Assert.Contains("""errNum"":64", New Browser(mSite).Post("requesturl/requestCal.aspx?k=" & k, "data", "[]", "auto", "1", "t", "0", "r", "2", "c", "2"))
     End Sub
 
     <Fact>
