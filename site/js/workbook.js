@@ -95,6 +95,9 @@ function WorkBook_init(n) {
   var cur = document.getElementById('txtCurSheet');
   clkSheet(parseInt(cur && cur.value || '0', 10), 0);
   ES.loadRows();
+  ES.post('../requesturl/common.aspx?k=' + ES.kk(), { opType: 'getClientConfig' }, function (o) {
+    if (o.isOk && o.clientConfig) dirtyBuffer.bufferSize = o.clientConfig.bufferSize;
+  });
   if (ES.ActiveBook.readonly) {
     var tb = document.getElementById('bookToolbar');
     if (tb) tb.className = 'readonly';
@@ -147,15 +150,19 @@ ES.show = function (td, v, txt) {
   td.textContent = s;
 };
 
-// 写入一个单元格并请服务器重算(公式、规则、图表、条件格式、数据有效性)
+// 写入一个单元格并请服务器重算：先是公式、图表、条件格式和数据有效性(auto 1+4+8+16)，
+// 再是单元格所在区域的规则(auto 2；没有规则的区域到此为止，不再看格式)
 ES.setCell = function (t, r, c, v) {
   ES.show(ES.cell(t, r, c), v, v);
   ES.pending = (ES.pending || 0) + 1;
-  ES.post('../requesturl/requestCal.aspx?k=' + ES.kk(), {
-    data: JSON.stringify([{ t: t, r: r, c: c, v: v }]), auto: 31, t: t, r: r, c: c
-  }, function (o) {
-    ES.pending--;
+  var url = '../requesturl/requestCal.aspx?k=' + ES.kk();
+  ES.post(url, { data: JSON.stringify([{ t: t, r: r, c: c, v: v }]), auto: 29, t: t, r: r, c: c }, function (o) {
     ES.applyResult(o);
+    if (!o.isOk) { ES.pending--; return; }
+    ES.post(url, { data: '[]', auto: 2, t: t, r: r, c: c }, function (o2) {
+      ES.pending--;
+      ES.applyResult(o2);
+    });
   });
 };
 
@@ -168,7 +175,12 @@ ES.applyResult = function (o) {
     ES.show(td, it.v, it.txt);
     if (td && it.css) td.className = it.css;
     if (td && it.style != null) td.style.cssText = it.style;
-    if (td && it.err != null) td.title = it.err;
+    // 数据有效性：无效时给出出错警告
+    if (td && it.dv) {
+      td.title = it.dv.ok ? (it.dv.im || '') : it.dv.em;
+      td.classList.toggle('invalid', !it.dv.ok);
+      if (!it.dv.ok) ES.msg((it.dv.et ? it.dv.et + '：' : '') + it.dv.em);
+    }
   }
   if (o.ops) ops = o.ops;
   if (o.charts) {
