@@ -14,6 +14,9 @@ Public Class RecordPageTests
     Private Function SignIn(ByVal login As String, ByVal pwd As String) As Browser
         Dim b As New Browser(mSite)
         Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/customlogin.aspx", "uLogin", login, "uPwd", pwd))
+        ' The sign-in answers (Response.Close) before the host has stored the new session; a request
+        ' that came at once would find none.
+        Threading.Thread.Sleep(200)
         Return b
     End Function
 
