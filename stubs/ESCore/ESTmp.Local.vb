@@ -32,6 +32,7 @@ Partial Public Class ESTmp
 
     Public ReadOnly Property Prop() As CESType_TmpProp
         Get
+            ReadSaveProps()
             Return mProp
         End Get
     End Property

@@ -147,8 +147,9 @@ Partial Public Class ESUsers
         Return Load(where, args.ToArray())
     End Function
 
-    ''' <summary>The users of a comma list of ids.</summary>
+    ''' <summary>The users of a comma list of ids; all users for an empty list.</summary>
     Public Function GetAllInUsers(ByVal ids As String, ByVal p2 As Object) As Boolean
+        If String.IsNullOrEmpty(ids) Then Return Load("1 = 1")
         Dim args As New List(Of Object)
         Dim marks As New List(Of String)
         For Each id As String In Split(ids, ",")

@@ -21,9 +21,9 @@ Public Class ESWebBookTests
     <Fact>
     Public Sub NewCaseSavesANewRecordOfTheTemplate()
         Dim wb As New ESWebbook8.ESWeb10.ESWebBook
-        Assert.True(wb.conn("127.0.0.1", 0))
+        Assert.True(wb.conn("127.0.0.1", 0), wb.errDesc())
         Dim before As Integer = CInt(ESCommon.Store.Scalar("select count(*) from cases"))
-        Assert.True(wb.NewCase("ESApp1", "1", 3, "<d><t><r><f i=""F4"" v=""年会"" /></r></t></d>"))
+        Assert.True(wb.NewCase("ESApp1", "1", 3, "<d><t><r><f i=""F4"" v=""年会"" /></r></t></d>"), wb.errDesc())
         Assert.Equal(0, wb.errNumber())
         Dim rcId As String = CStr(ESCommon.Store.Scalar("select rcId from cases order by rowid desc limit 1"))
         Assert.Equal(before + 1, CInt(ESCommon.Store.Scalar("select count(*) from cases")))
