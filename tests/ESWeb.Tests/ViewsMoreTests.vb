@@ -97,8 +97,7 @@ Public Class ViewsMoreTests
 
     <Fact>
     Public Sub PickersOfAnOpenRecordFollowItsCells()
-        ' These pickers act on the record page's book (issue 4).
-        If Not File.Exists(Path.Combine(SiteFixture.Root, "site", "Appfunc", "main.aspx")) Then Return
+        ' These pickers act on the record page's book.
         Dim b As Browser = SignedIn("zhangsan", "123456")
         Dim k As String = NewRecord(b)
         Dim dept As String = Q(Q("[{""t"":0,""r"":2,""c"":4,""v"":""销售部""}]"))
