@@ -1,4 +1,3 @@
-Imports System.Xml
 Imports Xunit
 
 ' The store settings are one set for the whole test process (WorkbookTests sets them too): test classes run one at a time.
@@ -7,15 +6,7 @@ Imports Xunit
 ''' <summary>Part 005's public call for outside callers: a new record of a template, saved on the server.</summary>
 Public Class ESWebBookTests
     Public Sub New()
-        ' The store settings of this project's App.config, as WorkbookTests reads them.
-        Dim cfg As New XmlDocument
-        ESCommon.Store.MapPath("~/")
-        cfg.Load(GetType(ESWebBookTests).Assembly.Location & ".config")
-        Dim st As Specialized.NameValueCollection = System.Configuration.ConfigurationManager.AppSettings
-        GetType(Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(st, False)
-        For Each a As XmlElement In cfg.SelectNodes("configuration/appSettings/add")
-            st.Set(a.GetAttribute("key"), a.GetAttribute("value"))
-        Next
+        StoreSettings.Load()
     End Sub
 
     <Fact>

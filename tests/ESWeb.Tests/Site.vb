@@ -101,3 +101,21 @@ Public Class Browser
         Return r.Content.ReadAsStringAsync().Result
     End Function
 End Class
+
+''' <summary>
+''' The store settings of this project's App.config, for the tests that call the classes directly (the
+''' runner under Mono does not keep them in AppSettings between tests).
+''' </summary>
+Public Module StoreSettings
+    Public Function Load() As Specialized.NameValueCollection
+        Dim cfg As New Xml.XmlDocument
+        cfg.Load(GetType(StoreSettings).Assembly.Location & ".config")
+        ESCommon.Store.MapPath("~/")
+        Dim st As Specialized.NameValueCollection = System.Configuration.ConfigurationManager.AppSettings
+        GetType(Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(st, False)
+        For Each a As Xml.XmlElement In cfg.SelectNodes("configuration/appSettings/add")
+            st.Set(a.GetAttribute("key"), a.GetAttribute("value"))
+        Next
+        Return st
+    End Function
+End Module

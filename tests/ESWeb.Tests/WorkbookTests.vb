@@ -8,21 +8,11 @@ Imports Xunit
 Public Class WorkbookTests
     Private ReadOnly mConn As connInfo
 
-    ''' <summary>
-    ''' The store settings of this project's App.config (the runner under Mono does not keep them in
-    ''' AppSettings between tests), and a fresh store for the first test.
-    ''' </summary>
+    ''' <summary>A fresh store for the first test.</summary>
     Private Shared mFresh As Boolean
 
     Public Sub New()
-        Dim cfg As New XmlDocument
-        cfg.Load(GetType(WorkbookTests).Assembly.Location & ".config")
-        ESCommon.Store.MapPath("~/")
-        Dim st As Specialized.NameValueCollection = System.Configuration.ConfigurationManager.AppSettings
-        GetType(Specialized.NameObjectCollectionBase).GetProperty("IsReadOnly", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(st, False)
-        For Each a As XmlElement In cfg.SelectNodes("configuration/appSettings/add")
-            st.Set(a.GetAttribute("key"), a.GetAttribute("value"))
-        Next
+        Dim st As Specialized.NameValueCollection = StoreSettings.Load()
         If Not mFresh Then File.Delete(ESCommon.Store.MapPath(st("ServerStore")))
         mFresh = True
         mConn.m_state.userId = "2"
