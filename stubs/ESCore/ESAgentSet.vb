@@ -4,8 +4,7 @@ Imports System.Xml
 Imports ESCommon
 
 Partial Public Class ESAgentSet
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
+    Inherits ESCommon.ESObject
 
     Public Property ClientID() As Integer
     Public Property AgentUsers() As String = ""
@@ -15,18 +14,6 @@ Partial Public Class ESAgentSet
     Public Property State() As Integer
     ''' <summary>0: no end date; 1: the deputies stop at DueTime.</summary>
     Public Property style() As Integer
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 
     ''' <summary>Loads the deputies of userId; AgentUsers is "" when there are none.</summary>
     Public Function GetCurrent(ByVal userId As Integer, ByVal b2 As Boolean) As Boolean

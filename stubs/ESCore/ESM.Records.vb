@@ -43,18 +43,10 @@ Partial Public Class ESxlField
             Return CInt(mRow("linkEditMode"))
         End Get
     End Property
-
 End Class
 
 Partial Public Class ESRepCase
-    Private mErrNumber As Integer
     Private mCase As DataRow
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
 
     Private Function NoCase(ByVal rcId As String) As Boolean
         mErrNumber = vbObjectError + 301

@@ -3,27 +3,15 @@
 Imports ESCommon
 
 Partial Public Class ESM
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private mConn As dhRichClient3.cConnection
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub connect(ByVal state As CESType_ConnState, Optional ByVal conn As dhRichClient3.cConnection = Nothing, Optional ByVal flag As Boolean = False)
         mState = state
         mConn = conn
     End Sub
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 
     Public Sub AddLog(ByVal funcName As String, ByVal desc As String, ByVal app As CESEnum_AppNo, ByVal logType As CESEnum_LogType)
         Store.Exec("insert into logs (logTime, userId, sesId, funcName, descr, appNo, logType) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6)",

@@ -13,26 +13,14 @@ Public Structure CESType_ESMenuItem
 End Structure
 
 Partial Public Class ESMenu
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private mItems As New List(Of CESType_ESMenuItem)
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal state As CESType_ConnState)
         mState = state
     End Sub
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 
     Public ReadOnly Property Count() As Integer
         Get

@@ -3,10 +3,10 @@
 Imports ESCommon
 
 Partial Public Class ESQry
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private mRow As DataRow
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal state As CESType_ConnState)
         mState = state
@@ -107,16 +107,4 @@ Partial Public Class ESQry
         IO.File.WriteAllText(filePath, sb.ToString(), Text.Encoding.UTF8)
         Return True
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class

@@ -51,11 +51,11 @@ Partial Public Class ESStdListDS
 End Class
 
 Partial Public Class ESStdList
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private mRow As DataRow
     Private mFlds As New List(Of ESStdListFld)
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal state As CESType_ConnState)
         mState = state
@@ -90,18 +90,6 @@ Partial Public Class ESStdList
     Public ReadOnly Property ds() As ESStdListDS
         Get
             Return New ESStdListDS With {.mRow = mRow}
-        End Get
-    End Property
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
         End Get
     End Property
 End Class

@@ -48,10 +48,10 @@ Partial Public Class ESStdTreeDS
 End Class
 
 Partial Public Class ESStdTree
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private mRow As DataRow
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal state As CESType_ConnState)
         mState = state
@@ -136,23 +136,10 @@ Partial Public Class ESStdTree
             Return CStr(mRow("spec"))
         End Get
     End Property
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESxlField
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
+    Inherits ESCommon.ESObject
 
     Public Sub connect(ByVal state As CESType_ConnState)
     End Sub
@@ -216,18 +203,6 @@ Partial Public Class ESxlField
         Store.Exec("update xlFields set stdFilterSpec = @p0 where id = @p1", spec, id)
         Return spec
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESxlTables
@@ -241,10 +216,10 @@ End Class
 
 ''' <summary>Runs a query whose {F&lt;field&gt;} stand for the values of an open record (its local tables).</summary>
 Partial Public Class ESRuleAgent
+    Inherits ESCommon.ESObject
+
     Private mKK As String = ""
     Private mConn As dhRichClient3.cConnection
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub connect(ByVal state As CESType_ConnState, ByVal conn As dhRichClient3.cConnection)
         mConn = conn
@@ -283,16 +258,4 @@ Partial Public Class ESRuleAgent
                 Return "@p" & (args.Count - 1)
             End Function)
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class

@@ -3,10 +3,10 @@
 Imports ESCommon
 
 Partial Public Class ESTmp
+    Inherits ESCommon.ESObject
+
     Protected mState As CESType_ConnState
     Protected mRow As DataRow
-    Protected mErrNumber As Integer
-    Protected mErrDesc As String = ""
 
     Public Sub conn(ByVal state As CESType_ConnState, Optional ByVal conn As dhRichClient3.cConnection = Nothing)
         mState = state
@@ -36,18 +36,6 @@ Partial Public Class ESTmp
             Return CStr(mRow("name"))
         End Get
     End Property
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESTmpClass_2
@@ -55,8 +43,9 @@ Partial Public Class ESTmpClass_2
 End Class
 
 Partial Public Class ESRepCase
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
-    Private mErrDesc As String = ""
 
     Public Sub connect(ByVal state As CESType_ConnState)
         mState = state
@@ -82,12 +71,6 @@ Partial Public Class ESRepCase
         marked = IsDBNull(t.Rows(0)("lockedBy")) OrElse userId = 0 OrElse CInt(t.Rows(0)("lockedBy")) = userId
         Return True
     End Function
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESWorkItem

@@ -24,11 +24,11 @@ End Class
 
 ''' <summary>Templates, 1-based.</summary>
 Partial Public Class ESTmps
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private mFilter As CESType_FilterTmp
     Private ReadOnly mItems As New List(Of ESTmp)
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal state As CESType_ConnState)
         mState = state
@@ -60,18 +60,6 @@ Partial Public Class ESTmps
     Public Function item(ByVal i As Integer) As ESTmp
         Return mItems(i - 1)
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESTmpsClass
@@ -88,10 +76,10 @@ End Class
 
 ''' <summary>Template classes, 1-based, each after its superior.</summary>
 Partial Public Class ESTmpClass
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private ReadOnly mItems As New List(Of ESTmpClassItem)
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal state As CESType_ConnState)
         mState = state
@@ -122,18 +110,6 @@ Partial Public Class ESTmpClass
     Public Function item(ByVal i As Integer) As ESTmpClassItem
         Return mItems(i - 1)
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESTmpClassClass

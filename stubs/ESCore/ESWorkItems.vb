@@ -27,25 +27,13 @@ Public Enum CESEnum_OrdType
 End Enum
 
 Partial Public Class ESWorkItems
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub connect(ByVal state As CESType_ConnState)
         mState = state
     End Sub
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 
     ''' <summary>A user's work items in a state (0 waiting, 1 in progress, wi_open_all both), one page of them.</summary>
     Public Function GetList(ByVal userId As Integer, ByVal state As CESEnum_wiState, Optional ByVal p3 As Object = Nothing,
@@ -100,20 +88,7 @@ Partial Public Class ESWorkItems
 End Class
 
 Partial Public Class ESxlTable
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
+    Inherits ESCommon.ESObject
 
     ''' <summary>
     ''' The records of this table's template that have work items of the user in the given states

@@ -52,12 +52,12 @@ End Class
 
 ''' <summary>The tables of a template, 1-based.</summary>
 Partial Public Class ESxlTables
+    Inherits ESCommon.ESObject
+
     Implements IEnumerable
     Private mState As CESType_ConnState
     Private mItems As New List(Of ESxlTable)
     Private mFilter As CESType_FilterXlTable
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub connect(ByVal state As CESType_ConnState, Optional ByVal conn As dhRichClient3.cConnection = Nothing)
         mState = state
@@ -94,16 +94,4 @@ Partial Public Class ESxlTables
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
         Return mItems.GetEnumerator()
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class

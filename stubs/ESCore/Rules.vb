@@ -65,11 +65,11 @@ End Class
 
 ''' <summary>The rules that match the filter, 1-based.</summary>
 Partial Public Class ESRules
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private mFilter As CESType_FilterRule
     Private mItems As New List(Of ESRuleQry)
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal state As CESType_ConnState)
         mState = state
@@ -111,18 +111,6 @@ Partial Public Class ESRules
     Public Function item(ByVal index As Integer) As ESRuleQry
         Return mItems(index - 1)
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESRulesClass

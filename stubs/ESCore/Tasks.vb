@@ -8,10 +8,10 @@ Public Enum CESEnum_wftaskCoManner
 End Enum
 
 Partial Public Class ESwfTask
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private mRow As DataRow
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub connect(ByVal state As CESType_ConnState)
         mState = state
@@ -43,18 +43,6 @@ Partial Public Class ESwfTask
     Public ReadOnly Property saveCaption() As String
         Get
             Return CStr(mRow("saveCaption"))
-        End Get
-    End Property
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
         End Get
     End Property
 End Class

@@ -8,10 +8,10 @@ Public Enum ESDeptField
 End Enum
 
 Partial Public Class ESDept
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private mId As Integer
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
     Public Name As String = ""
     Public no As String = ""
     Public superId As Integer
@@ -113,18 +113,6 @@ Partial Public Class ESDept
         mErrDesc = desc
         Return False
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESDeptClass
@@ -133,10 +121,10 @@ End Class
 
 ''' <summary>Departments, 1-based, each after its superior.</summary>
 Partial Public Class ESDepts
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private ReadOnly mItems As New List(Of ESDept)
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal m_state As CESType_ConnState)
         mState = m_state
@@ -177,18 +165,6 @@ Partial Public Class ESDepts
     Public Function Item(ByVal i As Integer) As ESDept
         Return mItems(i - 1)
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESDeptsClass

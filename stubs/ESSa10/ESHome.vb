@@ -3,10 +3,10 @@
 Imports ESCommon
 
 Partial Public Class ESHome
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private ReadOnly mSet As New Dictionary(Of String, Object)
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal m_state As CESType_ConnState)
         mState = m_state
@@ -164,18 +164,6 @@ Partial Public Class ESHome
         mSet.Clear()
         Return True
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESHomeClass

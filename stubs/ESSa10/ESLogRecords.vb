@@ -13,10 +13,10 @@ Public Structure CESType_FilterLog
 End Structure
 
 Partial Public Class ESLogRecords
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private mFilter As CESType_FilterLog
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal m_state As CESType_ConnState)
         mState = m_state
@@ -55,18 +55,6 @@ Partial Public Class ESLogRecords
                 args.Add(CStr(mFilter.userId))
             End If
             Return New IRecordset(Store.Query(sql & " order by l.logTime desc, l.id desc", args.ToArray()))
-        End Get
-    End Property
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
         End Get
     End Property
 End Class

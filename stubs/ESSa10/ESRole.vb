@@ -4,10 +4,10 @@
 Imports ESCommon
 
 Partial Public Class ESRole
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private ReadOnly mVals As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
     Private Shared ReadOnly Cols() As String = {"name", "descr", "restrictDept", "restrictDeptIds", "restrictDeptNames", "hasSuperRole",
         "superRoleId", "superRoleName", "superDeptType", "superDeptId", "creUid", "creUName", "updUid", "updUName"}
 
@@ -203,18 +203,6 @@ Partial Public Class ESRole
         Next
         Return True
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESRoleClass
@@ -223,10 +211,10 @@ End Class
 
 ''' <summary>Roles, 1-based.</summary>
 Partial Public Class ESRoles
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private ReadOnly mItems As New List(Of ESRole)
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal m_state As CESType_ConnState)
         mState = m_state
@@ -260,18 +248,6 @@ Partial Public Class ESRoles
     Public Function Item(ByVal i As Integer) As ESRole
         Return mItems(i - 1)
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESRolesClass

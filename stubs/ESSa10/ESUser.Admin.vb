@@ -98,11 +98,11 @@ End Class
 
 ''' <summary>Users, 1-based.</summary>
 Partial Public Class ESUsers
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private mFilter As CESType_FilterUser
     Private ReadOnly mItems As New List(Of ESUser)
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal m_state As CESType_ConnState)
         mState = m_state
@@ -180,18 +180,6 @@ Partial Public Class ESUsers
     Public Function Item(ByVal i As Integer) As ESUser
         Return mItems(i - 1)
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESUsersClass

@@ -9,25 +9,13 @@ Public Structure CESType_UserOption
 End Structure
 
 Partial Public Class ESUser
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal m_state As CESType_ConnState)
         mState = m_state
     End Sub
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 
     ''' <summary>The list options of a user (0: the signed-in user).</summary>
     Public Function GetOption(ByVal userId As Short) As CESType_UserOption

@@ -109,25 +109,13 @@ End Class
 
 ''' <summary>Server sessions: a deputy's session may work on behalf of a user who named that deputy.</summary>
 Partial Public Class ESSessions
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal m_state As CESType_ConnState)
         mState = m_state
     End Sub
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 
     ''' <summary>Lets session sesId work as user uid, when uid has named the session's user as an active deputy.</summary>
     Public Function OnBehalf(ByVal sesId As Object, ByVal uid As Integer) As Boolean

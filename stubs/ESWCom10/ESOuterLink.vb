@@ -33,9 +33,9 @@ Partial Public Class ESOuterLinkAclClass
 End Class
 
 Partial Public Class ESOuterLink
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
     Public name As String = ""
     Public url As String = ""
     Public Desc As String = ""
@@ -103,18 +103,6 @@ Partial Public Class ESOuterLink
         dba.CommitTrans()
         Return True
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESOuterLinkClass

@@ -3,10 +3,10 @@ Imports ESCommon
 
 ''' <summary>Links, 1-based.</summary>
 Partial Public Class ESOuterLinks
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private ReadOnly mItems As New List(Of ESOuterLink)
-    Private mErrNumber As Integer
-    Private mErrDesc As String = ""
 
     Public Sub conn(ByVal m_state As CESType_ConnState)
         mState = m_state
@@ -31,16 +31,4 @@ Partial Public Class ESOuterLinks
     Public Function Item(ByVal i As Integer) As ESOuterLink
         Return mItems(i - 1)
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return mErrNumber
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return mErrDesc
-        End Get
-    End Property
 End Class

@@ -1,0 +1,18 @@
+' Stand-in for what every object of the server product's client libraries reports after a call
+' fails: errNumber (vbObjectError plus the component's own number) and errDescription.
+Public Class ESObject
+    Protected mErrNumber As Integer
+    Protected mErrDesc As String = ""
+
+    Public ReadOnly Property errNumber() As Integer
+        Get
+            Return mErrNumber
+        End Get
+    End Property
+
+    Public ReadOnly Property errDescription() As String
+        Get
+            Return mErrDesc
+        End Get
+    End Property
+End Class
