@@ -12,12 +12,6 @@ Public Class AdminTests
         mSite = site
     End Sub
 
-    Private Function SignIn(ByVal login As String, ByVal pwd As String) As Browser
-        Dim b As New Browser(mSite)
-        Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/customlogin.aspx", "uLogin", login, "uPwd", pwd))
-        Return b
-    End Function
-
     Private Function CanSignIn(ByVal login As String, ByVal pwd As String) As Boolean
         Return New Browser(mSite).Post("requesturl/customlogin.aspx", "uLogin", login, "uPwd", pwd).Contains("true")
     End Function
@@ -38,7 +32,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub UsersListPagesAndSorts()
-        Dim b As Browser = SignIn("sysadm", "admin")
+        Dim b As Browser = mSite.SignIn("sysadm", "admin")
         Assert.Contains("sysShowGrd.aspx?t=user&amp;rootDeptId=1", b.Get("sys/sysUsersSet.aspx"))
         Dim first As String = b.Get(UsersOfCompany)
         Assert.Equal({"admin", "zhangsan"}, Column(first, 3))
@@ -51,7 +45,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub UnlockAndClearPasswordLetTheUserIn()
-        Dim b As Browser = SignIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Assert.False(CanSignIn("zhouqi", "123456"))
         Dim row As String = CStr(Array.IndexOf(Column(b.Get(UsersOfCompany), 3), "zhouqi"))
         Assert.Contains("alert('用户已解锁。')", b.Submit(UsersOfCompany, "btnUnLock", "hidCurruntRow", row))
@@ -63,7 +57,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub DeletingUsersKeepsBuiltInOnes()
-        Dim b As Browser = SignIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Assert.Contains("setDel('62','吴八','系统管理员')", b.Submit(UsersOfCompany, "btnDelete", "hidSelIds", "62|吴八,1|系统管理员"))
         b.Submit(UsersOfCompany, "btnDelete", "hidSelIds", "62", "hidisDel", "1")
         Assert.DoesNotContain("wuba", Column(b.Get(UsersOfCompany), 3))
@@ -72,7 +66,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub DepartmentIsAddedAdministeredAndDeleted()
-        Dim b As Browser = SignIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Const Add As String = "sys/sysDept.aspx?superDeptId=1&superDeptName=%E6%80%BB%E5%85%AC%E5%8F%B8"
         Const Depts As String = "sys/sysShowGrd.aspx?t=dept&rootDeptId=1&rootDeptName=x"
         Assert.Contains("sysShowGrd.aspx?t=dept&amp;rootDeptId=1", b.Get("sys/sysDeptsSet.aspx"))
@@ -90,7 +84,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub RoleIsSavedWithItsMembers()
-        Dim b As Browser = SignIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Assert.Contains("setRoleAfter(true)", b.Submit("sys/SysRole.aspx", "btnOk", "txtName", "出纳", "txtDesc", "出纳人员", "hidAclUsers", "60,61"))
         Assert.Equal("角色 出纳 已存在。", ErrorMessage(b.Submit("sys/SysRole.aspx", "btnOk", "txtName", "出纳")))
         Dim roles As String = b.Get("sys/ShowSelectRoles.aspx")
@@ -102,7 +96,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub RoleUsersAreSaved()
-        Dim b As Browser = SignIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Const Users As String = "sys/sysRoleUser.aspx?roleId=61&roleName=%E5%AE%A1%E8%AE%A1"
         Assert.Empty(Column(b.Get(Users), 3))
         Assert.Contains("AfterRoleUser()", b.Submit(Users, "btnOk", "hidAclUsers", "2,4"))
@@ -114,7 +108,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub TemplateRightsAreSaved()
-        Dim b As Browser = SignIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Assert.Contains(">财务报表</a>", b.Get("sys/sysTmpSet.aspx"))
         Const Auth As String = "sys/sysTmpAuth.aspx?rtId=1&rtName=x"
         Dim row As String = "用户|周七|0||全部部门|False|True|False|False|True|False|False|False|0|False|False|False||||61|False||||1"
@@ -127,7 +121,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub LinkIsAddedAndEdited()
-        Dim b As Browser = SignIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Const Add As String = "sys/DefinedUrl.aspx?sType=AddRs"
         Dim fields() As String = {"cboIsView", "是", "cboIsOpen", "否", "hidRoleIds", "61", "hidRoles", "61|审计", "hidDepts", "2|财务部", "grd$ctl01$ctl00", "on", "grd$ctl01$ctl01", "uid"}
         Assert.Equal("链接名称不能为空。", ErrorMessage(b.Submit(Add, "btnSave", fields.Concat({"txtUrlName", ""}).ToArray())))
@@ -140,7 +134,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub CompanyProfileIsSaved()
-        Dim b As Browser = SignIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Assert.Equal("银行帐号只能包含数字。", ErrorMessage(b.Submit("sys/GlobalInfo.aspx", "btnOk", "txtBankAccount", "62x")))
         Assert.Contains("alert('保存成功！')", b.Submit("sys/GlobalInfo.aspx", "btnOk", "txtFax", "010-87654321", "selDay", "5"))
         Dim page As String = b.Get("sys/GlobalInfo.aspx")
@@ -150,7 +144,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub WorkAndDesignAreHandedOver()
-        Dim b As Browser = SignIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Const Job As String = "sys/sysHandOverJob.aspx?userId=61&userName=%E5%91%A8%E4%B8%83"
         Assert.Equal({"费用报销单"}, Column(b.Get(Job), 0))
         Dim picked As String = b.Submit(Job, "refreshSelf", "hidUserIds", "60", "hidUserNames", "赵六")
@@ -175,7 +169,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub PickersOfferWhatTheStoreHolds()
-        Dim b As Browser = SignIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Dim users As String = b.Submit("sys/selectUsers.aspx?Ids=3", "refreshSelf", "tvTreeView", "0.1", "hidIndex", "0.1", "hidrootDeptId", "")
         Assert.Equal({"lisi", "wangwu"}, Column(users, 3))
         Assert.Matches("name=""tvTreeView\$c"" value=""0.0"" checked", b.Get("sys/sysSelectDepts.aspx?dept=2"))

@@ -10,15 +10,9 @@ Public Class MainFrameTests
         mSite = site
     End Sub
 
-    Private Function SignIn(ByVal login As String, ByVal pwd As String) As Browser
-        Dim b As New Browser(mSite)
-        Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/customlogin.aspx", "uLogin", login, "uPwd", pwd))
-        Return b
-    End Function
-
     <Fact>
     Public Sub FramesetShowsTheMenusOfTheUsersRole()
-        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Assert.Contains("<title>欢迎您，[张三]</title>", b.Get("main/frameset.aspx"))
         Dim head As String = b.Get("main/head.aspx")
         Assert.Contains("left_me.aspx", head)
@@ -29,14 +23,14 @@ Public Class MainFrameTests
         Assert.Contains("<a href=""../sa/chgpwd.aspx"" target=""main"">修改密码</a>", b.Get("main/left_me.aspx"))
         Assert.Contains("<option value=""1"">费用报销单</option>", b.Get("main/left_log.aspx"))
         Assert.Equal("", b.Get("main/left_sys.aspx"))
-        Dim admin As Browser = SignIn("admin", "admin")
+        Dim admin As Browser = mSite.SignIn("admin", "admin")
         Assert.Contains("left_sys.aspx", admin.Get("main/head.aspx"))
         Assert.Contains("<a href=""../sys/sysUsersSet.aspx"" target=""main"">用户管理</a>", admin.Get("main/left_sys.aspx"))
     End Sub
 
     <Fact>
     Public Sub TodoListShowsTheWaitingItemAndOpensItsRecord()
-        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Assert.Contains("李四的差旅费报销，请审核", b.Get("main/todolist.aspx"))
         Dim r As String = b.Submit("main/todolist.aspx", "dbGrid1$ctl01$ctl01")
         Assert.Contains("Appfunc/main.aspx?repref=&rcId=RC0001&wiId=WI0002&aepUrl=../Main/todolist.aspx&tid1=0&isReadOnly=0", r)
@@ -48,7 +42,7 @@ Public Class MainFrameTests
     <Fact>
     Public Sub TodoListSortsByAColumn()
         ' lisi's two waiting items are left alone by the other tests.
-        Dim b As Browser = SignIn("lisi", "123456")
+        Dim b As Browser = mSite.SignIn("lisi", "123456")
         Dim page As String = b.Submit("main/todolist.aspx", "dbGrid1$ctl00$ctl09")
         Assert.InRange(page.IndexOf("王五的办公用品报销，请审批"), 0, page.IndexOf("张三的培训费报销"))
     End Sub
@@ -57,7 +51,7 @@ Public Class MainFrameTests
     <InlineData("main/todolist.aspx?tid1=1&repref=1")>
     <InlineData("main/todoViews.aspx?tid1=1&repref=1")>
     Public Sub BatchHandsTheTickedItemsToTheBatchPage(ByVal list As String)
-        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         ' Whichever free item comes first: an item taken by another test leaves the template's list.
         Assert.Matches("BatchDowiClick\('todoBatch.aspx\?tid=1&rtid=1&swiIds=WI000\d&srcIds=RC000\d'\)",
                        b.Submit(list, "btnBatchDowi", "dbGrid1$ctl01$chkSel", "on"))
@@ -68,7 +62,7 @@ Public Class MainFrameTests
 
     <Fact>
     Public Sub BatchPageFillsTheTickedFieldsAndCommitsTheItems()
-        Dim b As Browser = SignIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Const url As String = "main/todoBatch.aspx?tid=1&rtid=1&swiIds=WI0008&srcIds=RC0002"
         Assert.Contains("备注：", b.Get(url))
         Assert.Contains("window.parent.ReturnDeptsSet(true)", b.Submit(url, "", "btnOk", "确定", "chk14", "on", "txt14", "批量复核"))
@@ -77,14 +71,14 @@ Public Class MainFrameTests
 
     <Fact>
     Public Sub WorkListViewOpensAnItemReadOnly()
-        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Assert.Contains("window.open('../Appfunc/main.aspx?repref=&rcId=RC0001&wiId=WI0002&aepUrl=../Main/todoViews.aspx&tid1=0&isReadOnly=1','_blank')",
                         b.Submit("main/todoViews.aspx", "dbGrid1$ctl01$ctl03"))
     End Sub
 
     <Fact>
     Public Sub ADeputyWorksForTheUserWhoNamedHim()
-        Dim b As Browser = SignIn("lisi", "123456")
+        Dim b As Browser = mSite.SignIn("lisi", "123456")
         Assert.Contains("<option value=""2"">张三</option>", b.Get("main/selectReplacer.aspx"))
         Assert.Contains("<title>欢迎您，[李四]</title>", b.Get("main/FrameSet.aspx?conid=4"))
         Assert.Contains("<title>代理登录 -- [李四]正在代理[张三]工作</title>", b.Get("main/Frameset.aspx?conid=2"))
@@ -103,7 +97,7 @@ Public Class MainFrameTests
 
     <Fact>
     Public Sub ErrorPopupAndOuterFrameShowWhatTheyAreGiven()
-        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Assert.Contains("<span id=""lblError"">a&lt;b<br><br>c</span>", b.Get("main/showError.aspx?errNumber=5&errMessage=" & Uri.EscapeDataString("a<b" & vbCrLf & "c")))
         Assert.Contains("src=""../Appfunc/main.aspx?repref=1&rcId=RC0001&wiId=WI0002&aepUrl=preMain.aspx&isReadOnly=0&flag=B""",
                         b.Get("main/Framemain.aspx?op=dowi&repref=1&rcId=RC0001&wiId=WI0002"))

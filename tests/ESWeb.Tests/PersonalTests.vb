@@ -10,12 +10,6 @@ Public Class PersonalTests
         mSite = site
     End Sub
 
-    Private Function SignedIn(ByVal login As String, ByVal pwd As String) As Browser
-        Dim b As New Browser(mSite)
-        Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/customlogin.aspx", "uLogin", login, "uPwd", pwd))
-        Return b
-    End Function
-
     Private Shared Function Status(ByVal page As String) As String
         Return Regex.Match(page, "id=""lblStatus""[^>]*>([^<]*)<").Groups(1).Value
     End Function
@@ -24,26 +18,26 @@ Public Class PersonalTests
     Public Sub AnExpiredPasswordIsChangedAndTheNewOneSignsIn()
         Assert.Contains("密码已过期", New Browser(mSite).Post("requesturl/customlogin.aspx", "uLogin", "wangwu", "uPwd", "123456"))
         ' The page as the sign-in opens it when the server asks for a change.
-        Dim b As Browser = SignedIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Const Url As String = "sa/chgPwd.aspx?exp=1&login=wangwu"
         Dim page As String = b.Submit(Url, "btnOk", "txtOldPwd", "123456", "txtNewPwd", "n1", "txtNewPwd1", "n2")
         Assert.Contains("您的密码已过期，请设置新密码。", page)
         Assert.Equal("两次输入的新密码不一致。", Status(page))
         Assert.Equal("原密码不正确。", Status(b.Submit(Url, "btnOk", "txtOldPwd", "bad", "txtNewPwd", "n1", "txtNewPwd1", "n1")))
         Assert.Equal("密码修改成功。", Status(b.Submit(Url, "btnOk", "txtOldPwd", "123456", "txtNewPwd", "n1", "txtNewPwd1", "n1")))
-        SignedIn("wangwu", "n1")
+        mSite.SignIn("wangwu", "n1")
     End Sub
 
     <Fact>
     Public Sub TheDatabaseAdministratorCannotChangeThePasswordHere()
-        Dim page As String = SignedIn("admin", "admin").Get("sa/chgPwd.aspx")
+        Dim page As String = mSite.SignIn("admin", "admin").Get("sa/chgPwd.aspx")
         Assert.Contains("数据库管理员不能在此修改密码。", page)
         Assert.DoesNotContain("txtOldPwd", page)
     End Sub
 
     <Fact>
     Public Sub DeputiesAreSavedShownAgainAndRevoked()
-        Dim b As Browser = SignedIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Assert.Contains("请至少选择一个代理人。", b.Submit("sa/AgentSet.aspx", "btn_save"))
         Assert.Contains("保存成功。", b.Submit("sa/AgentSet.aspx", "btn_save", "hidIds", "3", "hidNames", "李四", "hidSphere", "0",
                                                "hidAllTmpIds", "1", "rdoEnd", "rdoNoDate"))
@@ -59,14 +53,14 @@ Public Class PersonalTests
 
     <Fact>
     Public Sub TheSavedGridStyleComesBackAtTheNextSignInUntilRestored()
-        Dim page As String = SignedIn("lisi", "123456").Submit("sa/styledesign.aspx", "btn_save", "txt_titbgcolor", "#ff0000", "bold", "rdo_boldYes")
+        Dim page As String = mSite.SignIn("lisi", "123456").Submit("sa/styledesign.aspx", "btn_save", "txt_titbgcolor", "#ff0000", "bold", "rdo_boldYes")
         Assert.Contains("保存成功。", page)
-        Dim b As Browser = SignedIn("lisi", "123456")
+        Dim b As Browser = mSite.SignIn("lisi", "123456")
         page = b.Get("sa/styledesign.aspx")
         Assert.Contains("value=""#ff0000"" name=""txt_titbgcolor""", page)
         Assert.Contains("id=""rdo_boldYes"" type=""radio"" name=""bold"" checked=""checked""", page)
         Assert.Matches("background-color:#ff0000;[^>]*font-weight:bold;(.|\n)*销售订单", b.Submit("sa/styledesign.aspx", "btn_ll", "bold", "rdo_boldYes"))
         Assert.Contains("已恢复为默认样式。", b.Submit("sa/styledesign.aspx", "btn_huifu"))
-        Assert.Contains("value=""#c9d7e4"" name=""txt_titbgcolor""", SignedIn("lisi", "123456").Get("sa/styledesign.aspx"))
+        Assert.Contains("value=""#c9d7e4"" name=""txt_titbgcolor""", mSite.SignIn("lisi", "123456").Get("sa/styledesign.aspx"))
     End Sub
 End Class

@@ -12,12 +12,6 @@ Public Class RecordListTests
         mSite = site
     End Sub
 
-    Private Function SignIn(ByVal login As String, ByVal pwd As String) As Browser
-        Dim b As New Browser(mSite)
-        Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/customlogin.aspx", "uLogin", login, "uPwd", pwd))
-        Return b
-    End Function
-
     ''' <summary>Data of this test put straight into the site's store (made by the sign-in before).</summary>
     Private Shared Sub StoreExec(ByVal sql As String)
         Using cn As New SqliteConnection("Data Source=" & Path.Combine(SiteFixture.Root, "site", "App_Data", "server.db3") & ";Version=3;")
@@ -47,7 +41,7 @@ Public Class RecordListTests
 
     <Fact>
     Public Sub RecordListPagesSortsLocksAndDeletes()
-        Dim b As Browser = SignIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         For i As Integer = 101 To 121
             AddRecord("RC0" & i, "甲" & i)
         Next
@@ -82,7 +76,7 @@ Public Class RecordListTests
 
     <Fact>
     Public Sub RecordListWithdrawsTheUsersFinishedWorkItem()
-        Dim b As Browser = SignIn("lisi", "123456")
+        Dim b As Browser = mSite.SignIn("lisi", "123456")
         For Each rc As String In {"RC0201", "RC0202"}
             AddRecord(rc, "李四", 3)
             StoreExec("insert into workItems (wiId, rcId, userId, state, tName, creDate, comDate, isFirst) values ('W" & rc & "a', '" & rc & "', 3, 2, '填报', '2026-12-14 10:00:00', '2026-12-14 10:00:00', 2);" &
@@ -98,7 +92,7 @@ Public Class RecordListTests
 
     <Fact>
     Public Sub FileUploadPutsALinkIntoTheRecordsCell()
-        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Dim k As String = Regex.Match(b.Post("requesturl/newCaseByXl.aspx?k=", "TmpID", "1"), """k"":""(\w+)""").Groups(1).Value
         Dim url As String = "Appfunc/FileUpload.aspx?k=" & k & "&t=0&r=3&c=2&fld=4"
         Assert.Contains("feedback("""", ""7"", ""InsertLink"", ""http://example.com/a"")",
@@ -113,7 +107,7 @@ Public Class RecordListTests
 
     <Fact>
     Public Sub SpreadsheetClientStartsPreSavesAndImportsRecords()
-        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Dim r As String = b.Post("requesturl/newCaseByXl.aspx?k=", "TmpID", "1")
         Assert.Contains("""url1"":""presave.aspx?repref=1&aepUrl=saveByXl.aspx&wiId=""", r)
         Dim k As String = Regex.Match(r, """k"":""(\w+)""").Groups(1).Value
@@ -133,7 +127,7 @@ Public Class RecordListTests
 
     <Fact>
     Public Sub OpenLinkSendsAUrlLinkWithTheCellsValue()
-        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         StoreExec("update xlFields set linkType = 2, linkUrl = 'http://example.com/find', linkPara = 'who=1' where id = 1")
         Try
             Dim k As String = Regex.Match(b.Post("requesturl/newCaseByXl.aspx?k=", "TmpID", "1"), """k"":""(\w+)""").Groups(1).Value

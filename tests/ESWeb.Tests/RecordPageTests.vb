@@ -11,15 +11,6 @@ Public Class RecordPageTests
         mSite = site
     End Sub
 
-    Private Function SignIn(ByVal login As String, ByVal pwd As String) As Browser
-        Dim b As New Browser(mSite)
-        Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/customlogin.aspx", "uLogin", login, "uPwd", pwd))
-        ' The sign-in answers (Response.Close) before the host has stored the new session; a request
-        ' that came at once would find none.
-        Threading.Thread.Sleep(200)
-        Return b
-    End Function
-
     ''' <summary>The book key and the save URL of an opened record page.</summary>
     Private Shared Function Key(ByVal page As String) As String
         Return Regex.Match(page, "var sKK = '([0-9a-f]+)'").Groups(1).Value
@@ -44,7 +35,7 @@ Public Class RecordPageTests
 
     <Fact>
     Public Sub NewRecordIsComputedSavedAndOpensAgainReadOnly()
-        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Dim page As String = b.Get("Appfunc/main.aspx?repref=1&aepUrl=rcFrame.aspx&flag=TRWC&isReadOnly=0")
         Assert.Contains("ES.ActiveBook.readonly = false;", page)
         Assert.Contains("fid=""1"" bt=""2"">张三</td>", page)
@@ -64,7 +55,7 @@ Public Class RecordPageTests
 
     <Fact>
     Public Sub EmptyRequiredFieldStopsTheSave()
-        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Dim k As String = Key(b.Get("Appfunc/main.aspx?repref=1&aepUrl=rcFrame.aspx&flag=TRWC&isReadOnly=0"))
         Edit(b, k, 2, 2, "")
         Dim r As String = b.Post("requesturl/rtlverify.aspx?k=" & k, "data", "[]")
@@ -76,7 +67,7 @@ Public Class RecordPageTests
 
     <Fact>
     Public Sub DetailRowsAreInsertedDeletedAndLoaded()
-        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Dim url As String = "Appfunc/main.aspx?repref=1&aepUrl=rcFrame.aspx&flag=TRWC&isReadOnly=0"
         Dim page As String = b.Submit(url, "btnInsertRow", "txtCurSheet", "0", "hidCurR", "6", "hidCurC", "2", "hidNumIns", "2")
         Assert.Contains("<td x=""8"" y=""3"" class=""x2"" s=""0"" fid=""7""", page)
@@ -91,7 +82,7 @@ Public Class RecordPageTests
     <Fact>
     Public Sub WorkItemGoesToTheNextUserAndIsSentBack()
         Const desc As String = "张三的会议费报销，请审批"
-        Dim lisi As Browser = SignIn("lisi", "123456")
+        Dim lisi As Browser = mSite.SignIn("lisi", "123456")
         Dim page As String = OpenWorkItem(lisi, desc)
         Assert.Contains("ES.ActiveBook.readonly = false;", page)
         Assert.Contains(">年会</td>", page)
@@ -99,7 +90,7 @@ Public Class RecordPageTests
         Assert.Contains("window.parent.preSaveDialogIsShow();", dialog)
         Assert.Contains("<td>财务审核</td>", dialog)
         Assert.Contains("保存成功", lisi.Submit(SaveUrl(page), "btnSave", "GridUser$ctl01$txtUser", "2"))
-        Dim zhangsan As Browser = SignIn("zhangsan", "123456")
+        Dim zhangsan As Browser = mSite.SignIn("zhangsan", "123456")
         page = OpenWorkItem(zhangsan, desc)
         Assert.Contains("退回成功", zhangsan.Get(SaveUrl(page) & "&submit=btnUntreadWi"))
         Assert.DoesNotContain(desc, zhangsan.Get("main/todolist.aspx"))
@@ -108,7 +99,7 @@ Public Class RecordPageTests
 
     <Fact>
     Public Sub NextUsersArePickedByDepartment()
-        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Assert.Matches("<input type=""checkbox""[^>]*/>\s*<a [^>]*data-id=""T_2""", b.Get("Appfunc/selUser1.aspx?ExceptCom=0&Roles=1&Depts=2&rtId=1&userIds=&userNames="))
         Dim users As String = b.Get("Appfunc/SelGrid.aspx?u=3&p=Dept&m=&s=0&r=1")
         Assert.Contains("<option value=""3"">李四</option>", users)
@@ -117,7 +108,7 @@ Public Class RecordPageTests
 
     <Fact>
     Public Sub HandlersApplyRulesDrawChartsAndGiveTheSchedule()
-        Dim b As Browser = SignIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Dim page As String = b.Get("Appfunc/main.aspx?repref=1&aepUrl=rcFrame.aspx&flag=TRWC&isReadOnly=0")
         Dim k As String = Key(page)
         Assert.Contains("{""txt"":""500"",""c"":2,""t"":0,""r"":9,""v"":""500""}",

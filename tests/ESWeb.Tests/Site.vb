@@ -35,6 +35,13 @@ Public Class SiteFixture
         If p.ExitCode <> 0 Then Throw New Exception("start.sh " & args & " failed")
     End Sub
 
+    ''' <summary>A new browser signed in through the external sign-in, requesturl/customlogin.aspx.</summary>
+    Public Function SignIn(ByVal login As String, ByVal pwd As String) As Browser
+        Dim b As New Browser(Me)
+        Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/customlogin.aspx", "uLogin", login, "uPwd", pwd))
+        Return b
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Run("stop " & Port)
     End Sub

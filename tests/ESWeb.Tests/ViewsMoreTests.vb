@@ -11,12 +11,6 @@ Public Class ViewsMoreTests
         mSite = site
     End Sub
 
-    Private Function SignedIn(ByVal login As String, ByVal pwd As String) As Browser
-        Dim b As New Browser(mSite)
-        Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/customlogin.aspx", "uLogin", login, "uPwd", pwd))
-        Return b
-    End Function
-
     Private Shared Function Q(ByVal s As String) As String
         Return Uri.EscapeDataString(s)
     End Function
@@ -28,7 +22,7 @@ Public Class ViewsMoreTests
 
     <Fact>
     Public Sub TreeHandlersGiveTheLeftFramesNodes()
-        Dim b As Browser = SignedIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Assert.Equal("<TREENODES><TREENODE Text=""费用报销单 (财务报表)"" id=""1"" NavigateUrl=""../main/todolist.aspx?tid1=1&amp;repref=1""><TREENODE Text=""grpNode1"" id=""1"" NavigateUrl=""1_1"" /></TREENODE></TREENODES>",
                      b.Get("requesturl/getTreeWI.aspx?t=notGrp"))
         ' The records of template 1 grouped by 部门; those of zhangsan's waiting items; a view grouped by its 部门 column.
@@ -42,12 +36,12 @@ Public Class ViewsMoreTests
         Assert.Equal("<TREENODES/>", b.Get("requesturl/getTreeGrp.aspx?rtId=1&url=x"))
         ' The item taken out to fill away from the site: the administrator has one, zhangsan none.
         Assert.Equal("{""text"":""empty"",""isOk"":true,""url"":""empty""}", b.Post("requesturl/getTreeProp.aspx?tid="))
-        Assert.Contains("""url"":""../main/todolist.aspx?tid1=1&repref=1""", SignedIn("admin", "admin").Post("requesturl/getTreeProp.aspx?tid="))
+        Assert.Contains("""url"":""../main/todolist.aspx?tid1=1&repref=1""", mSite.SignIn("admin", "admin").Post("requesturl/getTreeProp.aspx?tid="))
     End Sub
 
     <Fact>
     Public Sub TemplatesAreListedAndDownloadedAsWorkbooks()
-        Dim b As Browser = SignedIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Assert.Contains("<iframe src=""showRt.aspx""", b.Get("Appfunc/downloadXl.aspx"))
         Dim tree As String = b.Get("Appfunc/showRt.aspx")
         Assert.Equal({"财务报表", "费用报销单", "行政报表", "差旅申请单"}, Texts(tree, "data-index=""[\d.]+""[^>]*>([^<]*)<"))
@@ -62,7 +56,7 @@ Public Class ViewsMoreTests
 
     <Fact>
     Public Sub ExportFollowsTheUsersTemplateRights()
-        Dim b As Browser = SignedIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Assert.Contains("id=""hidRtId"" type=""hidden"" value=""1""", b.Get("Appfunc/Export.aspx?t=1&s=RC0003&f=R"))
         Dim reply As String = b.Post("requesturl/getExportUrl.aspx", "sTid", "1", "sPath", "D:\报表")
         Assert.StartsWith("PK", b.Get(Regex.Match(reply, """sRturl"":""http://[^/]*/([^""]*)""").Groups(1).Value))
@@ -74,12 +68,12 @@ Public Class ViewsMoreTests
         Assert.True(Directory.GetFiles(chart).Length <= n)
         ' No right on template 81; lisi may not export template 1.
         Assert.Equal("您没有导出此报表的权限。", b.Get("Appfunc/Export.aspx?t=81"))
-        Assert.Equal("您没有导出此报表的权限。", SignedIn("lisi", "123456").Get("Appfunc/Export.aspx?t=1"))
+        Assert.Equal("您没有导出此报表的权限。", mSite.SignIn("lisi", "123456").Get("Appfunc/Export.aspx?t=1"))
     End Sub
 
     <Fact>
     Public Sub TreePickerShowsAStandardTree()
-        Dim b As Browser = SignedIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         ' A tree of values and a tree from a query (parent, key, text), picked for template 1 without an open record.
         Dim page As String = b.Get("Appfunc/scratch.aspx?rtId=1&id=5&r=5&c=1&treeName=" & Q("费用科目"))
         Assert.Equal({"差旅费", "交通", "住宿", "办公费", "办公用品"}, Texts(page, "data-id=""\d+""[^>]*>([^<]*)<"))
@@ -98,7 +92,7 @@ Public Class ViewsMoreTests
     <Fact>
     Public Sub PickersOfAnOpenRecordFollowItsCells()
         ' These pickers act on the record page's book.
-        Dim b As Browser = SignedIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Dim k As String = NewRecord(b)
         Dim dept As String = Q(Q("[{""t"":0,""r"":2,""c"":4,""v"":""销售部""}]"))
         ' 报销人 lists the people of the record's 部门 (the cell the page passes), filled into 报销人 and 部门.

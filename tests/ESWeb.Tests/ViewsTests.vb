@@ -12,12 +12,6 @@ Public Class ViewsTests
         mSite = site
     End Sub
 
-    Private Function SignedIn(ByVal login As String, ByVal pwd As String) As Browser
-        Dim b As New Browser(mSite)
-        Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/customlogin.aspx", "uLogin", login, "uPwd", pwd))
-        Return b
-    End Function
-
     ''' <summary>The cell texts of a grid's rows, one string a row.</summary>
     Private Shared Function Rows(ByVal page As String) As List(Of String)
         Dim grid As String = Regex.Match(page, "<table[^>]*id=""dbGrid1"".*?</table>", RegexOptions.Singleline).Value
@@ -27,7 +21,7 @@ Public Class ViewsTests
 
     <Fact>
     Public Sub LogShowsAUsersLinesOfAPeriodAndText()
-        Dim b As Browser = SignedIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Dim r As List(Of String) = Rows(b.Get("Appfunc/log.aspx?type=5&startdate=2026-12-03&enddate=2026-12-03&operator=2"))
         Assert.Equal(2, r.Count)
         Assert.StartsWith("删除一张费用报销单 2026-12-03 16:00:00 费用报销单 张三", r(0))
@@ -52,7 +46,7 @@ Public Class ViewsTests
 
     <Fact>
     Public Sub CurrentMsgPopsUpTheMessagesSentSinceTheLastLook()
-        Dim b As Browser = SignedIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Assert.DoesNotContain("popmsg(""", b.Get("Appfunc/currentMsg.aspx"))
         Threading.Thread.Sleep(2000)
         Using cn As New SqliteConnection("Data Source=" & Path.Combine(SiteFixture.Root, "site", "App_Data", "server.db3"))
@@ -69,7 +63,7 @@ Public Class ViewsTests
 
     <Fact>
     Public Sub ViewPagesSortsAndExportsToAFile()
-        Dim b As Browser = SignedIn("admin", "admin")
+        Dim b As Browser = mSite.SignIn("admin", "admin")
         Assert.Equal(7, Rows(b.Get("Appfunc/view.aspx?repref=1")).Count)
         Dim sorted As List(Of String) = Rows(b.Submit("Appfunc/view.aspx?repref=1", "dbGrid1$ctl00$ctl00"))
         Assert.Equal({"admin", "lisi", "sysadm", "wangwu", "wuba", "zhangsan", "zhouqi"}, sorted.Select(Function(x) x.Split(" "c)(0)).ToArray())
@@ -83,7 +77,7 @@ Public Class ViewsTests
 
     <Fact>
     Public Sub DoneItemsConditionIsKeptForTheNextVisit()
-        Dim b As Browser = SignedIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Dim reply As String = b.Submit("Appfunc/DoWiCond.aspx", "", "cond", "rboCond", "txtStartDate", "2026-12-01", "txtEndDate", "2026-12-31", "btnQry", "查询")
         Assert.Contains("haveDone.aspx?ifHasCond=1", reply)
         Dim page As String = b.Get("Appfunc/DoWiCond.aspx")
@@ -102,7 +96,7 @@ Public Class ViewsTests
 
     <Fact>
     Public Sub DataFilterKeepsTheConditionsOfAStandardList()
-        Dim b As Browser = SignedIn("zhangsan", "123456")
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Dim url As String = "Appfunc/dataFilter.aspx?tbName=" & Uri.EscapeDataString("人员列表")
         ' One row a field of the list; a condition without a value is dropped.
         Assert.Contains("window.close();", b.Submit(url, "btnOk", "opDll12", "like", "ctl02", "张", "opDll11", "="))
