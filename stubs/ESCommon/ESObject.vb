@@ -15,4 +15,11 @@ Public Class ESObject
             Return mErrDesc
         End Get
     End Property
+
+    ''' <summary>Records a failure: the component's own number n and its description; returns False.</summary>
+    Protected Overloads Function Fail(ByVal n As Integer, ByVal desc As String) As Boolean
+        mErrNumber = vbObjectError + n
+        mErrDesc = desc
+        Return False
+    End Function
 End Class

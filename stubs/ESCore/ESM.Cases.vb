@@ -5,10 +5,8 @@ Imports ESCommon
 Imports Mono.Data.Sqlite
 
 Partial Public Class ESM
-    Private Function Fail(ByVal desc As String) As Boolean
-        mErrNumber = vbObjectError + 201
-        mErrDesc = desc
-        Return False
+    Private Overloads Function Fail(ByVal desc As String) As Boolean
+        Return Fail(201, desc)
     End Function
 
     Private Function LocalQuery(ByVal sql As String, ByVal ParamArray args() As Object) As DataTable

@@ -3,12 +3,6 @@
 Imports ESCommon
 
 Partial Public Class ESM
-    Private Function Fail(ByVal n As Integer, ByVal desc As String) As Boolean
-        mErrNumber = vbObjectError + n
-        mErrDesc = desc
-        Return False
-    End Function
-
     Private Function WorkItem(ByVal wiId As String) As DataRow
         Dim t As DataTable = Store.Query("select * from workItems where wiId = @p0", wiId)
         If t.Rows.Count = 0 Then Return Nothing

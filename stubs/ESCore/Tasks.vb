@@ -48,6 +48,8 @@ Partial Public Class ESwfTask
 End Class
 
 Partial Public Class ESACMgr
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
 
     Public Sub connect(ByVal state As CESType_ConnState, Optional ByVal conn As dhRichClient3.cConnection = Nothing)
@@ -62,18 +64,6 @@ Partial Public Class ESACMgr
         canPrint = t.Rows.Count > 0 AndAlso CInt(t.Rows(0)("canPrint")) <> 0
         Return True
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return 0
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return ""
-        End Get
-    End Property
 End Class
 
 Partial Public Class ESACMgrClass

@@ -107,12 +107,6 @@ Partial Public Class ESDept
             If IsNumeric(id) Then Store.Exec("insert into deptAdmins (deptId, userId) values (@p0, @p1)", deptId, CInt(id))
         Next
     End Sub
-
-    Private Function Fail(ByVal n As Integer, ByVal desc As String) As Boolean
-        mErrNumber = vbObjectError + n
-        mErrDesc = desc
-        Return False
-    End Function
 End Class
 
 Partial Public Class ESDeptClass

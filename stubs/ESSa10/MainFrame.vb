@@ -69,6 +69,8 @@ End Class
 
 ''' <summary>The roles of a user, 1-based.</summary>
 Partial Public Class ESUserRoles
+    Inherits ESCommon.ESObject
+
     Private mState As CESType_ConnState
     Private mItems As New List(Of CESType_UserRole)
 
@@ -93,18 +95,6 @@ Partial Public Class ESUserRoles
     Public Function Item(ByVal i As Integer) As CESType_UserRole
         Return mItems(i - 1)
     End Function
-
-    Public ReadOnly Property errNumber() As Integer
-        Get
-            Return 0
-        End Get
-    End Property
-
-    Public ReadOnly Property errDescription() As String
-        Get
-            Return ""
-        End Get
-    End Property
 End Class
 
 ''' <summary>Server sessions: a deputy's session may work on behalf of a user who named that deputy.</summary>
