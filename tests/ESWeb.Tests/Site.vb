@@ -82,8 +82,8 @@ Public Class Browser
         m.Headers.Add("xh-id", "1")
         If referrer IsNot Nothing Then m.Headers.Referrer = New Uri(referrer)
         Dim r As String = Send(m)
-        ' customlogin closes its answer before the host stores the session: give it the moment a browser would.
-        If url.StartsWith("requesturl/customlogin.aspx") Then Threading.Thread.Sleep(150)
+        ' customlogin and leave close their answer before the host stores or ends the session: give it the moment a browser would.
+        If url.StartsWith("requesturl/customlogin.aspx") OrElse url.StartsWith("requesturl/leave.aspx") Then Threading.Thread.Sleep(150)
         Return r
     End Function
 
