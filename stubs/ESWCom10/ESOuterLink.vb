@@ -36,6 +36,7 @@ Partial Public Class ESOuterLink
     Inherits ESCommon.ESObject
 
     Private mState As CESType_ConnState
+    Public Id As Integer
     Public name As String = ""
     Public url As String = ""
     Public Desc As String = ""
@@ -55,7 +56,7 @@ Partial Public Class ESOuterLink
     End Sub
 
     Friend Sub Fill(ByVal r As DataRow)
-        name = CStr(r("name")) : url = CStr(r("url")) : Desc = CStr(r("descr")) : ClassId = CInt(r("classId"))
+        Id = CInt(r("id")) : name = CStr(r("name")) : url = CStr(r("url")) : Desc = CStr(r("descr")) : ClassId = CInt(r("classId"))
         ClassName = CStr(r("className")) : ClassFullName = CStr(r("classFullName")) : Paras = CStr(r("paras"))
         ifShow = CInt(r("ifShow")) <> 0 : ifOpen = CInt(r("ifOpen")) <> 0
         Acl = New ESOuterLinkAcl

@@ -126,10 +126,37 @@ Public Class AdminTests
         Dim fields() As String = {"cboIsView", "是", "cboIsOpen", "否", "hidRoleIds", "61", "hidRoles", "61|审计", "hidDepts", "2|财务部", "grd$ctl01$ctl00", "on", "grd$ctl01$ctl01", "uid"}
         Assert.Equal("链接名称不能为空。", ErrorMessage(b.Submit(Add, "btnSave", fields.Concat({"txtUrlName", ""}).ToArray())))
         Assert.Contains("IsAddNextRecord();", b.Submit(Add, "btnSave", fields.Concat({"txtUrlName", "审计系统", "txtUrlPath", "audit.example.com"}).ToArray()))
-        Dim edit As String = b.Get("sys/DefinedUrl.aspx?sType=EditRs&sUrlID=2&sSendDgridCurPage=&sSendDgridSortExp=")
+        ' The list shows the new link; its edit entry carries the list's page and order.
+        Dim list As String = b.Submit("sys/DefinedUrlList.aspx", "grd$ctl01$ctl00")
+        Dim editUrl As String = WebUtility.HtmlDecode(Regex.Match(list, "<td>审计系统</td>.*?href=""(DefinedUrl[^""]*)""").Groups(1).Value)
+        Assert.EndsWith("&sSendDgridCurPage=0&sSendDgridSortExp=name+asc", editUrl)
+        Assert.Equal(Column(list, 0).Take(2).Reverse(), Column(b.Submit("sys/DefinedUrlList.aspx?sSendDgridSortExp=name+asc", "grd$ctl01$ctl00"), 0).Take(2))
+        Dim edit As String = b.Get("sys/" & editUrl)
         Assert.Contains("value=""审计系统""", edit)
         Assert.Contains("value=""uid""", edit)
         Assert.Contains("ShowLinkAcl('61','\u5ba1\u8ba1','2','\u8d22\u52a1\u90e8')", edit)
+    End Sub
+
+    <Fact>
+    Public Sub RolesListLeadsToTheRoleAndItsMembers()
+        Dim b As Browser = mSite.SignIn("admin", "admin")
+        ' The role's row: its edit and members entries.
+        Dim links As Func(Of String, String()) = Function(role) Regex.Match(b.Get("sys/sysRolesSet.aspx"), "<td>" & role & "</td>.*?href=""([^""]*)"".*?href=""([^""]*)""").
+            Groups.Cast(Of Group)().Skip(1).Select(Function(g) "sys/" & WebUtility.HtmlDecode(g.Value)).ToArray()
+        Assert.Contains("setRoleAfter(true)", b.Submit("sys/SysRole.aspx", "btnOk", "txtName", "稽核"))
+        Assert.Contains("setRoleAfter(true)", b.Submit(links("稽核")(0), "btnOk", "txtName", "稽核组"))
+        Assert.DoesNotContain("<td>稽核</td>", b.Get("sys/sysRolesSet.aspx"))
+        Assert.Contains("value=""稽核组""", b.Get(links("稽核组")(1)))
+    End Sub
+
+    <Fact>
+    Public Sub TemplateListShowsTheClassAndLeadsToItsRights()
+        Dim b As Browser = mSite.SignIn("admin", "admin")
+        Assert.Equal({"差旅申请单"}, Column(b.Get("sys/sysShowTmpList.aspx?n=T81"), 0))
+        Dim all As String = b.Get("sys/sysShowTmpList.aspx?n=T-1")
+        Assert.Equal({"费用报销单", "差旅申请单"}, Column(all, 0))
+        Dim auth As String = WebUtility.HtmlDecode(Regex.Match(all, "href=""(sysTmpAuth[^""]*)""").Groups(1).Value)
+        Assert.Contains("id=""hidRtId"" type=""hidden"" value=""1""", b.Get("sys/" & auth))
     End Sub
 
     <Fact>
