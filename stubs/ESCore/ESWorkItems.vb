@@ -49,8 +49,8 @@ Partial Public Class ESWorkItems
         {"dlDate", "w.dlDate"}, {"ComDate", "w.comDate"}}
 
     ''' <summary>
-    ''' Work items with their records: the key columns (_rcId, _wiId, _state1, _first, _dlDate) and the
-    ''' columns of showFields (XML of c elements, named by their fldName), sorted by a shown column.
+    ''' Work items with their records: the key columns (_rcId, _wiId, _state1, _first, _dlDate), the
+    ''' columns of showFields (XML of c elements, named by their fldName) and _comDate, sorted by a shown column.
     ''' </summary>
     Friend Shared Function Query(ByVal userId As Integer, ByVal state As CESEnum_wiState, ByVal state1 As CESEnum_wiState1,
             ByVal rtId As String, ByVal rcId As String, ByVal wiId As String, ByVal showFields As String, ByVal ordByFld As String,
@@ -72,6 +72,7 @@ Partial Public Class ESWorkItems
                 names.Add(name)
             Next
         End If
+        sel &= ", w.comDate as _comDate"
         Dim where As String = " from workItems w join cases c on c.rcId = w.rcId left join users u on u.id = c.creBy" &
             " where w.userId = @p0 and (@p1 = '' or c.rtId = @p1) and (@p2 = '' or w.rcId = @p2) and (@p3 = '' or w.wiId = @p3)" &
             " and (@p4 < 0 or w.state1 = @p4) and w.state " &

@@ -77,6 +77,26 @@ Public Class MainFrameTests
     End Sub
 
     <Fact>
+    Public Sub DoneListIsNarrowedByTheDatesOfItsCondition()
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
+        Dim all As String = b.Get("Appfunc/havedone.aspx?tid=1&repref=1")
+        Assert.Contains("main.aspx?repref=1&amp;rcId=RC0003&amp;wiId=WI0005&amp;aepUrl=../Appfunc/haveDone.aspx&amp;tid1=1&amp;isReadOnly=1", all)
+        Assert.Contains("wiId=WI0010", all)
+        Assert.Contains("/Appfunc/haveDone.aspx?ifHasCond=1", b.Submit("Appfunc/DoWiCond.aspx", "", "btnQry", "查询", "cond", "rboCond", "txtStartDate", "2026-12-14", "txtEndDate", "2026-12-14"))
+        Dim narrowed As String = b.Get("Appfunc/haveDone.aspx?ifHasCond=1")
+        Assert.Contains("wiId=WI0010", narrowed)
+        Assert.DoesNotContain("wiId=WI0005", narrowed)
+    End Sub
+
+    <Fact>
+    Public Sub WorkInProgressIsListedWhereTheToDoListSendsTheUser()
+        Dim b As Browser = mSite.SignIn("admin", "admin")
+        Assert.Contains("window.parent.main.location.href='../Appfunc/Doing.aspx'", b.Get("main/todolist.aspx"))
+        Assert.Contains("procstatetree.aspx?wiId=WI0009", b.Get("Appfunc/Doing.aspx"))
+        Assert.Contains("procstatetree.aspx?wiId=WI0009", b.Get("Appfunc/doing.aspx"))
+    End Sub
+
+    <Fact>
     Public Sub ADeputyWorksForTheUserWhoNamedHim()
         Dim b As Browser = mSite.SignIn("lisi", "123456")
         Assert.Contains("<option value=""2"">张三</option>", b.Get("main/selectReplacer.aspx"))

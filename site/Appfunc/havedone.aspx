@@ -1,0 +1,1 @@
+haveDone.aspx
