@@ -11,7 +11,7 @@
     var q = '?type=' + logType + '&operator=' + logUser;
     if (el('chkRptName').checked) q += '&rtid=' + encodeURIComponent(el('cboRptName').value);
     if (el('chkDesc').checked) q += '&desc=' + encodeURIComponent(el('txtDesc').value);
-    q += '&startdate=' + encodeURIComponent(el('txtStartDate').value) + '&enddate=' + encodeURIComponent(el('txtEndDate').value);
+    if (el('chkDate').checked) q += '&startdate=' + encodeURIComponent(el('txtStartDate').value) + '&enddate=' + encodeURIComponent(el('txtEndDate').value);
     parent.main.location.href = '../Appfunc/log.aspx' + q;
   }
   function clktd(n) {

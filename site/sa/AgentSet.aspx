@@ -66,18 +66,15 @@
       SyncHidden();
     }
 
-    // Opens the user picker; what is ticked in it when it closes becomes the deputy to add.
+    // Opens the user picker; its 确定 hands the ticked users to SetSelectUsers.
     function OpenSelectUser() {
-      var w = window.open('../sys/selectUsers.aspx', 'selUsers', 'width=640,height=480,scrollbars=1,resizable=1'), got = null;
-      var t = setInterval(function () {
-        if (w.closed) {
-          clearInterval(t);
-          if (got && got[0]) { $('tb_agentId').value = got[0]; $('tb_agentN').value = got[1]; $('tb_deptN').value = got[2]; }
-          return;
-        }
-        try { var d = w.document; if (d.getElementById('hidIds')) got = [d.getElementById('hidIds').value, d.getElementById('hidNames').value, d.getElementById('hidDNames').value]; } catch (e) { }
-      }, 300);
+      window.open('../sys/selectUsers.aspx', 'selUsers', 'width=640,height=480,scrollbars=1,resizable=1');
       return false;
+    }
+
+    // Called by the user picker: the users to add as deputies.
+    function SetSelectUsers(ids, names, logins, deptNames) {
+      if (ids) { $('tb_agentId').value = ids; $('tb_agentN').value = names; $('tb_deptN').value = deptNames; }
     }
 
     // Adds the chosen users (with the chosen templates, or all templates when none) to the table.

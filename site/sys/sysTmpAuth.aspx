@@ -10,7 +10,8 @@
     function $(id) { return document.getElementById(id); }
     function whenReady(fn) { if (document.readyState == 'loading') document.addEventListener('DOMContentLoaded', fn); else fn(); }
     // Row cells in the order of the server's grd_col: 0 kind, 1 name, 3 dept ids, 4 dept names, 6-12 rights,
-    // 13 read scope, 15 fill by sub, 19 authId, 20 role or user id, 21 self update, 25 authType.
+    // 13 read scope, 15 fill by sub, 17 editable and 18 hidden fields, 19 authId, 20 role or user id, 21 self update,
+    // 22 fields the rights go by, 23-24 condition and its text, 25 authType.
     var cur = 0, deptRow = 0;
     function tbl() { return $('tbAcl'); }
     function showTab(n) { for (var i = 1; i <= 3; i++) $('tab' + i).style.display = i == n ? '' : 'none'; }
@@ -23,10 +24,41 @@
         $('selReadScope').value = t.rows[n].cells[13].innerText;
         $('chkSelf').checked = t.rows[n].cells[21].innerText == 'True';
         $('chkBySub').checked = t.rows[n].cells[15].innerText == 'True';
+        showFlds(t.rows[n]);
       });
     }
     // The current row takes the entry's settings of the second tab.
     function putRow(col, v) { if (cur) tbl().rows[cur].cells[col].innerText = v; }
+    // The field ids ("1,4") ticked in a field tree, or ticks them.
+    function treeIds(tree, ids) {
+      var l = [], c = $(tree).querySelectorAll('input[type=checkbox]');
+      for (var i = 0; i < c.length; i++) {
+        var id = c[i].nextElementSibling.getAttribute('data-id');
+        if (id.charAt(0) != 'F') continue;
+        if (ids != null) c[i].checked = (',' + ids + ',').indexOf(',' + id.substring(1) + ',') >= 0;
+        if (c[i].checked) l.push(id.substring(1));
+      }
+      return l.join(',');
+    }
+    // The field tab of a row: 17 editable and 18 hidden fields (empty: all editable, none hidden), 22 the fields
+    // ticked in selFld1-4, 23 the condition of chkFld5 with 24 its text txtDesc.
+    function showFlds(r) {
+      var v = function (i) { return r.cells[i].innerText; }, by = v(22) ? v(22).split(',') : [];
+      $('selScope').value = v(17) ? 'sel' : 'all'; treeIds('tv2', v(17));
+      $('selhideScope').value = v(18) ? 'sel' : 'none'; treeIds('tvTreeView', v(18));
+      for (var i = 1; i <= 4; i++) { $('chkFld' + i).checked = i <= by.length; if (i <= by.length) $('selFld' + i).value = by[i - 1]; }
+      $('chkFld5').checked = v(23) != ''; $('txtDesc').value = v(24);
+    }
+    function putFlds() {
+      var by = [];
+      for (var i = 1; i <= 4; i++) if ($('chkFld' + i).checked && by.indexOf($('selFld' + i).value) < 0) by.push($('selFld' + i).value);
+      putRow(17, $('selScope').value == 'sel' ? treeIds('tv2') : '');
+      putRow(18, $('selhideScope').value == 'sel' ? treeIds('tvTreeView') : '');
+      putRow(22, by.join(','));
+      putRow(23, $('chkFld5').checked ? $('txtDesc').value : '');
+      putRow(24, $('txtDesc').value);
+    }
+    whenReady(function () { $('tab2').addEventListener('change', putFlds); $('tab3').addEventListener('change', putFlds); });
     function addRow(authType, id, name) {
       var t = tbl(), r = t.insertRow(-1), n = r.rowIndex;
       var v = [authType == 1 ? '用户' : '角色', name, '0', '', '全部部门', 'False', 'c', 'c', 'c', 'r', 'c', 'c', 'c',
