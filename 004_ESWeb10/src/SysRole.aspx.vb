@@ -221,7 +221,7 @@ Public Class sysRole
                 Else
                     obj.GetAllInUsers(hidAclUsers.Value, Nothing)
                 End If
-                script = "showState(3)"
+                script = "showState(2)"
                 errWindow.innerScript(Me, script, "JavaScript", "showMsgClientScript", True, 1)
             ElseIf lId <> 0 Then
                 obj.GetAllInRole(lId, "")

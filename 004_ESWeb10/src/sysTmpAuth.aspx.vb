@@ -103,7 +103,7 @@ Public Class sysTmpAuth
         addListToSelect(selFld, "read", mRm.GetString("S00801")) '读取
         addListToSelect(selFld, "print", mRm.GetString("S00437")) '打印
         addListToSelect(selFld, "savelocal", mRm.GetString("S00802")) '另存本地'
-        addListToSelect(selFld, "import", mRm.GetString("S00803")) '导入'
+        addListToSelect(selFld, "import", mRm.GetString("S00803")) '导出'
         selFld.SelectedIndex = 0
 
         addListToSelect(selReadScope, 0, mRm.GetString("S00433")) '全部

@@ -409,8 +409,8 @@ not_get_items:
             thisDataView = New DataView(thisDataTable)
             With g
                 CType(.Columns(1), System.Web.UI.WebControls.ButtonColumn).Text = Resources.res.S00086   '撤销
-                CType(.Columns(2), System.Web.UI.WebControls.ButtonColumn).Text = Resources.res.S00046   '细节
-                CType(.Columns(3), System.Web.UI.WebControls.HyperLinkColumn).Text = Resources.res.S00274 '执行
+                CType(.Columns(2), System.Web.UI.WebControls.ButtonColumn).Text = Resources.res.S00046   '处理
+                CType(.Columns(3), System.Web.UI.WebControls.HyperLinkColumn).Text = Resources.res.S00274 '流程进度
                 CType(.Columns(4), System.Web.UI.WebControls.ButtonColumn).Text = Resources.res.S00047   '打开
                 Call DataStyleSet(g)
                 .DataSource = thisDataView

@@ -3,8 +3,8 @@
 <html>
 <head><meta charset="utf-8" /><title>查询</title><link rel="stylesheet" href="../css/site.css" /></head>
 <body>
+  <h3><%: a_sRptName %></h3>
   <form id="Form1" runat="server">
-    <h3><%# a_sRptName %></h3>
     <asp:LinkButton ID="btnGotoCond" runat="server" Text="条件" />
     <span id="export" runat="server"><a href="exportView.aspx" target="_blank">导出</a></span>
     <asp:Label ID="lbl1" runat="server" />
@@ -18,7 +18,6 @@
       第 <asp:Label ID="lblCurPage" runat="server" />/<asp:Label ID="lblPageNum" runat="server" /> 页
       <asp:TextBox ID="txtCurPage" runat="server" Columns="3" /><asp:Button ID="btnGo" runat="server" Text="转到" />
     </div>
-    <asp:HiddenField ID="hidEportPara" runat="server" />
   </form>
 </body>
 </html>

@@ -9,9 +9,9 @@
   <script type="text/javascript">
     function $(id) { return document.getElementById(id); }
     function whenReady(fn) { if (document.readyState == 'loading') document.addEventListener('DOMContentLoaded', fn); else fn(); }
-    // Shows tab n (1 name and departments, 2 superior role, 3 users).
+    // Shows page n: 1 name and departments, 2 the superior role and the users (tab2 and tab3).
     function showState(n) {
-      whenReady(function () { for (var i = 1; i <= 3; i++) $('tab' + i).style.display = i == n ? '' : 'none'; });
+      whenReady(function () { $('tab1').style.display = n == 1 ? '' : 'none'; $('tab2').style.display = $('tab3').style.display = n == 2 ? '' : 'none'; });
     }
     // The members listed now: hidAclUsers, else the grid's ids.
     function memberIds() {
@@ -52,7 +52,7 @@
 <body>
   <form id="Form1" runat="server">
     <div>
-      <a href="javascript:showState(1)">基本信息</a> | <a href="javascript:showState(2)">上级角色</a> | <a href="javascript:showState(3)">用户</a>
+      <a href="javascript:showState(1)">基本信息</a> | <a href="javascript:showState(2)">上级角色和用户</a>
     </div>
     <div id="tab1" runat="server">
       <table>

@@ -28,7 +28,13 @@
       <asp:TextBox ID="txtDesc" runat="server" Rows="3" Columns="50" />
     </div>
     <div id="tab2" runat="server">
-      <div id="divRoles" runat="server"><asp:DataGrid ID="grd" runat="server" /></div>
+      <div id="divRoles" runat="server"><asp:DataGrid ID="grd" runat="server" AutoGenerateColumns="false">
+        <Columns>
+          <asp:BoundColumn DataField="type" HeaderText="类型" />
+          <asp:BoundColumn DataField="name" HeaderText="名称" />
+          <asp:BoundColumn DataField="acl" HeaderText="权限" />
+        </Columns>
+      </asp:DataGrid></div>
     </div>
     <asp:Button ID="btnOk" runat="server" Text="确定" />
     <asp:Button ID="btnCancel" runat="server" Text="取消" />

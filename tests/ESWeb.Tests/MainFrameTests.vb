@@ -1,3 +1,4 @@
+Imports System.Linq
 Imports System.Text.RegularExpressions
 Imports Xunit
 
@@ -110,8 +111,16 @@ Public Class MainFrameTests
     Public Sub RegistrationRequestIsKeptOnce()
         Dim b As New Browser(mSite)
         Dim fields() As String = {"btnSubmit", "提交", "txtName", "赵六", "txtLogin", "zhaoliu", "txtPwd", "x", "txtDept", "销售部"}
-        Assert.Contains("注册申请已提交", b.Submit("main/userreq.aspx", "", fields))
-        Assert.Contains("alert('登录名 zhaoliu 已被使用。')", b.Submit("main/userreq.aspx", "", fields))
+        Dim done As String = b.Submit("main/userreq.aspx", "", fields)
+        Assert.Contains("注册申请已提交", done)
+        ' Tried again from the answer: refused, and the success text is gone.
+        Dim f As New List(Of String)
+        For Each m As Match In Regex.Matches(done, "<input type=""hidden"" name=""([^""]*)""[^>]*value=""([^""]*)""")
+            f.AddRange({m.Groups(1).Value, Net.WebUtility.HtmlDecode(m.Groups(2).Value)})
+        Next
+        Dim again As String = b.Post("main/userreq.aspx", f.Concat(fields).ToArray())
+        Assert.Contains("alert('登录名 zhaoliu 已被使用。')", again)
+        Assert.DoesNotContain("注册申请已提交", again)
         Assert.Contains("请输入姓名。", b.Submit("main/userreq.aspx", "", "btnSubmit", "提交", "txtLogin", "x"))
     End Sub
 

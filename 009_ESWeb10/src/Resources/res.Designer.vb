@@ -742,9 +742,63 @@ Namespace Resources
             End Get
         End Property
 
+        Public Shared ReadOnly Property S00322() As String
+            Get
+                Return ResourceManager.GetString("S00322", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00323() As String
+            Get
+                Return ResourceManager.GetString("S00323", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00324() As String
+            Get
+                Return ResourceManager.GetString("S00324", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00325() As String
+            Get
+                Return ResourceManager.GetString("S00325", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00326() As String
+            Get
+                Return ResourceManager.GetString("S00326", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00327() As String
+            Get
+                Return ResourceManager.GetString("S00327", resourceCulture)
+            End Get
+        End Property
+
         Public Shared ReadOnly Property S00328() As String
             Get
                 Return ResourceManager.GetString("S00328", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00329() As String
+            Get
+                Return ResourceManager.GetString("S00329", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00330() As String
+            Get
+                Return ResourceManager.GetString("S00330", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00331() As String
+            Get
+                Return ResourceManager.GetString("S00331", resourceCulture)
             End Get
         End Property
 
@@ -817,6 +871,12 @@ Namespace Resources
         Public Shared ReadOnly Property S00343() As String
             Get
                 Return ResourceManager.GetString("S00343", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00344() As String
+            Get
+                Return ResourceManager.GetString("S00344", resourceCulture)
             End Get
         End Property
 
