@@ -4,8 +4,6 @@
 <head>
   <meta charset="utf-8" /><title>导出</title><link rel="stylesheet" href="../css/site.css" />
   <script type="text/javascript">
-    // The record(s) and template this export is for.
-    var rcIds = '<%# HttpUtility.JavaScriptStringEncode(mRcIds) %>', formFlag = '<%# HttpUtility.JavaScriptStringEncode(mFormFlag) %>', kk = '<%# HttpUtility.JavaScriptStringEncode(mKK) %>';
     // Asks for the template's workbook file (the folder is remembered) and opens it.
     function doExport() {
       var msg = document.getElementById('message');

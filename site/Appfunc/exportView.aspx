@@ -23,8 +23,7 @@
 <body>
   <form id="Form1" runat="server">
     <table>
-      <tr><td><asp:RadioButton ID="rdoTxt" runat="server" GroupName="fmt" Text="文本文件" Checked="true" />
-        <asp:RadioButton ID="rdoXls" runat="server" GroupName="fmt" Text="Excel 文件" Enabled="false" /></td></tr>
+      <tr><td><asp:RadioButton ID="rdoTxt" runat="server" GroupName="fmt" Text="文本文件" Checked="true" /></td></tr>
       <tr><td><asp:RadioButton ID="rdoCurrentPage" runat="server" GroupName="rng" Text="当前页" Checked="true" />
         <asp:RadioButton ID="rdoAll" runat="server" GroupName="rng" Text="全部" /></td></tr>
       <tr><td>保存路径 <input type="text" id="txtPath" runat="server" /></td></tr>

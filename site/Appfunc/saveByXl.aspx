@@ -13,10 +13,6 @@
     </ol>
     <input type="hidden" id="txtConnId" runat="server" />
     <input type="hidden" id="txtUserId" runat="server" />
-    <input type="hidden" id="hidK" runat="server" />
-    <input type="hidden" id="hidBookXml" runat="server" />
-    <input type="hidden" id="hidFsXml" runat="server" />
-    <input type="hidden" id="hidUrl1" runat="server" />
   </form>
 </body>
 </html>
