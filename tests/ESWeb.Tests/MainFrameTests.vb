@@ -1,3 +1,4 @@
+Imports System.Linq
 Imports System.Text.RegularExpressions
 Imports Xunit
 
@@ -77,6 +78,26 @@ Public Class MainFrameTests
     End Sub
 
     <Fact>
+    Public Sub DoneListIsNarrowedByTheDatesOfItsCondition()
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
+        Dim all As String = b.Get("Appfunc/havedone.aspx?tid=1&repref=1")
+        Assert.Contains("main.aspx?repref=1&amp;rcId=RC0003&amp;wiId=WI0005&amp;aepUrl=../Appfunc/haveDone.aspx&amp;tid1=1&amp;isReadOnly=1", all)
+        Assert.Contains("wiId=WI0010", all)
+        Assert.Contains("/Appfunc/haveDone.aspx?ifHasCond=1", b.Submit("Appfunc/DoWiCond.aspx", "", "btnQry", "查询", "cond", "rboCond", "txtStartDate", "2026-12-14", "txtEndDate", "2026-12-14"))
+        Dim narrowed As String = b.Get("Appfunc/haveDone.aspx?ifHasCond=1")
+        Assert.Contains("wiId=WI0010", narrowed)
+        Assert.DoesNotContain("wiId=WI0005", narrowed)
+    End Sub
+
+    <Fact>
+    Public Sub WorkInProgressIsListedWhereTheToDoListSendsTheUser()
+        Dim b As Browser = mSite.SignIn("admin", "admin")
+        Assert.Contains("window.parent.main.location.href='../Appfunc/Doing.aspx'", b.Get("main/todolist.aspx"))
+        Assert.Contains("procstatetree.aspx?wiId=WI0009", b.Get("Appfunc/Doing.aspx"))
+        Assert.Contains("procstatetree.aspx?wiId=WI0009", b.Get("Appfunc/doing.aspx"))
+    End Sub
+
+    <Fact>
     Public Sub ADeputyWorksForTheUserWhoNamedHim()
         Dim b As Browser = mSite.SignIn("lisi", "123456")
         Assert.Contains("<option value=""2"">张三</option>", b.Get("main/selectReplacer.aspx"))
@@ -90,8 +111,16 @@ Public Class MainFrameTests
     Public Sub RegistrationRequestIsKeptOnce()
         Dim b As New Browser(mSite)
         Dim fields() As String = {"btnSubmit", "提交", "txtName", "赵六", "txtLogin", "zhaoliu", "txtPwd", "x", "txtDept", "销售部"}
-        Assert.Contains("注册申请已提交", b.Submit("main/userreq.aspx", "", fields))
-        Assert.Contains("alert('登录名 zhaoliu 已被使用。')", b.Submit("main/userreq.aspx", "", fields))
+        Dim done As String = b.Submit("main/userreq.aspx", "", fields)
+        Assert.Contains("注册申请已提交", done)
+        ' Tried again from the answer: refused, and the success text is gone.
+        Dim f As New List(Of String)
+        For Each m As Match In Regex.Matches(done, "<input type=""hidden"" name=""([^""]*)""[^>]*value=""([^""]*)""")
+            f.AddRange({m.Groups(1).Value, Net.WebUtility.HtmlDecode(m.Groups(2).Value)})
+        Next
+        Dim again As String = b.Post("main/userreq.aspx", f.Concat(fields).ToArray())
+        Assert.Contains("alert('登录名 zhaoliu 已被使用。')", again)
+        Assert.DoesNotContain("注册申请已提交", again)
         Assert.Contains("请输入姓名。", b.Submit("main/userreq.aspx", "", "btnSubmit", "提交", "txtLogin", "x"))
     End Sub
 
