@@ -126,9 +126,9 @@ Partial Public Class ESM
         Return True
     End Function
 
-    ''' <summary>Whether a user may write records of a template (a right of the user or of every user).</summary>
+    ''' <summary>Whether a user has the right acl (write: update) on records of a template (ESTmpAci.OfUser).</summary>
     Public Function GetTmpAcl_withUser(ByVal rtId As String, ByVal userId As Integer, ByVal acl As Enum_TmpAcl) As Boolean
-        Return CInt(Store.Scalar("select count(*) from tmpAcl where rtId = @p0 and userId in (0, @p1)", rtId, userId)) > 0
+        Return acl = Enum_TmpAcl.esAcl_Write AndAlso ESTmpAci.OfUser(rtId, userId).u
     End Function
 
     ''' <summary>

@@ -50,18 +50,30 @@ Partial Public Class ESMenu
         Return If(CInt(Store.Scalar("select count(*) from xlFields where grp > 0 and tId in (select id from xlTables where rtId = @p0)", rtId)) > 0, 1, 0)
     End Function
 
-    ''' <summary>The templates the user fills in (itmType TRW: new records, read, write).</summary>
+    ''' <summary>
+    ''' The templates the user has rights on (ESTmpAci.OfUser), itmType by those rights: TRWC or TW
+    ''' with the create right (TW without read or write), else TRW (write) or TR (read); then the
+    ''' saved query views, itmType V.
+    ''' </summary>
     Public Function GetAll(ByVal userId As Integer, ByVal replacerId As Integer, ByVal b3 As Boolean, ByVal p4 As Object) As Boolean
         mItems.Clear()
         For Each r As DataRow In Store.Query("select rtId, name, classId from tmps order by classId, name").Rows
-            mItems.Add(New CESType_ESMenuItem With {.Id = CStr(r("rtId")), .Name = CStr(r("name")), .menuPath = ClassPath(r("classId")), .itmType = "TRW", .hasGrp = HasGrp(r("rtId"))})
+            Dim a As ESTmpAci = ESTmpAci.OfUser(CStr(r("rtId")), userId)
+            If Not (a.r OrElse a.u OrElse a.c) Then Continue For
+            Dim flag As String = If(a.c, If(a.r OrElse a.u, "TRWC", "TW"), If(a.u, "TRW", "TR"))
+            mItems.Add(New CESType_ESMenuItem With {.Id = CStr(r("rtId")), .Name = CStr(r("name")), .menuPath = ClassPath(r("classId")), .itmType = flag, .hasGrp = HasGrp(r("rtId"))})
+        Next
+        For Each q As DataRow In Store.Query("select id, name, grpCols from qrys order by id").Rows
+            mItems.Add(New CESType_ESMenuItem With {.Id = CStr(q("id")), .Name = CStr(q("name")), .menuPath = "", .itmType = "V", .hasGrp = If(CStr(q("grpCols")) = "", 0, 1)})
         Next
         Return True
     End Function
 
     ''' <summary>
     ''' The user's work items grouped by template: one entry for those waiting, one for those done.
-    ''' filter: "no" leaves the done ones out, "from,to" keeps those done in that time.
+    ''' filter: "no" leaves the done ones out, "from,to" keeps those done in that time. tid (a table id,
+    ''' 0 for all) keeps its template's; agentId (the deputy working for userId, 0 for none) keeps the
+    ''' templates userId has given that deputy (sphere 1: all, else tmpIds).
     ''' </summary>
     Public Function GetWiTree(ByVal userId As Integer, ByVal state As CESEnum_wiState, ByVal p3 As Object, ByVal agentId As Object,
             ByVal tid As Integer, Optional ByVal filter As String = "") As Boolean
@@ -73,7 +85,9 @@ Partial Public Class ESMenu
         Dim t As DataTable = Store.Query("select c.rtId, t.name, t.classId, coalesce((select min(x.id) from xlTables x where x.rtId = c.rtId), 0) as tId," &
             " case when w.state = 2 then 2 when w.state = 1 then 1 else 0 end as menu from workItems w join cases c on c.rcId = w.rcId join tmps t on t.rtId = c.rtId" &
             " where w.userId = @p0 and (w.state = 1 and @p3 = 1 or @p3 <> 1 and (w.state = 0 or (w.state = 2 and @p1 <> 'no' and (@p1 = '' or w.comDate between @p1 and @p2))))" &
-            " group by c.rtId, menu order by menu, t.name", userId, f(0), f(1), CInt(state))
+            " and (@p4 = 0 or c.rtId = (select x.rtId from xlTables x where x.id = @p4)) and (@p5 = 0 or exists (select 1 from agents a where a.clientId = w.userId" &
+            " and a.agentUserId = @p5 and (a.sphere = 1 or instr(',' || a.tmpIds || ',', ',' || c.rtId || ',') > 0)))" &
+            " group by c.rtId, menu order by menu, t.name", userId, f(0), f(1), CInt(state), tid, CLng(If(agentId, 0)))
         For Each r As DataRow In t.Rows
             mItems.Add(New CESType_ESMenuItem With {.Id = r("rtId") & "/" & r("tId") & "-" & r("menu"), .Name = CStr(r("name")),
                        .menuPath = ClassPath(r("classId")), .menu = CInt(r("menu")), .hasGrp = HasGrp(r("rtId"))})

@@ -1,7 +1,7 @@
 ' Stand-in for ESCore's template files and lists as the download, export and left-frame pages read
 ' them: the template's workbook file (ESTmp.GetTmpFile, written with ClosedXML from the template's
 ' sheet XML), the downloadable templates (ESTmps filter, Prop.canDownLoad), the export rights
-' (ESxlTables.canExportRep, table tmpAcl), the group values of a template's records
+' (ESxlTables.canExportRep), the group values of a template's records
 ' (ESxlTable.GetGrpTree) and a view's fields (ESQry.fld); from the server stand-in's store.
 Imports ESCommon
 
@@ -57,11 +57,11 @@ Partial Public Class ESTmp
 End Class
 
 Partial Public Class ESxlTables
-    ''' <summary>The user's rights on template rtId: the user's own tmpAcl row, else the row for every user (0).</summary>
+    ''' <summary>The user's export and print rights on template rtId (ESTmpAci.OfUser).</summary>
     Public Function canExportRep(ByVal userId As Object, ByVal rtId As String, ByRef canExport As Boolean, ByRef canPrint As Boolean, ByVal b5 As Boolean) As Boolean
-        Dim t As DataTable = Store.Query("select canExport, canPrint from tmpAcl where rtId = @p0 and userId in (0, @p1) order by userId desc limit 1", rtId, CInt(Val(userId)))
-        canExport = t.Rows.Count > 0 AndAlso CInt(t.Rows(0)(0)) <> 0
-        canPrint = t.Rows.Count > 0 AndAlso CInt(t.Rows(0)(1)) <> 0
+        Dim a As ESTmpAci = ESTmpAci.OfUser(rtId, CInt(Val(userId)))
+        canExport = a.export
+        canPrint = a.prt
         Return True
     End Function
 End Class

@@ -49,6 +49,19 @@ Partial Public Class ESTmpAci
         a.fillBySuper = CInt(x("fillBySuper")) <> 0 : a.SelfUpd = CInt(x("selfUpd")) <> 0
         Return a
     End Function
+
+    ''' <summary>
+    ''' The rights of user userId on template rtId: those of his own entries and of his roles' entries,
+    ''' each within its departments (DeptScope 1: the user's department is one of DeptIds), joined.
+    ''' </summary>
+    Friend Shared Function OfUser(ByVal rtId As String, ByVal userId As Integer) As ESTmpAci
+        Dim x As DataRow = Store.Query("select ifnull(max(a.c), 0) as c, ifnull(max(a.u), 0) as u, ifnull(max(a.d), 0) as d, ifnull(max(a.r), 0) as r," &
+            " ifnull(max(a.prt), 0) as prt, ifnull(max(a.export), 0) as export from tmpAcls a join users s on s.id = @p1 where a.rtId = @p0" &
+            " and (a.authType = 1 and a.userId = s.id or a.authType <> 1 and a.roleId in (select roleId from userRoles where userId = s.id))" &
+            " and (a.deptScope = 0 or instr(',' || a.deptIds || ',', ',' || s.deptId || ',') > 0)", rtId, userId).Rows(0)
+        Return New ESTmpAci With {.c = CInt(x("c")) <> 0, .u = CInt(x("u")) <> 0, .d = CInt(x("d")) <> 0, .r = CInt(x("r")) <> 0,
+            .prt = CInt(x("prt")) <> 0, .export = CInt(x("export")) <> 0}
+    End Function
 End Class
 
 ''' <summary>The entries of a template's access list, 1-based.</summary>

@@ -56,12 +56,12 @@ Partial Public Class ESACMgr
         mState = state
     End Sub
 
-    ''' <summary>The rights of a user on a template (a row for the user, else for every user, userId 0).</summary>
+    ''' <summary>The export and print rights of a user on a template (ESTmpAci.OfUser).</summary>
     Public Function UserTmpAcl(ByVal userId As Integer, ByVal rtId As String, Optional ByRef canExport As Boolean = False,
             Optional ByRef canPrint As Boolean = False, Optional ByVal b5 As Boolean = False) As Boolean
-        Dim t As DataTable = Store.Query("select canExport, canPrint from tmpAcl where rtId = @p0 and userId in (0, @p1) order by userId desc", rtId, userId)
-        canExport = t.Rows.Count > 0 AndAlso CInt(t.Rows(0)("canExport")) <> 0
-        canPrint = t.Rows.Count > 0 AndAlso CInt(t.Rows(0)("canPrint")) <> 0
+        Dim a As ESTmpAci = ESTmpAci.OfUser(rtId, userId)
+        canExport = a.export
+        canPrint = a.prt
         Return True
     End Function
 End Class

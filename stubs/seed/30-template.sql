@@ -74,11 +74,9 @@ CREATE TABLE rules (ruleId INTEGER PRIMARY KEY, rtId TEXT NOT NULL, name TEXT NO
   wftId INTEGER NOT NULL DEFAULT 0, spec TEXT NOT NULL DEFAULT '');
 INSERT INTO rules VALUES (1, '1', '设置预算', 0, '0', 1, '预算[1', 0, '<sets><set i="12">{预算}</set></sets>');
 
--- Rights on a template (userId 0: every user) and workflow tasks.
-CREATE TABLE IF NOT EXISTS tmpAcl (rtId TEXT NOT NULL, userId INTEGER NOT NULL, canPrint INTEGER NOT NULL DEFAULT 1,
-  canExport INTEGER NOT NULL DEFAULT 1);
-INSERT INTO tmpAcl (rtId, userId, canPrint, canExport) VALUES ('1', 0, 1, 1);
-CREATE TABLE IF NOT EXISTS wfTasks (id INTEGER PRIMARY KEY, name TEXT NOT NULL, flag INTEGER NOT NULL DEFAULT 0,
+-- Workflow tasks.
+CREATE TABLE
+ IF NOT EXISTS wfTasks (id INTEGER PRIMARY KEY, name TEXT NOT NULL, flag INTEGER NOT NULL DEFAULT 0,
   canReturn INTEGER NOT NULL DEFAULT 0, saveCaption TEXT NOT NULL DEFAULT '');
 
 UPDATE tmps SET printProp = '<props><sheets><sh sh="1"><Prop PropName="WebPageHeader" PropValue1="费用报销单"/><Prop PropName="Orientation" PropValue1="1"/><Prop PropName="Margin" PropValue1="54|72|54|72"/></sh></sheets></props>',

@@ -31,9 +31,9 @@ ALTER TABLE users ADD COLUMN dftWin INTEGER NOT NULL DEFAULT 0;
 ALTER TABLE users ADD COLUMN dftRtId TEXT NOT NULL DEFAULT '';
 UPDATE users SET mgrId = 3 WHERE id = 4;
 
--- zhangsan has named lisi as deputy; a deputy's session works on behalf of the user in onBehalfOf.
+-- zhangsan has named lisi as deputy for all templates (sphere 1); a deputy's session works on behalf of the user in onBehalfOf.
 INSERT INTO agents (clientId, agentUserId, sphere, tmpIds, beginTime, dueTime, createTime, style, state) VALUES
-  (2, 3, 0, '', '2026-12-01 00:00:00', NULL, '2026-12-01 00:00:00', 0, 0);
+  (2, 3, 1, '', '2026-12-01 00:00:00', NULL, '2026-12-01 00:00:00', 0, 0);
 ALTER TABLE sessions ADD COLUMN onBehalfOf INTEGER;
 
 -- Requests to become a user (main/userreq.aspx), for the administrator to accept.

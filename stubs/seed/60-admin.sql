@@ -37,7 +37,9 @@ ALTER TABLE roles ADD COLUMN updUName TEXT;
 INSERT INTO roles (id, name, descr, builtIn, canAssign) VALUES (60, 'Dept Admin', '部门管理员', 1, 0), (61, '审计', '审计人员', 0, 1);
 INSERT INTO userRoles VALUES (61, 60);
 
--- Template rights: authType 1 a user, 2 a role.
+-- Template rights: authType 1 a user, 2 a role (within deptIds when deptScope is 1); c create, u update,
+-- d delete, r read, prt print, export. 财务 (zhangsan) and the administrator may do all; 销售 (lisi,
+-- wangwu) may read, write and print template 1 but neither start nor export its records.
 CREATE TABLE tmpAcls (authId INTEGER PRIMARY KEY AUTOINCREMENT, rtId TEXT NOT NULL, authType INTEGER NOT NULL,
   roleId INTEGER NOT NULL DEFAULT 0, roleName TEXT NOT NULL DEFAULT '', userId INTEGER NOT NULL DEFAULT 0,
   userName TEXT NOT NULL DEFAULT '', deptIds TEXT NOT NULL DEFAULT '', deptNames TEXT NOT NULL DEFAULT '',
@@ -47,7 +49,8 @@ CREATE TABLE tmpAcls (authId INTEGER PRIMARY KEY AUTOINCREMENT, rtId TEXT NOT NU
   partInProc INTEGER NOT NULL DEFAULT 0, fillBySub INTEGER NOT NULL DEFAULT 0, fillBySuper INTEGER NOT NULL DEFAULT 0,
   selfUpd INTEGER NOT NULL DEFAULT 0, fldsEditable TEXT NOT NULL DEFAULT '', fldsHidden TEXT NOT NULL DEFAULT '',
   byFlds TEXT NOT NULL DEFAULT '', expSpec TEXT NOT NULL DEFAULT '', expDesc TEXT NOT NULL DEFAULT '');
-INSERT INTO tmpAcls (rtId, authType, roleId, roleName, c, u, r, prt) VALUES ('1', 2, 1, '财务', 1, 1, 1, 1);
+INSERT INTO tmpAcls (rtId, authType, roleId, roleName, userId, userName, c, u, d, r, prt, export) VALUES
+  ('1', 2, 1, '财务', 0, '', 1, 1, 1, 1, 1, 1), ('1', 2, 2, '销售', 0, '', 0, 1, 0, 1, 1, 0), ('1', 1, 0, '', 1, '系统管理员', 1, 1, 1, 1, 1, 1);
 
 -- User-defined links and the roles (within departments) that may use them.
 CREATE TABLE outerLinks (id INTEGER PRIMARY KEY, name TEXT NOT NULL, url TEXT NOT NULL DEFAULT '', descr TEXT NOT NULL DEFAULT '',

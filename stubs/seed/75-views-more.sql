@@ -1,8 +1,7 @@
--- Seed of the pickers, downloads, export rights and the left frame's group trees (issue 8 pages).
+-- Seed of the pickers, downloads and the left frame's group trees (issue 8 pages).
 
--- Templates the users may download as a workbook; lisi may not export template 1.
+-- Templates the users may download as a workbook.
 ALTER TABLE tmps ADD COLUMN canDownLoad INTEGER NOT NULL DEFAULT 1;
-INSERT INTO tmpAcl (rtId, userId, canPrint, canExport) VALUES ('1', 3, 1, 0);
 INSERT INTO tmpClasses VALUES (81, '行政报表', 0);
 INSERT INTO tmps (rtId, name, classId, version, css) VALUES ('81', '差旅申请单', 81, 1,
   '<WebContent><bk><sh i="1" n="申请单" r1="1" c1="1" rn="3" cn="4"><cols><c i="1" w="80pt"/><c i="2" w="160pt"/></cols>
