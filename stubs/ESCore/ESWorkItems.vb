@@ -54,7 +54,8 @@ Partial Public Class ESWorkItems
     ''' </summary>
     Friend Shared Function Query(ByVal userId As Integer, ByVal state As CESEnum_wiState, ByVal state1 As CESEnum_wiState1,
             ByVal rtId As String, ByVal rcId As String, ByVal wiId As String, ByVal showFields As String, ByVal ordByFld As String,
-            ByVal ordBy As Integer, ByVal pageSize As Integer, ByVal pageIndex As Integer, ByRef totalCount As Integer) As IRecordset
+            ByVal ordBy As Integer, ByVal pageSize As Integer, ByVal pageIndex As Integer, ByRef totalCount As Integer,
+            Optional ByVal grpFilter As String = "", Optional ByVal cond As String = "") As IRecordset
         Dim sel As String = "w.rcId as _rcId, w.wiId as _wiId, w.state1 as _state1, w.isFirst as _first, w.dlDate as _dlDate"
         Dim names As New List(Of String)
         Dim order As String = "w.creDate, w.wiId"
@@ -72,14 +73,16 @@ Partial Public Class ESWorkItems
                 names.Add(name)
             Next
         End If
+        Dim args As New List(Of Object) From {userId, rtId, rcId, wiId, CInt(state1)}
         Dim where As String = " from workItems w join cases c on c.rcId = w.rcId left join users u on u.id = c.creBy" &
             " where w.userId = @p0 and (@p1 = '' or c.rtId = @p1) and (@p2 = '' or w.rcId = @p2) and (@p3 = '' or w.wiId = @p3)" &
             " and (@p4 < 0 or w.state1 = @p4) and w.state " &
-            If(state = CESEnum_wiState.wi_open_all, "in (0, 1)", If(state = CESEnum_wiState.All, ">= 0", "= " & CInt(state)))
-        totalCount = CInt(Store.Scalar("select count(*)" & where, userId, rtId, rcId, wiId, CInt(state1)))
+            If(state = CESEnum_wiState.wi_open_all, "in (0, 1)", If(state = CESEnum_wiState.All, ">= 0", "= " & CInt(state))) &
+            ESxlTable.CondSql(args, grpFilter, cond)
+        totalCount = CInt(Store.Scalar("select count(*)" & where, args.ToArray()))
         Dim page As String = ""
         If pageSize > 0 Then page = " limit " & pageSize & " offset " & (Math.Max(pageIndex, 1) - 1) * pageSize
-        Dim t As DataTable = Store.Query("select " & sel & where & " order by " & order & page, userId, rtId, rcId, wiId, CInt(state1))
+        Dim t As DataTable = Store.Query("select " & sel & where & " order by " & order & page, args.ToArray())
         For i As Integer = 0 To names.Count - 1
             If Not t.Columns.Contains(names(i)) Then t.Columns("c" & i).ColumnName = names(i)
         Next
@@ -92,8 +95,9 @@ Partial Public Class ESxlTable
 
     ''' <summary>
     ''' The records of this table's template that have work items of the user in the given states
-    ''' (a page of them; with rcId or wiId, that record or item). Work items belong to a record's
-    ''' first table; the other tables list none.
+    ''' (a page of them; with rcId or wiId, that record or item), of those whose fields match the
+    ''' conditions of grpFilter and cond (CondSql). Work items belong to a record's first table; the
+    ''' other tables list the rows of record rcId (none without it).
     ''' </summary>
     Public Function GetData(ByVal userId As Integer, Optional ByVal grpFilter As String = "", Optional ByVal rcId As String = "",
             Optional ByVal tid As Integer = 0, Optional ByVal pageSize As Integer = 0, Optional ByVal pageIndex As Integer = 1,
@@ -101,8 +105,32 @@ Partial Public Class ESxlTable
             Optional ByVal state1 As CESEnum_wiState1 = 0, Optional ByVal wiId As String = "", Optional ByRef titleCols As String = "",
             Optional ByVal ordByFld As String = "", Optional ByVal ordBy As Integer = 0, Optional ByRef totalCount As Integer = 0) As IRecordset
         Dim rtId As String = CStr(mRow("rtId"))
-        If state = CESEnum_wiState.wistateNothing Then Return Records(userId, rcId, showFields, ordByFld, ordBy, pageSize, pageIndex, totalCount)
-        If CInt(Store.Scalar("select min(id) from xlTables where rtId = @p0", rtId)) <> Id Then Return New IRecordset()
-        Return ESWorkItems.Query(userId, state, state1, rtId, If(rcId, ""), If(wiId, ""), showFields, ordByFld, ordBy, pageSize, pageIndex, totalCount)
+        If state = CESEnum_wiState.wistateNothing Then Return Records(userId, rcId, showFields, ordByFld, ordBy, pageSize, pageIndex, totalCount, grpFilter, cond)
+        If CInt(Store.Scalar("select min(id) from xlTables where rtId = @p0", rtId)) <> Id Then
+            Return If(String.IsNullOrEmpty(rcId), New IRecordset(), Records(userId, rcId, "", ordByFld, ordBy, 0, 1, totalCount))
+        End If
+        Return ESWorkItems.Query(userId, state, state1, rtId, If(rcId, ""), If(wiId, ""), showFields, ordByFld, ordBy, pageSize, pageIndex, totalCount, grpFilter, cond)
+    End Function
+
+    ''' <summary>
+    ''' The conditions of the conds XML of each spec (cond f = a field's name or "F" and its id, op, v) as
+    ''' SQL on the record c: each a match on that field's value, as ESQry.GetData does; values go to args.
+    ''' </summary>
+    Friend Shared Function CondSql(ByVal args As List(Of Object), ByVal ParamArray specs() As String) As String
+        Dim sql As String = ""
+        For Each spec As String In specs
+            If String.IsNullOrEmpty(spec) Then Continue For
+            Dim d As New Xml.XmlDocument
+            d.LoadXml(spec)
+            For Each c As Xml.XmlElement In d.SelectNodes("//cond")
+                Dim op As String = c.GetAttribute("op")
+                If Array.IndexOf(New String() {"=", "<>", ">", "<", ">=", "<=", "like"}, op) < 0 Then op = "="
+                sql &= " and exists (select 1 from caseData d join xlFields f on f.id = d.fldId join xlTables x on x.id = f.tId where d.rcId = c.rcId" &
+                       " and x.rtId = c.rtId and (f.name = @p" & args.Count & " or 'F' || f.id = @p" & args.Count & ") and d.v " & op & " @p" & (args.Count + 1) & ")"
+                args.Add(c.GetAttribute("f"))
+                args.Add(c.GetAttribute("v"))
+            Next
+        Next
+        Return sql
     End Function
 End Class

@@ -11,12 +11,14 @@ Partial Public Class ESxlTable
     ''' <summary>
     ''' Without rcId: the template's records, one page sorted by a shown column, with the key columns
     ''' (_rcId, _wiId = the user's last finished work item, _lockState, _lstFiller, _first, _upd, _del),
-    ''' the columns of showFields, and for "datatable" this table's fields of row 1. With rcId: the
-    ''' rows of this table in that record.
+    ''' the columns of showFields, and for "datatable" this table's fields of row 1, of the records
+    ''' that match grpFilter and cond (CondSql). With rcId: the rows of this table in that record.
+    ''' Number fields are number columns.
     ''' </summary>
     Private Function Records(ByVal userId As Integer, ByVal rcId As String, ByVal showFields As String, ByVal ordByFld As String,
-            ByVal ordBy As Integer, ByVal pageSize As Integer, ByVal pageIndex As Integer, ByRef totalCount As Integer) As IRecordset
-        Dim flds As DataTable = Store.Query("select id, name from xlFields where tId = @p0 order by id", Id)
+            ByVal ordBy As Integer, ByVal pageSize As Integer, ByVal pageIndex As Integer, ByRef totalCount As Integer,
+            Optional ByVal grpFilter As String = "", Optional ByVal cond As String = "") As IRecordset
+        Dim flds As DataTable = Store.Query("select id, name, bt from xlFields where tId = @p0 order by id", Id)
         Dim t As DataTable
         Dim fldRow As Integer = 1
         If rcId <> "" Then
@@ -35,9 +37,11 @@ Partial Public Class ESxlTable
                 sel &= ", " & expr & " as c" & names.Count
                 names.Add(If(c.GetAttribute("fldName") <> "", c.GetAttribute("fldName"), c.InnerText))
             Next
+            Dim args As New List(Of Object) From {CStr(mRow("rtId")), userId}
+            Dim where As String = CondSql(args, grpFilter, cond)
             t = Store.Query("select " & sel & " from cases c left join users cu on cu.id = c.creBy left join users uu on uu.id = c.updBy" &
                 " left join workItems w on w.wiId = (select wiId from workItems where rcId = c.rcId and userId = @p1 and state = 2 order by comDate desc limit 1)" &
-                " where c.rtId = @p0 order by c.rcId", CStr(mRow("rtId")), userId)
+                " where c.rtId = @p0" & where & " order by c.rcId", args.ToArray())
             For i As Integer = 0 To names.Count - 1
                 If names(i) <> "" AndAlso Not t.Columns.Contains(names(i)) Then t.Columns("c" & i).ColumnName = names(i)
             Next
@@ -46,10 +50,11 @@ Partial Public Class ESxlTable
         For Each f As DataRow In flds.Rows
             Dim col As String = CStr(f("name"))
             If t.Columns.Contains(col) Then Continue For
-            t.Columns.Add(col)
+            t.Columns.Add(col, If(CInt(f("bt")) = 1, GetType(Double), GetType(String)))
             For Each r As DataRow In t.Rows
-                r(col) = Store.Scalar("select v from caseData where rcId = @p0 and tId = @p1 and fldId = @p2 and rowNo = @p3",
-                                      r("_rcId"), Id, f("id"), If(fldRow = 0, r("_rowNum"), fldRow))
+                Dim v As Object = Store.Scalar("select v from caseData where rcId = @p0 and tId = @p1 and fldId = @p2 and rowNo = @p3",
+                                               r("_rcId"), Id, f("id"), If(fldRow = 0, r("_rowNum"), fldRow))
+                r(col) = If(CInt(f("bt")) = 1 AndAlso Not IsNumeric(v), DBNull.Value, v)
             Next
         Next
         totalCount = t.Rows.Count

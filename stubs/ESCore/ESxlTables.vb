@@ -75,9 +75,9 @@ Partial Public Class ESxlTables
         Return True
     End Function
 
-    ''' <summary>Keeps the tables the user may see of a template.</summary>
+    ''' <summary>The tables the user may see of a template (all of them), table tId (when given) first.</summary>
     Public Function setUserAuthData(ByVal rtId As String, ByVal userId As Integer, ByVal tId As Integer, ByVal b4 As Boolean) As Boolean
-        If tId > 0 Then mItems.RemoveAll(Function(t) t.Id <> tId)
+        If tId > 0 Then mItems = mItems.OrderBy(Function(t) If(t.Id = tId, 0, 1)).ToList()
         Return True
     End Function
 
