@@ -4,7 +4,8 @@ Imports System.Xml
 Partial Public Class ESM
     ''' <summary>
     ''' Writes the same field values (dataXml: Datas/Data with Id = field id, v = value) into the
-    ''' records rcIds and commits their work items wiIds (comma lists, pairwise).
+    ''' records rcIds and commits their work items wiIds (comma lists, pairwise), each passed on to
+    ''' its next task's users as a saved record's is (a work item of no task is only committed).
     ''' </summary>
     Public Function DealWis(ByVal rtId As Object, ByVal wiIds As Object, ByVal dataXml As String, ByVal rcIds As Object) As Boolean
         Dim wis() As String = Split(CStr(wiIds), ","), rcs() As String = Split(CStr(rcIds), ",")
@@ -25,7 +26,20 @@ Partial Public Class ESM
                     End If
                 Next
             End If
-            If Not CommitWorkItem(Nothing, rcs(i), "", "", wis(i)) Then Return False
+            Dim task As DataRow = TaskOf(wis(i))
+            If task Is Nothing Then
+                If Not CommitWorkItem(Nothing, rcs(i), "", "", wis(i)) Then Return False
+                Continue For
+            End If
+            Dim nextXml As String = "", nextWfts As String = ""
+            If Not CheckNextWfts("", CStr(task("rtId")), rcs(i), Nothing, CInt(task("id")), nextXml) Then Return False
+            If nextXml <> "" Then
+                Dim d As New XmlDocument
+                d.LoadXml(nextXml)
+                Dim n As XmlElement = CType(d.DocumentElement.FirstChild, XmlElement)
+                nextWfts = n.GetAttribute("Id") & "-" & n.GetAttribute("AssignedUsers")
+            End If
+            If Not AdvanceWorkItem(wis(i), rcs(i), nextWfts, False) Then Return False
         Next
         Return True
     End Function

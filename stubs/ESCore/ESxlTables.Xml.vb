@@ -45,6 +45,13 @@ Partial Public Class ESxlField
         End Get
     End Property
 
+    ''' <summary>The field must be filled in.</summary>
+    Public ReadOnly Property required() As Boolean
+        Get
+            Return CInt(mRow("required")) <> 0
+        End Get
+    End Property
+
     Public ReadOnly Property linkType() As Enum_LinkType
         Get
             Return CType(CInt(mRow("linkType")), Enum_LinkType)

@@ -65,7 +65,8 @@ Public Class MainFrameTests
         Dim b As Browser = mSite.SignIn("admin", "admin")
         Const url As String = "main/todoBatch.aspx?tid=1&rtid=1&swiIds=WI0008&srcIds=RC0002"
         Assert.Contains("备注：", b.Get(url))
-        Assert.Contains("window.parent.ReturnDeptsSet(true)", b.Submit(url, "", "btnOk", "确定", "chk14", "on", "txt14", "批量复核"))
+        Assert.Contains("window.parent.ReturnDeptsSet(true)", b.Submit(url, "", "btnOk", "确定", "chk14", "on", "txt14", "批量复核",
+                                                                       "chk1", "on", "txt1", "王五", "chk3", "on", "txt3", "2026-12-12"))
         Assert.DoesNotContain("请复核", b.Get("main/todolist.aspx"))
     End Sub
 
