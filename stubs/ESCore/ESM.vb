@@ -61,9 +61,13 @@ Partial Public Class ESAgentSet
         mState = state
     End Sub
 
-    ''' <summary>The users that have made userId their deputy, as "id|name|state" joined by commas.</summary>
+    ''' <summary>
+    ''' The users that have made userId their deputy for the present time (the period that
+    ''' ESSessions.OnBehalf applies), as "id|name|state" joined by commas.
+    ''' </summary>
     Public Function GetClients(ByVal userId As Integer, ByRef agentUsers As String) As Boolean
-        Dim t As DataTable = Store.Query("select u.id, u.name, a.state from agents a join users u on u.id = a.clientId where a.agentUserId = @p0 order by u.id", userId)
+        Dim t As DataTable = Store.Query("select u.id, u.name, a.state from agents a join users u on u.id = a.clientId where a.agentUserId = @p0" &
+            " and coalesce(a.beginTime, '') <= @p1 and (coalesce(a.dueTime, '') = '' or a.dueTime >= @p1) order by u.id", userId, Date.Now.ToString("yyyy-MM-dd HH:mm:ss"))
         Dim l As New List(Of String)
         For Each r As DataRow In t.Rows
             l.Add(r("id") & "|" & r("name") & "|" & r("state"))

@@ -69,11 +69,13 @@ Partial Public Class ESAgent
         loginstate.userLogin = CStr(u("login"))
         loginstate.userName = CStr(u("name"))
         loginstate.isAdmin = CInt(u("isAdmin")) <> 0
-        loginstate.isDeptAdmin = False
+        ' A department administrator (deptAdmins) is in charge of his department (the first, if several).
+        Dim charge As Object = Store.Scalar("select min(deptId) from deptAdmins where userId = @p0", u("id"))
+        loginstate.isDeptAdmin = charge IsNot Nothing AndAlso Not IsDBNull(charge)
         loginstate.isDesigner = loginstate.isAdmin
         loginstate.isNoticeAdmin = loginstate.isAdmin
         loginstate.isProcessAdmin = loginstate.isAdmin
-        loginstate.chargeDeptId = ""
+        loginstate.chargeDeptId = If(loginstate.isDeptAdmin, CStr(charge), "")
         loginstate.edition = CESEnum_Edition.Standard
         bChgPwd = CInt(u("mustChgPwd")) <> 0
         bOTP_Auth = CInt(u("useOtp")) <> 0

@@ -124,7 +124,10 @@ Partial Public Class ESDepts
         mState = m_state
     End Sub
 
-    ''' <summary>kind: 0 internal departments, 1 outer units, -1 both; rootDeptId: that department and those below it ("" all).</summary>
+    ''' <summary>
+    ''' kind: 0 internal departments, 1 outer units, -1 both; rootDeptId: that department, as a top one
+    ''' (superId 0, the trees of the callers start there), and those below it ("" all).
+    ''' </summary>
     Public Function GetAll(ByVal kind As Integer, ByVal rootDeptId As String) As Boolean
         mItems.Clear()
         Dim t As DataTable = Store.Query("select * from depts where @p0 = -1 or isOuter = @p0 order by id", kind)
@@ -136,6 +139,7 @@ Partial Public Class ESDepts
         For Each r As DataRow In t.Rows
             If If(rootDeptId, "") = "" AndAlso t.Select("id = " & CInt(r("parentId"))).Length = 0 OrElse CStr(r("id")) = rootDeptId Then AddTree(r, kids)
         Next
+        If If(rootDeptId, "") <> "" AndAlso mItems.Count > 0 Then mItems(0).superId = 0
         Return True
     End Function
 

@@ -65,13 +65,18 @@ Partial Public Class ESUser
         End Get
     End Property
 
-    ''' <summary>Deletes the users of a comma list, built-in ones aside; done receives the ids deleted.</summary>
+    ''' <summary>
+    ''' Deletes the users of a comma list, built-in ones aside, with their roles, departments, deputies
+    ''' (both ways) and grid style; done receives the ids deleted.
+    ''' </summary>
     Public Function Delete_n(ByVal ids As String, ByRef done As String) As Boolean
         Dim l As New List(Of String)
         For Each id As String In Split(ids, ",")
             If IsNumeric(id) AndAlso Store.Exec("delete from users where id = @p0 and builtIn = 0", CInt(id)) > 0 Then
                 Store.Exec("delete from userRoles where userId = @p0", CInt(id))
                 Store.Exec("delete from deptAdmins where userId = @p0", CInt(id))
+                Store.Exec("delete from agents where clientId = @p0 or agentUserId = @p0", CInt(id))
+                Store.Exec("delete from gridStyles where userId = @p0", CInt(id))
                 l.Add(id)
             End If
         Next
