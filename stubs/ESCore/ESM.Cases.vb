@@ -107,19 +107,21 @@ Partial Public Class ESM
 
     ''' <summary>
     ''' Opens record rcId (or the record of work item wiId) into the local tables under a new key kk.
-    ''' Unless read-only, the record is checked out to this user (refused while another has it).
+    ''' Unless read-only, the record is checked out to this user (refused while another has it, or while
+    ''' an administrator has locked it).
     ''' </summary>
     Public Function CaseOpen(ByRef rcId As String, ByVal wiId As String, ByVal isReadOnly As Boolean, ByRef s4 As String, ByRef rtId As String, ByRef s6 As String,
             ByRef b7 As Boolean, ByRef kk As String, ByRef wftId As Integer, ByRef wftName As String, ByRef piId As Object, ByRef sFieldsLocked As String,
             ByRef sYears As String, ByRef sFieldsChanged As String, ByRef wiIsTempSaved As Boolean, ByVal isFirst As Integer, ByRef logoutAfterCommit As Boolean,
             ByRef saveRetData As Boolean) As Boolean
         If String.IsNullOrEmpty(rcId) AndAlso wiId <> "" Then rcId = CStr(Store.Scalar("select rcId from workItems where wiId = @p0", wiId))
-        Dim t As DataTable = Store.Query("select c.rtId, c.lockedBy, ifnull(u.name, '') as name from cases c left join users u on u.id = c.lockedBy where c.rcId = @p0", rcId)
+        Dim t As DataTable = Store.Query("select c.rtId, c.lockedBy, c.lockState, ifnull(u.name, '') as name from cases c left join users u on u.id = c.lockedBy where c.rcId = @p0", rcId)
         If t.Rows.Count = 0 Then Return Fail("记录 " & rcId & " 不存在。")
         rtId = CStr(t.Rows(0)("rtId"))
         Dim task As DataRow = If(wiId <> "", TaskOf(wiId), Nothing)
         If task IsNot Nothing Then wftId = CInt(task("id")) : wftName = CStr(task("name"))
         If Not isReadOnly Then
+            If CInt(t.Rows(0)("lockState")) <> 0 Then Return Fail("记录 " & rcId & " 已被管理员锁定，不能修改。")
             If Not IsDBNull(t.Rows(0)("lockedBy")) AndAlso CStr(t.Rows(0)("lockedBy")) <> CStr(mState.userId) Then
                 Return Fail("记录 " & rcId & " 正由 " & CStr(t.Rows(0)("name")) & " 编辑。")
             End If
@@ -136,7 +138,8 @@ Partial Public Class ESM
 
     ''' <summary>
     ''' Saves the record kk of the local tables as record rcId (a new number when empty): its values
-    ''' replace the stored ones. updId receives the record number.
+    ''' replace the stored ones (refused while an administrator has locked the record). updId receives
+    ''' the record number.
     ''' </summary>
     Public Function CaseSave(ByVal kk As String, ByVal rtId As String, ByVal rcId As String, ByVal isNew As Boolean, ByVal wiId As String, ByVal wftId As Integer,
             ByVal wftName As String, ByVal saveTempWi As Boolean, ByVal userId As Integer, ByVal nextWfts As String, Optional ByVal p11 As Object = Nothing,
@@ -144,6 +147,7 @@ Partial Public Class ESM
             Optional ByRef updId As String = "", Optional ByVal p16 As Object = Nothing) As Boolean
         If userId = 0 Then userId = CInt(mState.userId)
         If String.IsNullOrEmpty(rcId) Then rcId = NextRcId()
+        If CInt(If(Store.Scalar("select lockState from cases where rcId = @p0", rcId), 0)) <> 0 Then Return Fail("记录 " & rcId & " 已被管理员锁定，不能修改。")
         Dim now As String = Date.Now.ToString("yyyy-MM-dd HH:mm:ss")
         Using cn As SqliteConnection = Store.Open(), tr As SqliteTransaction = cn.BeginTransaction()
             Dim run = Sub(sql As String, args() As Object)
