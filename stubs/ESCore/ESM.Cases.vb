@@ -80,6 +80,7 @@ Partial Public Class ESM
     ''' <summary>
     ''' Starts a new record of template rtId: gives it a record number and a key (kk), and fills the
     ''' fields that take the record's own properties (user, date); their ids go to sFieldsChanged.
+    ''' A template with tasks gives the user a work item of its first task (listed once the record is saved).
     ''' </summary>
     Public Function CaseNew(ByVal rtId As String, ByRef s2 As String, ByRef rcId As String, ByRef wiId As String, ByRef piId As Object, ByRef wftId As Integer,
             ByRef wftName As String, ByRef kk As String, ByRef sFieldsLocked As String, ByRef sYears As String, ByRef sFieldsChanged As String,
@@ -92,6 +93,11 @@ Partial Public Class ESM
         wiId = ""
         wftId = 0
         wftName = ""
+        Dim first As DataTable = Store.Query("select id, name from wfTasks where rtId = @p0 order by seq limit 1", rtId)
+        If first.Rows.Count > 0 Then
+            wftId = CInt(first.Rows(0)("id")) : wftName = CStr(first.Rows(0)("name"))
+            wiId = NewWorkItem(rcId, CStr(userId), wftName, CStr(Store.Scalar("select name from tmps where rtId = @p0", rtId)))
+        End If
         For Each f As DataRow In Store.Query("select f.id, f.tId, f.fillProp from xlFields f join xlTables t on t.id = f.tId where t.rtId = @p0 and f.fillProp <> ''", rtId).Rows
             Dim v As String = ""
             Select Case CStr(f("fillProp"))
@@ -130,13 +136,15 @@ Partial Public Class ESM
         For Each d As DataRow In Store.Query("select tId, rowNo, fldId, v from caseData where rcId = @p0 order by tId, rowNo", rcId).Rows
             SetLocal(d("tId"), kk, CInt(d("rowNo")), d("fldId"), CStr(d("v")))
         Next
+        OpenFiles(rcId, kk)
         LoadOps(rtId, kk)
         Return True
     End Function
 
     ''' <summary>
     ''' Saves the record kk of the local tables as record rcId (a new number when empty): its values
-    ''' replace the stored ones. updId receives the record number.
+    ''' replace the stored ones, once the send-on is checked. updId receives the record number when the
+    ''' record was saved before (a new record's first save leaves it empty).
     ''' </summary>
     Public Function CaseSave(ByVal kk As String, ByVal rtId As String, ByVal rcId As String, ByVal isNew As Boolean, ByVal wiId As String, ByVal wftId As Integer,
             ByVal wftName As String, ByVal saveTempWi As Boolean, ByVal userId As Integer, ByVal nextWfts As String, Optional ByVal p11 As Object = Nothing,
@@ -144,6 +152,7 @@ Partial Public Class ESM
             Optional ByRef updId As String = "", Optional ByVal p16 As Object = Nothing) As Boolean
         If userId = 0 Then userId = CInt(mState.userId)
         If String.IsNullOrEmpty(rcId) Then rcId = NextRcId()
+        If Not CheckSendOn(wiId, nextWfts, saveTempWi) Then Return False
         Dim now As String = Date.Now.ToString("yyyy-MM-dd HH:mm:ss")
         Using cn As SqliteConnection = Store.Open(), tr As SqliteTransaction = cn.BeginTransaction()
             Dim run = Sub(sql As String, args() As Object)
@@ -170,10 +179,11 @@ Partial Public Class ESM
                     Next
                 Next
             Next
+            SaveFiles(AddressOf run.Invoke, kk, rcId)
             tr.Commit()
         End Using
         If Not AdvanceWorkItem(wiId, rcId, nextWfts, saveTempWi) Then Return False
-        updId = rcId
+        If Not isNew Then updId = rcId
         result = rcId
         Return True
     End Function

@@ -57,8 +57,24 @@ Partial Public Class ESM
     End Function
 
     ''' <summary>
-    ''' After a save: the work item wiId is done and each next task "tId-user,user|..." gets a work item
-    ''' a user. A draft (saveTempWi) leaves the work item as it is.
+    ''' Before a save: each next task "tId-user,user|..." of the send-on must be a task and name its users.
+    ''' A draft (saveTempWi) or a record without a work item sends nothing on.
+    ''' </summary>
+    Private Function CheckSendOn(ByVal wiId As String, ByVal nextWfts As String, ByVal saveTempWi As Boolean) As Boolean
+        If String.IsNullOrEmpty(wiId) OrElse saveTempWi Then Return True
+        For Each part As String In Split(If(nextWfts, ""), "|")
+            Dim i As Integer = part.IndexOf("-"c)
+            If i < 0 Then Continue For
+            Dim tName As Object = Store.Scalar("select name from wfTasks where id = @p0", part.Substring(0, i))
+            If tName Is Nothing Then Return Fail("流程节点 " & part.Substring(0, i) & " 不存在。")
+            If part.Substring(i + 1).Trim() = "" Then Return Fail("请为流程节点 " & CStr(tName) & " 选择处理人。")
+        Next
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' After a save (its send-on checked first by CheckSendOn): the work item wiId is done and each next
+    ''' task "tId-user,user|..." gets a work item a user. A draft (saveTempWi) leaves the work item as it is.
     ''' </summary>
     Private Function AdvanceWorkItem(ByVal wiId As String, ByVal rcId As String, ByVal nextWfts As String, ByVal saveTempWi As Boolean) As Boolean
         If String.IsNullOrEmpty(wiId) OrElse saveTempWi Then Return True
@@ -67,9 +83,7 @@ Partial Public Class ESM
             Dim i As Integer = part.IndexOf("-"c)
             If i < 0 Then Continue For
             Dim tName As Object = Store.Scalar("select name from wfTasks where id = @p0", part.Substring(0, i))
-            If tName Is Nothing Then Return Fail("流程节点 " & part.Substring(0, i) & " 不存在。")
             Dim users As String = part.Substring(i + 1).Trim()
-            If users = "" Then Return Fail("请为流程节点 " & CStr(tName) & " 选择处理人。")
             For Each u As String In users.Split(","c)
                 NewWorkItem(rcId, u.Trim(), CStr(tName), desc)
             Next

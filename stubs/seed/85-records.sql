@@ -25,3 +25,11 @@ INSERT INTO caseData (rcId, tId, rowNo, fldId, v) SELECT * FROM (VALUES
   ('RC0003', 1, 1, 11, '1200'))
 AS x WHERE NOT EXISTS (SELECT 1 FROM caseData c WHERE c.rcId = x.column1 AND c.tId = x.column2 AND c.rowNo = x.column3
   AND c.fldId = x.column4);
+
+-- The pictures and files put into a record's cells (the session's case_pic / case_link rows, tb):
+-- sh 1-based sheet, r and c the cell, path the file under the site's chart folder, display its name.
+CREATE TABLE caseFiles (rcId TEXT NOT NULL, tb TEXT NOT NULL, no TEXT, state INTEGER, name TEXT, type TEXT, path TEXT, rtfId TEXT,
+  sh INTEGER, r INTEGER, c INTEGER, display TEXT, fileName TEXT);
+
+-- A link: 报销人 opens (read-only) the first record of 费用报销单 of the same 报销人.
+UPDATE xlFields SET linkType = 1, linkRtId = '1', linkPara = '报销人=1', linkEditMode = 0 WHERE id = 1;

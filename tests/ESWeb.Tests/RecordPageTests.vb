@@ -38,15 +38,16 @@ Public Class RecordPageTests
         Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Dim page As String = b.Get("Appfunc/main.aspx?repref=1&aepUrl=rcFrame.aspx&flag=TRWC&isReadOnly=0")
         Assert.Contains("ES.ActiveBook.readonly = false;", page)
-        Assert.Contains("fid=""1"" bt=""2"">张三</td>", page)
+        Assert.Contains(">张三</a></td>", page)
         Dim k As String = Key(page)
         Edit(b, k, 3, 2, "出差")
         Edit(b, k, 5, 3, "2")
         Assert.Contains("{""txt"":""7.00"",""c"":5,""t"":0,""r"":8,""v"":""7""}", Edit(b, k, 5, 4, "3.5"))
         Assert.Equal("{\""isOk\"":true}", b.Post("requesturl/rtlverify.aspx?k=" & k, "data", "[]"))
-        Dim saved As String = b.Get(SaveUrl(page))
-        Dim rcId As String = Regex.Match(saved, "parent.handleSaveResponse\(""[^""]*"",""保存成功！"",""(\w+)""\)").Groups(1).Value
-        Assert.NotEqual("", rcId)
+        ' A new record's first save offers the next one (the template's promptNext).
+        Dim saved As String = b.Submit(SaveUrl(page), "btnSave", "GridUser$ctl01$txtUser", "3")
+        Assert.Matches("parent.handleSaveResponse\(""[^""]*"",""保存成功！\\u003cbr\\u003e是否继续新增？"","""",""main.aspx\?[^""]+""\)", saved)
+        Dim rcId As String = Regex.Match(page, "var sRcid_main = '(\w+)'").Groups(1).Value
         Dim again As String = b.Get("Appfunc/main.aspx?repref=1&rcId=" & rcId & "&flag=R")
         Assert.Contains("ES.ActiveBook.readonly = true;", again)
         Assert.Contains(">出差</td>", again)
@@ -118,5 +119,31 @@ Public Class RecordPageTests
         Assert.Contains("\""rc\"":", b.Post("requesturl/getprintdata.aspx?k=" & k, "data", "[]", "options", "0,0,1", "activesheet", "0"))
         Assert.Equal("{""isOk"":true}", b.Post("requesturl/common.aspx?k=" & k, "opType", "flush", "data", "[{""t"":0,""r"":3,""c"":2,""v"":""x""}]"))
         Assert.Contains("{""wi"":[{""wiId"":""WI0001"",""tName"":""填报"",""userName"":""李四""", b.Get("requesturl/procstatetree.aspx?wiId=WI0002"))
+    End Sub
+
+    <Fact>
+    Public Sub NewRecordEntersItsWorkflowAndARefusedSendOnSavesNothing()
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
+        Dim page As String = b.Get("Appfunc/main.aspx?repref=1&aepUrl=rcFrame.aspx&flag=TRWC&isReadOnly=0")
+        Dim wiId As String = Regex.Match(SaveUrl(page), "wiId=(WI\d+)").Groups(1).Value
+        Assert.Contains("<td>部门审批</td>", b.Get(SaveUrl(page)))
+        Edit(b, Key(page), 3, 2, "未送出的事由")
+        Assert.Contains("errMessage=请为流程节点 部门审批 选择处理人。", WebUtility.UrlDecode(b.Submit(SaveUrl(page), "btnSave")))
+        Dim rcId As String = Regex.Match(page, "var sRcid_main = '(\w+)'").Groups(1).Value
+        Assert.DoesNotContain("未送出的事由", b.Get("Appfunc/main.aspx?repref=1&rcId=" & rcId & "&flag=R"))
+        Assert.Contains("保存成功", b.Submit(SaveUrl(page), "btnSave", "GridUser$ctl01$txtUser", "3"))
+        Assert.Contains("""tName"":""部门审批"",""userName"":""李四""", b.Get("requesturl/procstatetree.aspx?wiId=" & wiId))
+    End Sub
+
+    <Fact>
+    Public Sub LinkedFieldOpensTheLinkedRecord()
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
+        Dim page As String = b.Get("Appfunc/main.aspx?repref=1&rcId=RC0004&flag=R")
+        Dim k As String = Key(page)
+        Assert.Contains("GotoLink(1,2,2,'" & k & "');"">张三</a>", page)
+        Dim linked As String = b.Get("requesturl/openLink.aspx?k=" & k & "&fld=1&r=2&c=2")
+        Assert.Matches("action=""/Appfunc/main\.aspx\?repref=1&amp;rcId=\w+&amp;flag=R&amp;", linked)
+        Assert.Contains(">张三</a></td>", linked)
+        Assert.Contains("errMessage=未指定链接位置。", WebUtility.UrlDecode(b.Get("requesturl/openLink.aspx?k=" & k & "&fld=1")))
     End Sub
 End Class

@@ -172,9 +172,40 @@ Public Class WorkbookTests
         book.delRC("r", 2, 5, Nothing, 0, 5, 3)
         Assert.Equal(11, book.ArrV(0).Count)
         Assert.Equal("7", book.moTsNode.SelectSingleNode("t[@i=2]/f[@i=7]/@r2").Value)
-        Assert.True(book.NeedCalFormulas)
-        book.CalFormulas()
         Assert.Equal("3", Cell(book, 5, 3)("v"))
         Assert.Equal("23", Cell(book, 8, 5)("v"))
+        ' The row of a field deleted whole takes the field along (事由 does not move onto the next row).
+        book.delRC("r", 1, 3, Nothing, 0, 3, 2)
+        Assert.Null(book.moTsNode.SelectSingleNode("t/f[@i=4]"))
+    End Sub
+
+    <Fact>
+    Public Sub EditedCellShowsItsNewTextOnRedrawAndInPrint()
+        Dim book As BaseBook = Open(qty:={"2"}, price:={"50"})
+        inc.mainfunc.joinClnArrV(book.moArrV, "[{""t"":0,""r"":5,""c"":4,""v"":""60""}]")
+        book.MakeArrv_PreRender()
+        Assert.Equal("60.00", Cell(book, 5, 4)("txt"))
+        inc.mainfunc.joinClnArrV(book.moArrV, "[{""t"":0,""r"":5,""c"":4,""v"":""70""}]")
+        Dim hasErr As Boolean
+        Assert.Contains("v=""70"" txt=""70.00""", book.makeRcXml(Nothing, False, False, False, hasErr))
+    End Sub
+
+    <Fact>
+    Public Sub FilesAndPicturesStayWithTheRecord()
+        Dim book As BaseBook = Open()
+        Dim p As BookProp = book.BookProp
+        ' As Appfunc/FileUpload.aspx puts a picture into 事由 and a file into 备注.
+        For Each f As String() In {New String() {"case_pic", "3", "C:\site\chart\a1_p.png", Nothing}, New String() {"case_link", "10", "/site/chart/a2_报告.pdf", "报告.pdf"}}
+            Dim cmd As Mono.Data.Sqlite.SqliteCommand = mConn.conn.NewCommand("insert into " & f(0) & " (kk, sh, r, c, path, display) values (@p0, 1, @p1, 2, @p2, @p3)")
+            cmd.Parameters.AddWithValue("@p0", p.kk) : cmd.Parameters.AddWithValue("@p1", f(1)) : cmd.Parameters.AddWithValue("@p2", f(2)) : cmd.Parameters.AddWithValue("@p3", f(3))
+            cmd.ExecuteNonQuery()
+        Next
+        Dim esm As New ESCore.ESM
+        esm.connect(mConn.m_state, mConn.conn)
+        Assert.True(book.xl_2_localDb() AndAlso esm.CaseSave(p.kk, p.RtId, p.RcId, p.IsNew, p.WiId, p.wftId, p.wftName, False, 0, ""), esm.errDescription)
+
+        Dim again As BaseBook = Open(rcId:=p.RcId)
+        Assert.Equal({CInt(editType.Image), "a1_p.png", "a1_p.png"}, {Cell(again, 3, 2)("bt"), Cell(again, 3, 2)("src"), Cell(again, 3, 2)("v")})
+        Assert.Equal({CInt(editType.Link), "../chart/a2_报告.pdf", "报告.pdf"}, {Cell(again, 10, 2)("bt"), Cell(again, 10, 2)("src"), Cell(again, 10, 2)("txt")})
     End Sub
 End Class

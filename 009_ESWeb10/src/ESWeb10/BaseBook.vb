@@ -62,6 +62,7 @@ Public Class BaseBook
         moArrV = makeArrV_()
         moSheetInfo = makeSheetInfo_()
         showDataOnOpenCase_(Not bShowData)
+        showFilesOnOpenCase_()
         For Each rc As XmlElement In moFsRoot.SelectNodes("fm/rcs/rc[@deep]")
             queueBlock_(rc)
         Next
@@ -207,6 +208,7 @@ Public Class BaseBook
                     Dim h As Hashtable = sheet(r)(c)
                     h("fid") = f.GetAttribute("i")
                     h("bt") = intAtt(f, "bt")
+                    If ("," & BookProp.LinkFlds & ",").Contains("," & f.GetAttribute("i") & ",") Then h("link") = f.GetAttribute("i")
                     If Not h.ContainsKey("s") Then h("s") = intAtt(f, "s")
                     If f.GetAttribute("xl") <> "" Then h("css") = f.GetAttribute("xl")
                 Next
@@ -312,6 +314,29 @@ Public Class BaseBook
         Next
     End Sub
 
+    ''' <summary>
+    ''' 把本地库中表单 kk 的图片（case_pic）和文件（case_link，网址除外）放入其单元格（sh 1 起，r、c 为 ArrV 的行列）：
+    ''' 图片 bt 为 editType.Image、src 为 chart 目录中的文件名，文件 bt 为 editType.Link、src 为 "../chart/" 加文件名；
+    ''' v、txt 为图片的文件名或文件的显示名。
+    ''' </summary>
+    Private Sub showFilesOnOpenCase_()
+        For Each tb As String In {"case_pic", "case_link"}
+            Dim rows As New DataTable
+            Using cmd As Mono.Data.Sqlite.SqliteCommand = localCmd_("select * from " & tb & " where kk = @p0 and ifnull(path, '') <> ''", BookProp.kk),
+                    rd As Mono.Data.Sqlite.SqliteDataReader = cmd.ExecuteReader()
+                rows.Load(rd)
+            End Using
+            For Each row As DataRow In rows.Rows
+                Dim h As Hashtable = mArrV(CInt(row("sh")) - 1)(CInt(row("r")))(CInt(row("c")))
+                Dim f As String = CStr(row("path")).Substring(CStr(row("path")).LastIndexOfAny({"/"c, "\"c}) + 1)
+                h("bt") = If(tb = "case_pic", CInt(editType.Image), CInt(editType.Link))
+                h("src") = If(tb = "case_pic", f, "../chart/" & f)
+                h("v") = If(tb = "case_pic", f, CStr(row("display")))
+                h("txt") = h("v")
+            Next
+        Next
+    End Sub
+
     ''' <summary>把单元格中的数据写入本地库的表单 kk（表 T&lt;表号&gt;，每行（列）一条）</summary>
     Public Function xl_2_localDb() As Boolean
         Try
@@ -408,6 +433,7 @@ Public Class BaseBook
                         Dim r, c As Integer
                         fieldCell_(f, n, r, c)
                         Dim h As Hashtable = mArrV(intAtt(f, "sh") - 1)(r)(c)
+                        setCellV_(intAtt(f, "sh"), r, c, CStr(PubWeb.getProp(h, "v", "")))
                         Dim fe As XmlElement = re.AppendChild(doc.CreateElement("f"))
                         fe.SetAttribute("i", f.GetAttribute("i"))
                         fe.SetAttribute("s", f.GetAttribute("s"))
@@ -453,12 +479,12 @@ Public Class BaseBook
         Next
     End Sub
 
-    ''' <summary>页面输出前：补齐单元格的显示文字，更新各表页的行列数</summary>
+    ''' <summary>页面输出前：字段单元格的显示文字由其值重新得出，更新各表页的行列数</summary>
     Public Sub MakeArrv_PreRender()
         For i As Integer = 0 To mArrV.Count - 1
             For Each row As ArrayList In mArrV(i)
                 For Each h As Hashtable In row
-                    If h.ContainsKey("fid") AndAlso h.ContainsKey("v") AndAlso Not h.ContainsKey("txt") Then
+                    If h.ContainsKey("fid") AndAlso h.ContainsKey("v") Then
                         Dim txt As String = ""
                         moFormat.getValByStyle(CStr(h("fid")), CStr(h("v")), txt)
                         h("txt") = txt
@@ -496,6 +522,12 @@ Public Class BaseBook
             If e.HasAttribute(a1 & "_n") OrElse sheetOf_(e) <> sh Then Continue For
             Dim a As Long = CLng(e.GetAttribute(a1)), b As Long = If(e.HasAttribute(a2), CLng(e.GetAttribute(a2)), a)
             Dim nr() As Long = fRange(a, b)
+            If nr(1) < nr(0) Then
+                ' 整个删去的区域随之去掉：表格、字段、公式块，条件格式与数据有效性连同其区域
+                Dim gone As XmlElement = If(e.Name = "rng", e.ParentNode, e)
+                If e.Name = "t" OrElse e.Name = "f" OrElse e.Name = "rc" OrElse e.Name = "rng" Then gone.ParentNode.RemoveChild(gone) : Continue For
+                nr(1) = nr(0)
+            End If
             e.SetAttribute(a1, nr(0))
             If e.HasAttribute(a2) Then e.SetAttribute(a2, nr(1))
             If e.Name = "rc" OrElse e.Name = "rng" Then blocks(e) = {nr(0) - a, nr(1) - b}
@@ -562,7 +594,7 @@ Public Class BaseBook
     ''' <summary>
     ''' 在表格 tNode 中第 lLast 行（sDim "r"）或列（"c"）之后插入 lCount 行（列）：模板中其后的区域下移，
     ''' 包含插入处的区域（及止于表格末行的区域在末行后插入时）扩大；新行取相邻行的格式（bCopyStyle）。
-    ''' 位置变了的公式加入待计算。
+    ''' 位置变了的公式随即计算。
     ''' </summary>
     Public Sub expandForm(ByVal sDim As String, ByVal lCount As Long, ByVal lLast As Long, ByVal tNode As XmlElement, Optional ByVal bCopyStyle As Boolean = True, Optional ByVal bCopyValue As Boolean = False)
         If lCount <= 0 Then Exit Sub
@@ -596,11 +628,12 @@ Public Class BaseBook
         For Each rc As XmlElement In changed
             queueBlock_(rc)
         Next
+        CalFormulas()
     End Sub
 
     ''' <summary>
     ''' 删除表页 iSheet（0 起）从第 lAt 行（sDim "r"）或列（"c"）起的 lCount 行（列）：其后的区域上移，
-    ''' 与之相交的区域缩小。位置变了的公式加入待计算。
+    ''' 与之相交的区域缩小，整个删去的表格、字段、公式块、条件格式和数据有效性随之去掉。位置变了的公式随即计算。
     ''' </summary>
     Public Sub delRC(ByVal sDim As String, ByVal lCount As Long, ByVal lAt As Long, ByVal o4 As Object, ByVal iSheet As Integer, ByVal iCurR As Integer, ByVal iCurC As Integer)
         Dim sh As Integer = iSheet + 1
@@ -613,7 +646,7 @@ Public Class BaseBook
                 If b < d1 Then Return {a, b}
                 If a > d2 Then Return {a - n, b - n}
                 Dim na As Long = Math.Min(a, d1), nb As Long = If(b > d2, b - n, d1 - 1)
-                Return {na, Math.Max(na, nb)}
+                Return {na, nb}
             End Function
         Dim changed As List(Of XmlElement) = moveRanges_(sDim, sh, fRange, Function(x As Long) If(x > d2, x - n, If(x >= d1, -1, x)))
         If sDim = "r" Then
@@ -627,6 +660,7 @@ Public Class BaseBook
         For Each rc As XmlElement In changed
             queueBlock_(rc)
         Next
+        CalFormulas()
     End Sub
 End Class
 End Namespace
