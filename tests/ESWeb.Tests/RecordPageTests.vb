@@ -128,6 +128,7 @@ Public Class RecordPageTests
         Dim wiId As String = Regex.Match(SaveUrl(page), "wiId=(WI\d+)").Groups(1).Value
         Assert.Contains("<td>部门审批</td>", b.Get(SaveUrl(page)))
         Edit(b, Key(page), 3, 2, "未送出的事由")
+        b.Post("requesturl/rtlverify.aspx?k=" & Key(page), "data", "[]")
         Assert.Contains("errMessage=请为流程节点 部门审批 选择处理人。", WebUtility.UrlDecode(b.Submit(SaveUrl(page), "btnSave")))
         Dim rcId As String = Regex.Match(page, "var sRcid_main = '(\w+)'").Groups(1).Value
         Assert.DoesNotContain("未送出的事由", b.Get("Appfunc/main.aspx?repref=1&rcId=" & rcId & "&flag=R"))
