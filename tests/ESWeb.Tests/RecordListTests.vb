@@ -109,7 +109,7 @@ Public Class RecordListTests
     Public Sub SpreadsheetClientStartsPreSavesAndImportsRecords()
         Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Dim r As String = b.Post("requesturl/newCaseByXl.aspx?k=", "TmpID", "1")
-        Assert.Contains("""url1"":""presave.aspx?repref=1&aepUrl=saveByXl.aspx&wiId=""", r)
+        Assert.Matches("""url1"":""presave.aspx\?repref=1&aepUrl=saveByXl.aspx&wiId=WI\d+""", r)
         Dim k As String = Regex.Match(r, """k"":""(\w+)""").Groups(1).Value
         Dim rc As String = Decrypt(Regex.Match(r, """FsXml"":""([^""]*)""").Groups(1).Value)
         Assert.Contains("<f i=""1"" s=""1"" bt=""2"" v=""张三"" />", rc)
@@ -137,7 +137,7 @@ Public Class RecordListTests
             Assert.Contains(Uri.EscapeDataString("链接字段无效。").ToLower(), r)
             Assert.Contains("window.close()", r)
         Finally
-            StoreExec("update xlFields set linkType = 0, linkUrl = '', linkPara = '' where id = 1")
+            StoreExec("update xlFields set linkType = 1, linkUrl = '', linkPara = '报销人=1' where id = 1")
         End Try
     End Sub
 End Class
