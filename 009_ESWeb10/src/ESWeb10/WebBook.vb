@@ -217,7 +217,7 @@ Namespace ESWeb10
         End Sub
 
         Private Sub GetWiTaskInfo_(ByRef thisBook As BookProp)
-            ' Task settings apply only to an editable work item; new cases keep the defaults.
+            ' Task settings apply only to an editable work item (a new case's first one too); other cases keep the defaults.
             If thisBook.WiId <> "" And thisBook.IsReadOnly = False Then
 
                 Dim otsk As New ESCore.ESwfTask
@@ -622,7 +622,7 @@ Namespace ESWeb10
                             maMenus.Add("btnUntreadWi", "hidden")
                         End If
                     Else 'CASEN
-                        ' A new case has no work item, so temp-save and untread are always hidden.
+                        ' A case without a work item (a template without tasks) always hides temp-save and untread.
                         maMenus.Add("btnSaveTempWi", "hidden")
                         maMenus.Add("btnUntreadWi", "hidden")
                     End If
