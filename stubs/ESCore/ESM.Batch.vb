@@ -39,7 +39,7 @@ Partial Public Class ESM
                 Dim n As XmlElement = CType(d.DocumentElement.FirstChild, XmlElement)
                 nextWfts = n.GetAttribute("Id") & "-" & n.GetAttribute("AssignedUsers")
             End If
-            If Not AdvanceWorkItem(wis(i), rcs(i), nextWfts, False) Then Return False
+            If Not (CheckSendOn(wis(i), nextWfts, False) AndAlso AdvanceWorkItem(wis(i), rcs(i), nextWfts, False)) Then Return False
         Next
         Return True
     End Function
