@@ -5,7 +5,7 @@ Imports System.Text
 Imports System.Data
 
 ''' <summary>
-''' Picture upload page for the current session.
+''' Picture page of the current session: it only checks the session; FileUpload puts a picture into a cell.
 ''' </summary>
 Public Class insertPic
     Inherits ESBasePage

@@ -50,6 +50,8 @@ Public Class selUser1
         Me.ViewState("userNames") = Server.UrlDecode(Request.QueryString("userNames"))
         Me.hidDepts.Value = Me.ViewState("Depts")
         Me.hidRoles.Value = Me.ViewState("Roles")
+        Me.hidExceptCom.Value = Me.ViewState("ExceptCom")
+        Me.hidrtId.Value = Me.ViewState("rtId")
 
         ' Dept must stay at index 0 and Role at index 1, because cboDR_SelectedIndexChanged
         ' switches on SelectedIndex.
@@ -243,8 +245,9 @@ Public Class selUser1
             Next
         End If
 
-        ' The list is reset to the "all" entry before it is refilled.
+        ' The list is reset to the "all" entry, and the tree emptied, before they are refilled.
         cboDept.Items.Clear()
+        tvTreeView.Nodes.Clear()
         Me.cboDept.Items.Add(New ListItem(mRm.GetString("S00606"), "all"))
 
         If cboDR.SelectedIndex = 0 Then

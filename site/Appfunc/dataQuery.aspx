@@ -28,7 +28,7 @@
         <asp:TemplateColumn><ItemTemplate><input type="checkbox" value='<%# DataBinder.Eval(Container.DataItem, "_rcId") %>' /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="_rcId" />
         <es:LinkButtonColumn CommandName="Select" />
-        <asp:HyperLinkColumn Target="_blank" DataNavigateUrlFormatString="../requesturl/procstatetree.aspx?wiId={0}" />
+        <asp:HyperLinkColumn Target="_blank" DataNavigateUrlFormatString="ProcStateTree.aspx?wiId={0}" />
         <es:LinkButtonColumn CommandName="open" />
         <es:LinkButtonColumn CommandName="redo" />
         <es:LinkButtonColumn CommandName="undo" />

@@ -33,7 +33,7 @@
         <asp:TemplateColumn><ItemTemplate><input type="checkbox" id="chkSel" runat="server" /></ItemTemplate></asp:TemplateColumn>
         <asp:ButtonColumn CommandName="Select" />
         <asp:ButtonColumn CommandName="dowi" />
-        <asp:HyperLinkColumn DataNavigateUrlFormatString="../requesturl/procstatetree.aspx?wiId={0}" Target="_blank" />
+        <asp:HyperLinkColumn DataNavigateUrlFormatString="../Appfunc/ProcStateTree.aspx?wiId={0}" Target="_blank" />
         <asp:ButtonColumn CommandName="open" />
       </Columns>
     </asp:DataGrid>

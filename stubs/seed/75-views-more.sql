@@ -20,6 +20,8 @@ ALTER TABLE xlFields ADD COLUMN stdFilter TEXT NOT NULL DEFAULT '';
 ALTER TABLE xlFields ADD COLUMN stdFilterSpec TEXT NOT NULL DEFAULT '';
 UPDATE xlFields SET grp = 1 WHERE id = 2;
 UPDATE xlFields SET tpara = '2', stdFilter = 'dept = {F2}', listFill = '12->1,14->2' WHERE id = 1;
+-- 报销人 is picked from the standard list 人员列表 (std 5: a list; tree names the list).
+UPDATE xlFields SET std = 5, tree = '人员列表' WHERE id = 1;
 UPDATE xlFields SET tree = '部门人员', tpara = '2', stdFilter = 'dept = {F2}' WHERE id = 4;
 UPDATE xlFields SET tree = '费用科目' WHERE id = 5;
 INSERT INTO caseData (rcId, tId, rowNo, fldId, v) VALUES ('RC0001', 1, 1, 2, '销售部'), ('RC0002', 1, 1, 2, '销售部'),

@@ -112,7 +112,7 @@ Public Class RecordListTests
         Assert.Contains("""url1"":""presave.aspx?repref=1&aepUrl=saveByXl.aspx&wiId=""", r)
         Dim k As String = Regex.Match(r, """k"":""(\w+)""").Groups(1).Value
         Dim rc As String = Decrypt(Regex.Match(r, """FsXml"":""([^""]*)""").Groups(1).Value)
-        Assert.Contains("<f i=""1"" s=""1"" bt=""2"" v=""张三"" />", rc)
+        Assert.Contains("<f i=""1"" s=""5"" bt=""2"" v=""张三"" />", rc)
         rc = rc.Replace("<f i=""4"" s=""1"" bt=""2"" v="""" />", "<f i=""4"" s=""1"" bt=""2"" v=""年会"" />")
         Assert.Equal("{""isOk"":true}", b.Post("requesturl/preSaveByXl.aspx?k=" & k, "data", New ESCal10.Calculator().EncryptMessage(rc, "")))
         For Each rec As String() In {New String() {"RC0301", "丙"}, New String() {"RC0302", "丁"}}
@@ -120,7 +120,7 @@ Public Class RecordListTests
             r = b.Post("requesturl/ImportExcel.aspx", "sRcid", rec(0), "sRtId", "1", "sFlag", "B", "sKK", "")
             Assert.Contains("""sName"":""费用报销单""", r)
             Assert.Contains("""sFilter"":""张三""", r)
-            Assert.Contains("<f i=""1"" s=""1"" bt=""2"" v=""" & rec(1) & """ />", Decrypt(Regex.Match(r, """rcspec"":""([^""]*)""").Groups(1).Value))
+            Assert.Contains("<f i=""1"" s=""5"" bt=""2"" v=""" & rec(1) & """ />", Decrypt(Regex.Match(r, """rcspec"":""([^""]*)""").Groups(1).Value))
         Next
         Assert.Contains("""errMsg"":""模板 99 不存在。""", b.Post("requesturl/newCaseByXl.aspx?k=" & k, "TmpID", "99"))
     End Sub

@@ -119,4 +119,48 @@ Public Class RecordPageTests
         Assert.Equal("{""isOk"":true}", b.Post("requesturl/common.aspx?k=" & k, "opType", "flush", "data", "[{""t"":0,""r"":3,""c"":2,""v"":""x""}]"))
         Assert.Contains("{""wi"":[{""wiId"":""WI0001"",""tName"":""填报"",""userName"":""李四""", b.Get("requesturl/procstatetree.aspx?wiId=WI0002"))
     End Sub
+
+    ' The record page's own script: leaving, pickers, files in cells, the schedule, the user picker.
+
+    <Fact>
+    Public Sub LeavingTheRecordPageReleasesTheRecord()
+        Dim lisi As Browser = mSite.SignIn("lisi", "123456"), zhangsan As Browser = mSite.SignIn("zhangsan", "123456")
+        Dim k As String = Key(OpenWorkItem(lisi, "张三的会议费报销，请审批"))
+        Const url As String = "Appfunc/main.aspx?repref=1&rcId=RC0004&flag=TRWC&isReadOnly=0"
+        Assert.Contains("pageLoadError = true", zhangsan.Get(url))
+        lisi.Post("requesturl/leave.aspx?k=" & k, "useBy", "leaveMain")
+        zhangsan.Post("requesturl/leave.aspx?k=" & Key(zhangsan.Get(url)), "useBy", "leaveMain")
+        Assert.Contains("ES.ActiveBook.readonly = false;", OpenWorkItem(lisi, "张三的会议费报销，请审批"))
+    End Sub
+
+    <Fact>
+    Public Sub ListFieldNamesItsListAndParametersToThePage()
+        Dim page As String = mSite.SignIn("zhangsan", "123456").Get("Appfunc/main.aspx?repref=1&aepUrl=rcFrame.aspx&flag=TRWC&isReadOnly=0")
+        Assert.Contains("s=""3"" fid=""1""", page)
+        Assert.Contains("人员列表,1\"":[\""1\"",\""0:2:4\""]", page)
+    End Sub
+
+    <Fact>
+    Public Sub PicturePageOffersNoUploadOfItsOwn()
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
+        Assert.DoesNotContain("type=""file""", b.Get("Appfunc/insertPic.aspx"))
+        Assert.Contains("errMessage=", New Browser(mSite).Get("Appfunc/insertPic.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub ProcessLinksOpenTheSchedulePage()
+        Dim b As Browser = mSite.SignIn("lisi", "123456")
+        Dim link As String = Regex.Match(b.Get("main/todolist.aspx"), "href=""\.\./(Appfunc/ProcStateTree\.aspx\?wiId=WI\d+)""").Groups(1).Value
+        Assert.Contains("id=""tabSchedule""", b.Get(link))
+    End Sub
+
+    <Fact>
+    Public Sub UserPickerLeavesTheSaverOutAndSwitchesToRoles()
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
+        Const url As String = "Appfunc/selUser1.aspx?ExceptCom=1&Roles=1&Depts=2&rtId=1&userIds=&userNames="
+        Assert.Matches("id=""hidExceptCom""[^>]*value=""1""", b.Get(url))
+        Dim roles As String = b.Submit(url, "cboDR", "cboDR", "Role")
+        Assert.Contains("data-id=""T_1""", roles)
+        Assert.DoesNotContain("data-id=""T_2""", roles)
+    End Sub
 End Class

@@ -694,8 +694,8 @@ Namespace ESWeb10
             ' field qualifies.
             clientHash.Clear()
             Dim uiFld As ESWeb10.ES.Field
-            ' Only search-text and tree-select fields that have a tree get entries.
-            Dim fieldsWTree As XmlNodeList = tsNode.SelectNodes("t/f[(@s=" & editStyle.searchText & " or @s=" & editStyle.treeselect & ") and @tree!='']")
+            ' Search-text, tree-select and list fields that name a tree (a list field: its standard list) get entries.
+            Dim fieldsWTree As XmlNodeList = tsNode.SelectNodes("t/f[(@s=" & editStyle.searchText & " or @s=" & editStyle.treeselect & " or @s=" & editStyle.list & ") and @tree!='']")
             If fieldsWTree.Count = 0 Then Exit Sub
             For Each fd In fieldsWTree
                 Dim stdStyle As editStyle = CInt(fd.GetAttribute("s"))
