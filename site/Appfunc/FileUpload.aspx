@@ -33,7 +33,7 @@
     <input type="hidden" id="ExtraParas" runat="server" />
     <input type="hidden" id="hidFldId" runat="server" />
     <input type="hidden" id="OpType" runat="server" />
-    <input type="submit" value="确定" />
+    <input type="submit" value="确定" /> <input type="button" value="取消" onclick="uploadDialog.hide()" />
     <div id="msg"></div>
   </form>
 </body>

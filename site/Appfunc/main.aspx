@@ -9,7 +9,7 @@
     <button type="button" id="tbtn_save" onclick="ES.save('')">保存</button>
     <button type="button" id="tbtn_saveTemp" onclick="ES.save('btnSaveTempWi')">暂存</button>
     <button type="button" id="tbtn_untread" onclick="ES.save('btnUntreadWi')">退回</button>
-    <button type="button" id="tbtn_print" onclick="ES.print()">打印</button>
+    <button type="button" id="tbtn_print" onclick="OpenPrintOptions()">打印</button>
     <span class="rc-tools">
       <button type="button" onclick="ES.rowCol('btnInsertRow')">插入行</button>
       <button type="button" onclick="ES.rowCol('btnDelRow')">删除行</button>

@@ -88,10 +88,18 @@ function WorkBook_init(n) {
         if (!td || td.getAttribute('x') == null) return;
         document.getElementById('hidCurR').value = td.getAttribute('x');
         document.getElementById('hidCurC').value = td.getAttribute('y');
+        if (e.target.closest('a,img')) return;
         if (!ES.ActiveBook.readonly && td.getAttribute('fid') && parseInt(td.getAttribute('s'), 10) >= 0) ES.edit(t, td);
+      });
+      g.addEventListener('contextmenu', function (e) {
+        var td = e.target.closest('td');
+        if (!td || ES.ActiveBook.readonly || !td.getAttribute('fid') || parseInt(td.getAttribute('s'), 10) < 0) return;
+        e.preventDefault();
+        ES.cellMenu(e, t, td);
       });
     })(t);
   }
+  window.addEventListener('pagehide', ES.leave);
   var cur = document.getElementById('txtCurSheet');
   clkSheet(parseInt(cur && cur.value || '0', 10), 0);
   ES.loadRows();
@@ -110,10 +118,10 @@ function WorkBook_init(n) {
   }
 }
 
-// 单元格编辑：文本框，或有下拉项(ops)时的下拉框
+// 单元格编辑：列表、树的字段打开其选择页；否则文本框，或有下拉项(ops)时的下拉框
 ES.edit = function (t, td) {
-  if (td.querySelector('input,select')) return;
-  var fid = td.getAttribute('fid'), old = td.getAttribute('v') || '', ed;
+  if (td.querySelector('input,select') || ES.popup(t, td)) return;
+  var fid = td.getAttribute('fid'), old = td.getAttribute('v') || '', html = td.innerHTML, ed;
   var items = ops[fid];
   if (items && parseInt(td.getAttribute('s'), 10) == 1) {
     ed = document.createElement('select');
@@ -134,13 +142,38 @@ ES.edit = function (t, td) {
     done = true;
     var v = ed.value;
     td.removeChild(ed);
-    td.textContent = td.getAttribute('txt') || old;
+    if (v == old) td.innerHTML = html; else td.textContent = td.getAttribute('txt') || old;
     if (v != old) ES.setCell(t, parseInt(td.getAttribute('x'), 10), parseInt(td.getAttribute('y'), 10), v);
   };
   ed.addEventListener('blur', finish);
   ed.addEventListener('change', finish);
   ed.addEventListener('keydown', function (e) { if (e.keyCode == 13) { e.preventDefault(); finish(); } });
 };
+
+// 选择页：列表字段(s 3)开 popupList.aspx，树字段(s 4、5)开 scratch.aspx；列表或树的名称和参数在 treeSpec
+// ("名称,字段号": [字段号, 参数])。选定的值由 setListValues、setTreeValue 写回单元格
+ES.pickAt = null;
+ES.popup = function (t, td) {
+  var fid = td.getAttribute('fid'), s = parseInt(td.getAttribute('s'), 10), spec = ES.ActiveBook.treeSpec || {}, name = null;
+  for (var key in spec) if (String(spec[key][0]) == fid) name = key.substring(0, key.lastIndexOf(','));
+  if (name == null || (s != 3 && s != 4 && s != 5)) return false;
+  ES.pickAt = { t: t, r: parseInt(td.getAttribute('x'), 10), c: parseInt(td.getAttribute('y'), 10) };
+  var q = '?k=' + ES.kk() + '&data=%5B%5D&id=' + fid + '&t=' + t + '&r=' + ES.pickAt.r + '&c=' + ES.pickAt.c +
+    '&paras=' + encodeURIComponent(spec[name + ',' + fid][1]);
+  if (s == 3) window.open('popupList.aspx' + q + '&name=' + encodeURIComponent(name), 'popupList', 'width=760,height=520');
+  else window.open('scratch.aspx' + q + '&treeName=' + encodeURIComponent(name) + '&value=' + encodeURIComponent(td.getAttribute('v') || ''),
+    'scratch', 'width=420,height=520');
+  return true;
+};
+// popupList.aspx：[{t, r, c, rtfid, v}]
+function setListValues(cells) {
+  for (var i = 0; i < cells.length; i++) ES.setCell(cells[i].t, cells[i].r, cells[i].c, cells[i].v);
+}
+// scratch.aspx："键,...|文字,..."，文字写入打开它的单元格
+function setTreeValue(rtfId, value) {
+  var p = ES.pickAt, v = String(value).substring(String(value).indexOf('|') + 1);
+  if (p && v != (ES.cell(p.t, p.r, p.c).getAttribute('v') || '')) ES.setCell(p.t, p.r, p.c, v);
+}
 
 ES.show = function (td, v, txt) {
   if (!td) return;
@@ -192,7 +225,14 @@ ES.applyResult = function (o) {
 };
 
 // 回发本页，由会话中的表单重新画出
-ES.reload = function () { document.getElementById('Form1').submit(); };
+ES.reload = function () { ES.staying = true; document.getElementById('Form1').submit(); };
+
+// 离开本页(未保存也一样)时放开表单：leave.aspx(useBy=leaveMain)；本页自己的回发不算离开
+ES.staying = false;
+ES.leave = function () {
+  if (ES.staying) { ES.staying = false; return; }
+  navigator.sendBeacon('../requesturl/leave.aspx?k=' + ES.kk(), new URLSearchParams({ useBy: 'leaveMain' }));
+};
 
 // 其余的行：工作表的行多于首次载入的行时，用 getRows.aspx 取回
 ES.loadRows = function () {
@@ -242,39 +282,45 @@ function selectAll(gridId) {
   for (var j = 0; j < boxes.length; j++) boxes[j].checked = !all;
 }
 
-// 执行选中的手动规则；输入变量逐一询问
-ES.applyRules = function () {
-  var g = document.getElementById('GridRules'), ids = [], input = [];
+// 执行选中的手动规则；有输入变量的先在 InputVar.aspx 中填写，它以 setInputVars 交回
+ES.applyRules = function (input) {
+  var g = document.getElementById('GridRules'), ids = [];
   if (!g) return;
   var rows = g.querySelectorAll('tr');
   for (var i = 0; i < rows.length; i++) {
     var c = rows[i].querySelector('input[type=checkbox]'), h = rows[i].querySelector('input[type=hidden]');
     if (c && h && c.checked) ids.push(h.value);
   }
-  if (!ids.length) return;
-  var vars = document.getElementById('hidInputVars').value.replace(/&lt;/g, '<').replace(/&gt;/g, '>');
-  var doc = vars ? new DOMParser().parseFromString(vars, 'text/xml') : null;
-  var list = doc ? doc.getElementsByTagName('InputVars') : [];
-  for (var j = 0; j < list.length; j++) {
-    if (ids.indexOf(list[j].getAttribute('id')) < 0) continue;
-    var vs = list[j].getElementsByTagName('InputVar');
-    for (var k = 0; k < vs.length; k++) {
-      var v = window.prompt(list[j].getAttribute('rulename') + ' - ' + vs[k].getAttribute('name'), '');
-      if (v == null) return;
-      input.push(list[j].getAttribute('id') + ',' + vs[k].getAttribute('name') + ',' + v);
+  if (!ids.length) { ES.msg('请先选择要执行的规则。'); return; }
+  if (input == null) {
+    var vars = document.getElementById('hidInputVars').value.replace(/&lt;/g, '<').replace(/&gt;/g, '>');
+    var doc = vars ? new DOMParser().parseFromString(vars, 'text/xml') : null;
+    var list = doc ? doc.getElementsByTagName('InputVars') : [];
+    for (var j = 0; j < list.length; j++) {
+      if (ids.indexOf(list[j].getAttribute('id')) >= 0 && list[j].getElementsByTagName('InputVar').length) {
+        window.open('InputVar.aspx?k=' + ES.kk() + '&sSelRules=' + ids.join(','), 'inputVar', 'width=560,height=360');
+        return;
+      }
     }
   }
   ES.post('../requesturl/applyRules.aspx?k=' + ES.kk(), {
     data: '[]', t: 'Grid' + document.getElementById('txtCurSheet').value,
     r: document.getElementById('hidCurR').value || -1, c: document.getElementById('hidCurC').value || -1,
-    rules: ids.join(','), input: input.join(';')
+    rules: ids.join(','), input: input || ''
   }, ES.applyResult);
 };
+// InputVar.aspx："规则|变量|值" 一行一个
+function setInputVars(lines) {
+  var input = [], ls = lines ? lines.split('\n') : [];
+  for (var i = 0; i < ls.length; i++) input.push(ls[i].split('|').join(','));
+  ES.applyRules(input.join(';'));
+}
 
 // 插入/删除行列：在选中的单元格处，由本页的服务器按钮完成
 ES.rowCol = function (btn) {
   if (!document.getElementById('hidCurR').value) { ES.msg('请先选择一个单元格。'); return; }
   if (btn.indexOf('Del') >= 0 && !window.confirm('删除选中的行(列)？')) return;
+  ES.staying = true;
   __doPostBack(btn, '');
 };
 
@@ -325,15 +371,24 @@ function handleSaveOut() {
 }
 function OpenPrint(aepUrl, msg, updId, mainUrl, popprint, loadcase) {
   handleSaveResponse(aepUrl, msg, updId, mainUrl);
-  ES.print();
+  OpenPrintOptions();
 }
-// 打印：先取打印数据(getprintdata.aspx，当前工作表)，再由浏览器打印
-ES.print = function () {
-  ES.post('../requesturl/getprintdata.aspx?k=' + ES.kk(), { data: '[]', options: '0,0,1', activesheet: document.getElementById('txtCurSheet').value }, function (o) {
+// 打印：先取打印数据(getprintdata.aspx)，再由浏览器打印。options 为 "份数,范围,对象|方向"(对象 1 当前工作表、
+// 0 整个表单；方向 0 纵向、1 横向)，由打印选项页(prePrintOptions.aspx)给出
+ES.print = function (options) {
+  options = options || '1,0,1|0';
+  var cur = document.getElementById('txtCurSheet').value, all = options.split('|')[0].split(',')[2] != '1';
+  ES.post('../requesturl/getprintdata.aspx?k=' + ES.kk(), { data: '[]', options: options, activesheet: cur }, function (o) {
     if (!o.isOk) { ES.msg(o.errMsg); return; }
+    var st = document.getElementById('printPage') || document.head.appendChild(document.createElement('style'));
+    st.id = 'printPage';
+    st.textContent = '@page { size: ' + (options.split('|')[1] == '1' ? 'landscape' : 'portrait') + '; }';
+    for (var i = 0; all && document.getElementById('Panel' + i); i++) document.getElementById('Panel' + i).style.display = '';
     window.print();
+    if (all) clkSheet(parseInt(cur, 10), parseInt(document.getElementById('txtCurBtn').value || '0', 10));
   });
 };
+// 打印菜单：打印选项页
 function OpenPrintOptions() { window.open('prePrintOptions.aspx', 'printOptions', 'width=420,height=320'); }
 
 // 单元格中的链接、图片
@@ -342,6 +397,67 @@ function GotoLink(fld, r, c, kk) {
 }
 function clickImage() { }
 function createMenu() { }
+
+// 单元格的菜单(右键)：插入图片、文件或链接(FileUpload.aspx，在本页的对话框中)；删除单元格中的图片、文件或链接
+ES.cellMenu = function (e, t, td) {
+  var m = document.getElementById('cellMenu');
+  if (!m) {
+    m = document.body.appendChild(document.createElement('div'));
+    m.id = 'cellMenu';
+    document.addEventListener('click', function () { m.style.display = 'none'; });
+  }
+  m.innerHTML = '';
+  var item = function (text, fn) {
+    var a = m.appendChild(document.createElement('a'));
+    a.href = '#';
+    a.textContent = text;
+    a.onclick = function (ev) { ev.preventDefault(); m.style.display = 'none'; fn(); };
+  };
+  item('插入图片、文件或链接…', function () { ES.upload(t, td); });
+  var kind = td.querySelector('img') ? 'Image' : td.querySelector('a[href^="../chart/"]') ? 'File' : td.querySelector('a[target]') ? 'Link' : '';
+  if (kind) item('删除' + { Image: '图片', File: '文件', Link: '链接' }[kind], function () { ES.delFile(t, td, kind); });
+  m.style.left = e.pageX + 'px';
+  m.style.top = e.pageY + 'px';
+  m.style.display = 'block';
+};
+ES.cellParams = function (t, td) {
+  return '?k=' + ES.kk() + '&t=' + t + '&r=' + td.getAttribute('x') + '&c=' + td.getAttribute('y') + '&fld=' + td.getAttribute('fid');
+};
+var uploadDialog = { hide: function () { var f = document.getElementById('uploadFrame'); if (f) f.className = 'saveFrame'; } };
+ES.upload = function (t, td) {
+  ES.uploadAt = td;
+  var f = document.getElementById('uploadFrame');
+  if (!f) {
+    f = document.body.appendChild(document.createElement('iframe'));
+    f.id = 'uploadFrame';
+  }
+  f.src = 'FileUpload.aspx' + ES.cellParams(t, td);
+  f.className = 'saveFrame shown uploadFrame';
+};
+// FileUpload.aspx 存好后：name 为 chart 下的文件(链接：其编号)，op 为 InsertImage、InsertFile 或 InsertLink
+function uploadDone(name, op, display) {
+  var td = ES.uploadAt, a;
+  uploadDialog.hide();
+  td.innerHTML = '';
+  if (op == 'InsertImage') {
+    a = td.appendChild(document.createElement('img'));
+    a.src = '../chart/' + name;
+    a.className = 'contextmenu1';
+    return;
+  }
+  a = td.appendChild(document.createElement('a'));
+  a.href = op == 'InsertLink' ? display : '../chart/' + name;
+  a.target = '_blank';
+  a.className = 'contextmenu0';
+  a.textContent = display;
+}
+ES.delFile = function (t, td, kind) {
+  ES.post('FileUpload.aspx' + ES.cellParams(t, td), { OpType: 'Delete' + kind, ExtraParas: '0|' + t + '-' + td.getAttribute('x') + '-' + td.getAttribute('y'),
+    hidFldId: td.getAttribute('fid') }, function (o) {
+    if (!o.isOk) { ES.msg(o.errMsg || '错误'); return; }
+    td.textContent = td.getAttribute('txt') || '';
+  });
+};
 
 // 保存对话框(preSave.aspx)中：取消，选择下一步的处理人
 function doCancel() { if (window.parent && parent.ES && parent.ES.closeSaveDialog) parent.ES.closeSaveDialog(); }
@@ -366,6 +482,12 @@ ES.pick = {
     for (var i = 0; i < boxes.length; i++) boxes[i].addEventListener('change', ES.pick.load);
     var sel = document.getElementById('lstSelUsers');
     sel.addEventListener('dblclick', function () { if (sel.selectedIndex >= 0) sel.remove(sel.selectedIndex); });
+    document.getElementById('Form1').onsubmit = function () {
+      var ids = [], names = [];
+      for (var i = 0; i < sel.options.length; i++) { ids.push(sel.options[i].value); names.push(sel.options[i].text); }
+      document.getElementById('hidIds').value = ids.join(',');
+      document.getElementById('hidUsers').value = names.join(',');
+    };
   },
   load: function () {
     var boxes = document.querySelectorAll('#tvTreeView input[type=checkbox]'), ids = [];
