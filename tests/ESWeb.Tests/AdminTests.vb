@@ -117,6 +117,8 @@ Public Class AdminTests
         Assert.Equal({"销售部", "全部部门"}, Column(b.Get(Auth), 4, "tbAcl"))
         Assert.Contains("errMessage=", b.Submit(Auth, "linkSave", "hidData", "角色|财务|0"))
         Assert.Equal({"财务", "周七"}, Column(b.Get(Auth), 1, "tbAcl"))
+        ' The seed's rights again, which the other tests rely on.
+        b.Submit(Auth, "linkSave", "hidData", String.Join(vbLf, StandInRulesTests.SeedRights))
     End Sub
 
     <Fact>

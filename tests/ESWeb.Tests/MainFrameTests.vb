@@ -94,8 +94,8 @@ Public Class MainFrameTests
     Public Sub WorkInProgressIsListedWhereTheToDoListSendsTheUser()
         Dim b As Browser = mSite.SignIn("admin", "admin")
         Assert.Contains("window.parent.main.location.href='../Appfunc/Doing.aspx'", b.Get("main/todolist.aspx"))
-        Assert.Contains("procstatetree.aspx?wiId=WI0009", b.Get("Appfunc/Doing.aspx"))
-        Assert.Contains("procstatetree.aspx?wiId=WI0009", b.Get("Appfunc/doing.aspx"))
+        Assert.Contains("ProcStateTree.aspx?wiId=WI0009", b.Get("Appfunc/Doing.aspx"))
+        Assert.Contains("ProcStateTree.aspx?wiId=WI0009", b.Get("Appfunc/doing.aspx"))
     End Sub
 
     <Fact>

@@ -32,14 +32,14 @@ Public Class StandInRulesTests
     End Function
 
     ''' <summary>A row of sysTmpAuth's grid: a role (authType 2) or a user (1) with the rights c, u, d, r, prt, export ("1" each).</summary>
-    Private Shared Function AclRow(ByVal authType As Integer, ByVal id As Integer, ByVal name As String, ByVal rights As String) As String
+    Friend Shared Function AclRow(ByVal authType As Integer, ByVal id As Integer, ByVal name As String, ByVal rights As String) As String
         Dim f As Func(Of Integer, String) = Function(i) CStr(rights(i) = "1"c)
         Return String.Join("|", {If(authType = 2, "角色", "用户"), name, "0", "", "", "True", f(0), f(1), f(2), f(3), f(4), "False", f(5), "0",
                                  "False", "False", "False", "", "", "", CStr(id), "False", "", "", "", CStr(authType)})
     End Function
 
     ''' <summary>The seed's rights on template 1.</summary>
-    Private Shared ReadOnly SeedRights() As String = {AclRow(2, 1, "财务", "111111"), AclRow(2, 2, "销售", "010110"), AclRow(1, 1, "系统管理员", "111111")}
+    Friend Shared ReadOnly SeedRights() As String = {AclRow(2, 1, "财务", "111111"), AclRow(2, 2, "销售", "010110"), AclRow(1, 1, "系统管理员", "111111")}
 
     Private Sub SetRights(ByVal ParamArray rows() As String)
         mSite.SignIn("admin", "admin").Submit("sys/sysTmpAuth.aspx?rtId=1&rtName=x", "linkSave", "hidData", String.Join(vbLf, rows))
