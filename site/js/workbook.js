@@ -205,7 +205,7 @@ ES.applyResult = function (o) {
   var res = o.res || [];
   for (var i = 0; i < res.length; i++) {
     var it = res[i], td = ES.cell(it.t, it.r, it.c);
-    ES.show(td, it.v, it.txt);
+    if (it.v !== undefined) ES.show(td, it.v, it.txt);
     if (td && it.css) td.className = it.css;
     if (td && it.style != null) td.style.cssText = it.style;
     // 数据有效性：无效时给出出错警告
