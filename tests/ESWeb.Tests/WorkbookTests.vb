@@ -208,4 +208,22 @@ Public Class WorkbookTests
         Assert.Equal({CInt(editType.Image), "a1_p.png", "a1_p.png"}, {Cell(again, 3, 2)("bt"), Cell(again, 3, 2)("src"), Cell(again, 3, 2)("v")})
         Assert.Equal({CInt(editType.Link), "../chart/a2_报告.pdf", "报告.pdf"}, {Cell(again, 10, 2)("bt"), Cell(again, 10, 2)("src"), Cell(again, 10, 2)("txt")})
     End Sub
+
+    <Fact>
+    Public Sub APictureOfAFieldOpensInTheFieldsCellAfterRowsMoved()
+        Dim book As BaseBook = Open(qty:={"1", "2"}, price:={"1", "1"})
+        book.delRC("r", 1, 7, Nothing, 0, 7, 3)
+        Edit(book, 8, 2, "100")
+        ' FileUpload.aspx puts a picture into 备注 (field 14), on row 9 after the deleted row.
+        Dim cmd As Mono.Data.Sqlite.SqliteCommand = mConn.conn.NewCommand("insert into case_pic (kk, rtfId, sh, r, c, path) values (@p0, '14', 1, 9, 2, 'a3_p.png')")
+        cmd.Parameters.AddWithValue("@p0", book.BookProp.kk)
+        cmd.ExecuteNonQuery()
+        Dim p As BookProp = book.BookProp, esm As New ESCore.ESM
+        esm.connect(mConn.m_state, mConn.conn)
+        Assert.True(book.xl_2_localDb() AndAlso esm.CaseSave(p.kk, p.RtId, p.RcId, p.IsNew, p.WiId, p.wftId, p.wftName, False, 0, ""), esm.errDescription)
+
+        Dim again As BaseBook = Open(rcId:=p.RcId)
+        Assert.Equal("a3_p.png", Cell(again, 10, 2)("src"))
+        Assert.Equal("100", Cell(again, 9, 2)("v"))
+    End Sub
 End Class

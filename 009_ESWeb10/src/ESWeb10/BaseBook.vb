@@ -315,7 +315,7 @@ Public Class BaseBook
     End Sub
 
     ''' <summary>
-    ''' 把本地库中表单 kk 的图片（case_pic）和文件（case_link，网址除外）放入其单元格（sh 1 起，r、c 为 ArrV 的行列）：
+    ''' 把本地库中表单 kk 的图片（case_pic）和文件（case_link，网址除外）放入其单元格（sh 1 起，r、c 为 ArrV 的行列；单条记录表的字段在其现在的单元格）：
     ''' 图片 bt 为 editType.Image、src 为 chart 目录中的文件名，文件 bt 为 editType.Link、src 为 "../chart/" 加文件名；
     ''' v、txt 为图片的文件名或文件的显示名。
     ''' </summary>
@@ -327,7 +327,10 @@ Public Class BaseBook
                 rows.Load(rd)
             End Using
             For Each row As DataRow In rows.Rows
-                Dim h As Hashtable = mArrV(CInt(row("sh")) - 1)(CInt(row("r")))(CInt(row("c")))
+                Dim r As Integer = CInt(row("r")), c As Integer = CInt(row("c"))
+                Dim fld As XmlElement = moTsNode.SelectSingleNode("t/f[@i='" & row("rtfId").ToString() & "']")
+                If fld IsNot Nothing AndAlso intAtt(CType(fld.ParentNode, XmlElement), "s") < esTabStyle.ExpandVertical Then fieldCell_(fld, 1, r, c)
+                Dim h As Hashtable = mArrV(CInt(row("sh")) - 1)(r)(c)
                 Dim f As String = CStr(row("path")).Substring(CStr(row("path")).LastIndexOfAny({"/"c, "\"c}) + 1)
                 h("bt") = If(tb = "case_pic", CInt(editType.Image), CInt(editType.Link))
                 h("src") = If(tb = "case_pic", f, "../chart/" & f)
