@@ -455,7 +455,7 @@ ES.delFile = function (t, td, kind) {
   ES.post('FileUpload.aspx' + ES.cellParams(t, td), { OpType: 'Delete' + kind, ExtraParas: '0|' + t + '-' + td.getAttribute('x') + '-' + td.getAttribute('y'),
     hidFldId: td.getAttribute('fid') }, function (o) {
     if (!o.isOk) { ES.msg(o.errMsg || '错误'); return; }
-    td.textContent = td.getAttribute('txt') || '';
+    ES.reload();
   });
 };
 

@@ -226,4 +226,18 @@ Public Class WorkbookTests
         Assert.Equal("a3_p.png", Cell(again, 10, 2)("src"))
         Assert.Equal("100", Cell(again, 9, 2)("v"))
     End Sub
+
+    <Fact>
+    Public Sub APicturePutInOrTakenOutShowsSoOnTheNextRedraw()
+        Dim book As BaseBook = Open()
+        Dim sql As String = "insert into case_pic (kk, rtfId, sh, r, c, path) values (@p0, '14', 1, 10, 2, 'a4_p.png')"
+        For Each s As String In {sql, "delete from case_pic where kk = @p0"}
+            Dim cmd As Mono.Data.Sqlite.SqliteCommand = mConn.conn.NewCommand(s)
+            cmd.Parameters.AddWithValue("@p0", book.BookProp.kk)
+            cmd.ExecuteNonQuery()
+            book.MakeArrv_PreRender()
+            Assert.Equal(If(s = sql, "a4_p.png", Nothing), Cell(book, 10, 2)("src"))
+        Next
+        Assert.Equal({2, ""}, {Cell(book, 10, 2)("bt"), Cell(book, 10, 2)("v")})
+    End Sub
 End Class

@@ -317,9 +317,17 @@ Public Class BaseBook
     ''' <summary>
     ''' 把本地库中表单 kk 的图片（case_pic）和文件（case_link，网址除外）放入其单元格（sh 1 起，r、c 为 ArrV 的行列；单条记录表的字段在其现在的单元格）：
     ''' 图片 bt 为 editType.Image、src 为 chart 目录中的文件名，文件 bt 为 editType.Link、src 为 "../chart/" 加文件名；
-    ''' v、txt 为图片的文件名或文件的显示名。
+    ''' v、txt 为图片的文件名或文件的显示名。重画时也这样放，本地库中已删去的图片、文件离开其单元格（单元格随之为空）。
     ''' </summary>
     Private Sub showFilesOnOpenCase_()
+        For Each sheet As ArrayList In mArrV
+            For Each row As ArrayList In sheet
+                For Each h As Hashtable In row
+                    Dim fld As XmlElement = If(h.ContainsKey("src") AndAlso h.ContainsKey("fid"), moTsNode.SelectSingleNode("t/f[@i='" & CStr(h("fid")) & "']"), Nothing)
+                    If fld IsNot Nothing Then h.Remove("src") : h("bt") = intAtt(fld, "bt") : h("v") = "" : h("txt") = ""
+                Next
+            Next
+        Next
         For Each tb As String In {"case_pic", "case_link"}
             Dim rows As New DataTable
             Using cmd As Mono.Data.Sqlite.SqliteCommand = localCmd_("select * from " & tb & " where kk = @p0 and ifnull(path, '') <> ''", BookProp.kk),
@@ -482,8 +490,9 @@ Public Class BaseBook
         Next
     End Sub
 
-    ''' <summary>页面输出前：字段单元格的显示文字由其值重新得出，更新各表页的行列数</summary>
+    ''' <summary>页面输出前：本地库中的图片、文件放入其单元格，字段单元格的显示文字由其值重新得出，更新各表页的行列数</summary>
     Public Sub MakeArrv_PreRender()
+        showFilesOnOpenCase_()
         For i As Integer = 0 To mArrV.Count - 1
             For Each row As ArrayList In mArrV(i)
                 For Each h As Hashtable In row
