@@ -240,4 +240,19 @@ Public Class WorkbookTests
         Next
         Assert.Equal({2, ""}, {Cell(book, 10, 2)("bt"), Cell(book, 10, 2)("v")})
     End Sub
+
+    <Fact>
+    Public Sub AFileInADetailRowMovesWithItsRow()
+        Dim book As BaseBook = Open(qty:={"1", "2", "3"}, price:={"1", "1", "1"})
+        Dim cmd As Mono.Data.Sqlite.SqliteCommand = mConn.conn.NewCommand("insert into case_link (kk, rtfId, sh, r, c, path, display) values (@p0, '6', 1, 7, 2, 'a5_b.pdf', 'b.pdf')")
+        cmd.Parameters.AddWithValue("@p0", book.BookProp.kk)
+        cmd.ExecuteNonQuery()
+        book.expandForm("r", 1, 5, book.moTsNode.SelectSingleNode("t[@i=2]"), True, False)
+        book.delRC("r", 1, 5, Nothing, 0, 5, 2)
+        book.MakeArrv_PreRender()
+        Assert.Equal({"3", "b.pdf"}, {Cell(book, 7, 3)("v"), Cell(book, 7, 2)("txt")})
+        book.delRC("r", 1, 7, Nothing, 0, 7, 2)
+        book.MakeArrv_PreRender()
+        Assert.False(Cell(book, 7, 2).ContainsKey("src"))
+    End Sub
 End Class

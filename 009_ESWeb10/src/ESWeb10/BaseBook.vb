@@ -41,6 +41,7 @@ Public Class BaseBook
     Private mArrV As ArrayList
     Private mConn As connInfo
     Private mbResult As Boolean = True
+    Private mbOpening As Boolean
     Private msFieldsChanged As String = ""
 
     ''' <summary>规则执行时的说明文字</summary>
@@ -61,7 +62,9 @@ Public Class BaseBook
         setNodes_(tpRoot)
         moArrV = makeArrV_()
         moSheetInfo = makeSheetInfo_()
+        mbOpening = True
         showDataOnOpenCase_(Not bShowData)
+        mbOpening = False
         showFilesOnOpenCase_()
         For Each rc As XmlElement In moFsRoot.SelectNodes("fm/rcs/rc[@deep]")
             queueBlock_(rc)
@@ -606,7 +609,7 @@ Public Class BaseBook
     ''' <summary>
     ''' 在表格 tNode 中第 lLast 行（sDim "r"）或列（"c"）之后插入 lCount 行（列）：模板中其后的区域下移，
     ''' 包含插入处的区域（及止于表格末行的区域在末行后插入时）扩大；新行取相邻行的格式（bCopyStyle）。
-    ''' 位置变了的公式随即计算。
+    ''' 位置变了的公式随即计算；单元格中的图片、文件随之移动（打开记录时除外：其位置已是存下时的）。
     ''' </summary>
     Public Sub expandForm(ByVal sDim As String, ByVal lCount As Long, ByVal lLast As Long, ByVal tNode As XmlElement, Optional ByVal bCopyStyle As Boolean = True, Optional ByVal bCopyValue As Boolean = False)
         If lCount <= 0 Then Exit Sub
@@ -637,15 +640,24 @@ Public Class BaseBook
             End If
         Next
         resizeSheet_(sh, sDim)
+        If Not mbOpening Then moveFiles_(sh, sDim, p, n)
         For Each rc As XmlElement In changed
             queueBlock_(rc)
         Next
         CalFormulas()
     End Sub
 
+    ''' <summary>本地库中表单 kk 在表页 sh 第 a 行（sDim "r"）或列（"c"）起的图片、文件移动 n 行（列）；n 小于 0 时先删去 a 起 -n 行（列）中的</summary>
+    Private Sub moveFiles_(ByVal sh As Integer, ByVal sDim As String, ByVal a As Long, ByVal n As Long)
+        For Each tb As String In {"case_pic", "case_link"}
+            If n < 0 Then localCmd_("delete from " & tb & " where kk = @p0 and sh = @p1 and " & sDim & " >= @p2 and " & sDim & " < @p3", BookProp.kk, sh, a, a - n).ExecuteNonQuery()
+            localCmd_("update " & tb & " set " & sDim & " = " & sDim & " + @p3 where kk = @p0 and sh = @p1 and " & sDim & " >= @p2", BookProp.kk, sh, If(n < 0, a - n, a), n).ExecuteNonQuery()
+        Next
+    End Sub
+
     ''' <summary>
     ''' 删除表页 iSheet（0 起）从第 lAt 行（sDim "r"）或列（"c"）起的 lCount 行（列）：其后的区域上移，
-    ''' 与之相交的区域缩小，整个删去的表格、字段、公式块、条件格式和数据有效性随之去掉。位置变了的公式随即计算。
+    ''' 与之相交的区域缩小，整个删去的表格、字段、公式块、条件格式和数据有效性随之去掉。位置变了的公式随即计算，单元格中的图片、文件随之移动或去掉。
     ''' </summary>
     Public Sub delRC(ByVal sDim As String, ByVal lCount As Long, ByVal lAt As Long, ByVal o4 As Object, ByVal iSheet As Integer, ByVal iCurR As Integer, ByVal iCurC As Integer)
         Dim sh As Integer = iSheet + 1
@@ -669,6 +681,7 @@ Public Class BaseBook
             Next
         End If
         resizeSheet_(sh, sDim)
+        moveFiles_(sh, sDim, d1, -n)
         For Each rc As XmlElement In changed
             queueBlock_(rc)
         Next
