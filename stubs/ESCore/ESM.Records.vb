@@ -132,7 +132,7 @@ Partial Public Class ESM
     End Function
 
     ''' <summary>
-    ''' The record of template linkRtId that a link opens: the one whose fields, named as arrV row 0,
+    ''' The record of template linkRtId that a link opens: the first made whose fields, named as arrV row 0,
     ''' hold the values of row 2 for the parameters flagged in row 3 (0 .. lastCol). rcId stays empty
     ''' when none matches or no parameter is a key. Row 5 receives the key of each named field there
     ''' ("F" and its id), under which a new record takes the handed-on values.
@@ -150,7 +150,7 @@ Partial Public Class ESM
             args.Add(CStr(arrV(0, j)))
             args.Add(CStr(arrV(2, j)))
         Next
-        Dim t2 As DataTable = Store.Query(sql & " order by c.rcId limit 1", args.ToArray())
+        Dim t2 As DataTable = Store.Query(sql & " order by c.creDate, c.rcId limit 1", args.ToArray())
         rcId = If(t2.Rows.Count = 0 OrElse args.Count = 1, "", CStr(t2.Rows(0)(0)))
         openReadonly = False
         Return True

@@ -52,6 +52,8 @@ Public Class RecordPageTests
         Assert.Contains("ES.ActiveBook.readonly = true;", again)
         Assert.Contains(">出差</td>", again)
         Assert.Contains(">7.00</td>", again)
+        ' 报销人's link opens 张三's first record, not the new one.
+        Assert.Contains("rcId=RC0003&amp;", b.Get("requesturl/openLink.aspx?k=" & Key(again) & "&fld=1&r=2&c=2"))
     End Sub
 
     <Fact>
