@@ -359,7 +359,9 @@ function handleSaveResponse(aepUrl, msg, updId, mainUrl) {
   ES.closeSaveDialog();
   ES.ActiveBook.saved = true;
   if (updId) ES.ActiveBook.savedRcId = updId;
-  var back = aepUrl && aepUrl.charAt(0) != '?' ? ' <a id="aBack" href="' + aepUrl + '">返回</a>' : '';
+  // 本页在 aepUrl 所指的框架页之中(如 rcFrame.aspx 的 rcMain)时，返回到那个框架页本身，而不在本页处再套一层
+  var up = aepUrl && parent != window && parent.location.pathname.toLowerCase().indexOf('/' + aepUrl.split('?')[0].toLowerCase()) >= 0;
+  var back = aepUrl && aepUrl.charAt(0) != '?' ? ' <a id="aBack" href="' + aepUrl + '"' + (up ? ' target="_parent"' : '') + '>返回</a>' : '';
   var next = mainUrl ? ' <a id="aNext" href="' + mainUrl + '">继续填报</a>' : '';
   ES.msg(msg + back + next);
   var tb = document.getElementById('bookToolbar');
