@@ -205,7 +205,7 @@ ES.applyResult = function (o) {
   var res = o.res || [];
   for (var i = 0; i < res.length; i++) {
     var it = res[i], td = ES.cell(it.t, it.r, it.c);
-    ES.show(td, it.v, it.txt);
+    if (it.v !== undefined) ES.show(td, it.v, it.txt);
     if (td && it.css) td.className = it.css;
     if (td && it.style != null) td.style.cssText = it.style;
     // 数据有效性：无效时给出出错警告
@@ -359,7 +359,9 @@ function handleSaveResponse(aepUrl, msg, updId, mainUrl) {
   ES.closeSaveDialog();
   ES.ActiveBook.saved = true;
   if (updId) ES.ActiveBook.savedRcId = updId;
-  var back = aepUrl && aepUrl.charAt(0) != '?' ? ' <a id="aBack" href="' + aepUrl + '">返回</a>' : '';
+  // 本页在 aepUrl 所指的框架页之中(如 rcFrame.aspx 的 rcMain)时，返回到那个框架页本身，而不在本页处再套一层
+  var up = aepUrl && parent != window && parent.location.pathname.toLowerCase().indexOf('/' + aepUrl.split('?')[0].toLowerCase()) >= 0;
+  var back = aepUrl && aepUrl.charAt(0) != '?' ? ' <a id="aBack" href="' + aepUrl + '"' + (up ? ' target="_parent"' : '') + '>返回</a>' : '';
   var next = mainUrl ? ' <a id="aNext" href="' + mainUrl + '">继续填报</a>' : '';
   ES.msg(msg + back + next);
   var tb = document.getElementById('bookToolbar');
@@ -455,7 +457,7 @@ ES.delFile = function (t, td, kind) {
   ES.post('FileUpload.aspx' + ES.cellParams(t, td), { OpType: 'Delete' + kind, ExtraParas: '0|' + t + '-' + td.getAttribute('x') + '-' + td.getAttribute('y'),
     hidFldId: td.getAttribute('fid') }, function (o) {
     if (!o.isOk) { ES.msg(o.errMsg || '错误'); return; }
-    td.textContent = td.getAttribute('txt') || '';
+    ES.reload();
   });
 };
 

@@ -208,4 +208,51 @@ Public Class WorkbookTests
         Assert.Equal({CInt(editType.Image), "a1_p.png", "a1_p.png"}, {Cell(again, 3, 2)("bt"), Cell(again, 3, 2)("src"), Cell(again, 3, 2)("v")})
         Assert.Equal({CInt(editType.Link), "../chart/a2_报告.pdf", "报告.pdf"}, {Cell(again, 10, 2)("bt"), Cell(again, 10, 2)("src"), Cell(again, 10, 2)("txt")})
     End Sub
+
+    <Fact>
+    Public Sub APictureOfAFieldOpensInTheFieldsCellAfterRowsMoved()
+        Dim book As BaseBook = Open(qty:={"1", "2"}, price:={"1", "1"})
+        book.delRC("r", 1, 7, Nothing, 0, 7, 3)
+        Edit(book, 8, 2, "100")
+        ' FileUpload.aspx puts a picture into 备注 (field 14), on row 9 after the deleted row.
+        Dim cmd As Mono.Data.Sqlite.SqliteCommand = mConn.conn.NewCommand("insert into case_pic (kk, rtfId, sh, r, c, path) values (@p0, '14', 1, 9, 2, 'a3_p.png')")
+        cmd.Parameters.AddWithValue("@p0", book.BookProp.kk)
+        cmd.ExecuteNonQuery()
+        Dim p As BookProp = book.BookProp, esm As New ESCore.ESM
+        esm.connect(mConn.m_state, mConn.conn)
+        Assert.True(book.xl_2_localDb() AndAlso esm.CaseSave(p.kk, p.RtId, p.RcId, p.IsNew, p.WiId, p.wftId, p.wftName, False, 0, ""), esm.errDescription)
+
+        Dim again As BaseBook = Open(rcId:=p.RcId)
+        Assert.Equal("a3_p.png", Cell(again, 10, 2)("src"))
+        Assert.Equal("100", Cell(again, 9, 2)("v"))
+    End Sub
+
+    <Fact>
+    Public Sub APicturePutInOrTakenOutShowsSoOnTheNextRedraw()
+        Dim book As BaseBook = Open()
+        Dim sql As String = "insert into case_pic (kk, rtfId, sh, r, c, path) values (@p0, '14', 1, 10, 2, 'a4_p.png')"
+        For Each s As String In {sql, "delete from case_pic where kk = @p0"}
+            Dim cmd As Mono.Data.Sqlite.SqliteCommand = mConn.conn.NewCommand(s)
+            cmd.Parameters.AddWithValue("@p0", book.BookProp.kk)
+            cmd.ExecuteNonQuery()
+            book.MakeArrv_PreRender()
+            Assert.Equal(If(s = sql, "a4_p.png", Nothing), Cell(book, 10, 2)("src"))
+        Next
+        Assert.Equal({2, ""}, {Cell(book, 10, 2)("bt"), Cell(book, 10, 2)("v")})
+    End Sub
+
+    <Fact>
+    Public Sub AFileInADetailRowMovesWithItsRow()
+        Dim book As BaseBook = Open(qty:={"1", "2", "3"}, price:={"1", "1", "1"})
+        Dim cmd As Mono.Data.Sqlite.SqliteCommand = mConn.conn.NewCommand("insert into case_link (kk, rtfId, sh, r, c, path, display) values (@p0, '6', 1, 7, 2, 'a5_b.pdf', 'b.pdf')")
+        cmd.Parameters.AddWithValue("@p0", book.BookProp.kk)
+        cmd.ExecuteNonQuery()
+        book.expandForm("r", 1, 5, book.moTsNode.SelectSingleNode("t[@i=2]"), True, False)
+        book.delRC("r", 1, 5, Nothing, 0, 5, 2)
+        book.MakeArrv_PreRender()
+        Assert.Equal({"3", "b.pdf"}, {Cell(book, 7, 3)("v"), Cell(book, 7, 2)("txt")})
+        book.delRC("r", 1, 7, Nothing, 0, 7, 2)
+        book.MakeArrv_PreRender()
+        Assert.False(Cell(book, 7, 2).ContainsKey("src"))
+    End Sub
 End Class
