@@ -9,8 +9,8 @@
 </script>
 </head>
 <body>
+  <div id="shelter" style="display:none">处理中…</div>
   <form id="form1" runat="server" onsubmit="putOn()">
-    <div id="shelter" style="display:none">处理中…</div>
     <p>勾选要填写的字段，填入的值写入每一条选中的工作。</p>
     <asp:Table ID="tbbatch" runat="server" />
     <asp:Button ID="btnOk" runat="server" Text="确定" />
