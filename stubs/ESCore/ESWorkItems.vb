@@ -45,7 +45,7 @@ Partial Public Class ESWorkItems
 
     ' The columns a list may show: the names of the user's column settings and what they read.
     Private Shared ReadOnly Cols As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
-        {"tName", "w.tName"}, {"CreByName", "u.name"}, {"CreDate", "c.creDate"}, {"wiDesc", "w.wiDesc"},
+        {"tName", "w.tName"}, {"CreByName", "ifnull(u.name, '')"}, {"CreDate", "c.creDate"}, {"wiDesc", "w.wiDesc"},
         {"dlDate", "w.dlDate"}, {"ComDate", "w.comDate"}}
 
     ''' <summary>

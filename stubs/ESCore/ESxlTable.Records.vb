@@ -5,8 +5,8 @@ Imports ESCommon
 Partial Public Class ESxlTable
     ' The record columns a list may show (the names of the user's column settings) and what they read.
     Private Shared ReadOnly RecCols As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
-        {"lockstate", "case when c.lockState = 0 then '' else '已锁定' end"}, {"fillDate", "c.creDate"}, {"FillUserName", "cu.name"},
-        {"lstFillDate", "c.updDate"}, {"lstFillerName", "uu.name"}}
+        {"lockstate", "case when c.lockState = 0 then '' else '已锁定' end"}, {"fillDate", "c.creDate"}, {"FillUserName", "ifnull(cu.name, '')"},
+        {"lstFillDate", "c.updDate"}, {"lstFillerName", "ifnull(uu.name, '')"}}
 
     ''' <summary>
     ''' Without rcId: the template's records, one page sorted by a shown column, with the key columns
