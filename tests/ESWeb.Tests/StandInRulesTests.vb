@@ -147,16 +147,16 @@ Public Class StandInRulesTests
 
     <Fact>
     Public Sub ARecordOfADeletedUserStaysInTheOthersLists()
-        Store("insert into users (id, login, name, pwd, deptId) values (952, 'u952', '孙九', 'x', 1);" &
-              "insert into cases (rcId, rtId, creBy, creDate) values ('RC0952', '1', 952, '2026-12-14 10:00:00');" &
-              "insert into workItems (wiId, rcId, userId, state, tName) values ('WI0952', 'RC0952', 2, 0, '财务审核')")
+        Store("insert into users (id, login, name, pwd, deptId) values (953, 'u953', '孙九', 'x', 1);" &
+              "insert into cases (rcId, rtId, creBy, creDate) values ('RC0953', '1', 953, '2026-12-14 10:00:00');" &
+              "insert into workItems (wiId, rcId, userId, state, tName) values ('WI0953', 'RC0953', 2, 0, '财务审核')")
         Try
-            mSite.SignIn("admin", "admin").Submit("sys/sysShowGrd.aspx?t=user&rootDeptId=1&rootDeptName=x", "btnDelete", "hidSelIds", "952", "hidisDel", "1")
+            mSite.SignIn("admin", "admin").Submit("sys/sysShowGrd.aspx?t=user&rootDeptId=1&rootDeptName=x", "btnDelete", "hidSelIds", "953", "hidisDel", "1")
             Dim b As Browser = mSite.SignIn("zhangsan", "123456")
-            Assert.Contains("WI0952", b.Get("main/todolist.aspx"))
-            Assert.Contains("WI0952", b.Get("main/todolist.aspx?tid1=1&repref=1"))
+            Assert.Contains("WI0953", b.Get("main/todolist.aspx"))
+            Assert.Contains("WI0953", b.Get("main/todolist.aspx?tid1=1&repref=1"))
         Finally
-            Store("delete from workItems where rcId = 'RC0952'; delete from cases where rcId = 'RC0952'")
+            Store("delete from workItems where rcId = 'RC0953'; delete from cases where rcId = 'RC0953'")
         End Try
     End Sub
 
