@@ -35,12 +35,12 @@ Partial Public Class ESWorkItems
         mState = state
     End Sub
 
-    ''' <summary>A user's work items in a state (0 waiting, 1 in progress, wi_open_all both), one page of them.</summary>
+    ''' <summary>A user's work items in a state (0 waiting, 1 in progress, wi_open_all both), one page of them; for his deputy replacerId, those of the templates given to him.</summary>
     Public Function GetList(ByVal userId As Integer, ByVal state As CESEnum_wiState, Optional ByVal p3 As Object = Nothing,
             Optional ByVal pageSize As Integer = 0, Optional ByVal pageIndex As Integer = 1, Optional ByVal showFields As String = "",
             Optional ByVal ordByFld As String = "", Optional ByVal ordBy As CESEnum_OrdType = 0, Optional ByVal replacerId As Integer = 0,
             Optional ByRef totalCount As Integer = 0, Optional ByVal p11 As Object = Nothing) As IRecordset
-        Return Query(userId, state, CESEnum_wiState1.wi_State_Nil, "", "", "", showFields, ordByFld, ordBy, pageSize, pageIndex, totalCount)
+        Return Query(userId, state, CESEnum_wiState1.wi_State_Nil, "", "", "", showFields, ordByFld, ordBy, pageSize, pageIndex, totalCount, , , replacerId)
     End Function
 
     ' The columns a list may show: the names of the user's column settings and what they read.
@@ -55,7 +55,7 @@ Partial Public Class ESWorkItems
     Friend Shared Function Query(ByVal userId As Integer, ByVal state As CESEnum_wiState, ByVal state1 As CESEnum_wiState1,
             ByVal rtId As String, ByVal rcId As String, ByVal wiId As String, ByVal showFields As String, ByVal ordByFld As String,
             ByVal ordBy As Integer, ByVal pageSize As Integer, ByVal pageIndex As Integer, ByRef totalCount As Integer,
-            Optional ByVal grpFilter As String = "", Optional ByVal cond As String = "") As IRecordset
+            Optional ByVal grpFilter As String = "", Optional ByVal cond As String = "", Optional ByVal agentId As Integer = 0) As IRecordset
         Dim sel As String = "w.rcId as _rcId, w.wiId as _wiId, w.state1 as _state1, w.isFirst as _first, w.dlDate as _dlDate"
         Dim names As New List(Of String)
         Dim order As String = "w.creDate, w.wiId"
@@ -74,10 +74,11 @@ Partial Public Class ESWorkItems
             Next
         End If
         sel &= ", w.comDate as _comDate"
-        Dim args As New List(Of Object) From {userId, rtId, rcId, wiId, CInt(state1)}
+        Dim args As New List(Of Object) From {userId, rtId, rcId, wiId, CInt(state1), agentId}
         Dim where As String = " from workItems w join cases c on c.rcId = w.rcId left join users u on u.id = c.creBy" &
             " where w.userId = @p0 and (@p1 = '' or c.rtId = @p1) and (@p2 = '' or w.rcId = @p2) and (@p3 = '' or w.wiId = @p3)" &
-            " and (@p4 < 0 or w.state1 = @p4) and w.state " &
+            " and (@p4 < 0 or w.state1 = @p4) and (@p5 = 0 or exists (select 1 from agents a where a.clientId = w.userId and a.agentUserId = @p5" &
+            " and (a.sphere = 1 or instr(',' || a.tmpIds || ',', ',' || c.rtId || ',') > 0))) and w.state " &
             If(state = CESEnum_wiState.wi_open_all, "in (0, 1)", If(state = CESEnum_wiState.All, ">= 0", "= " & CInt(state))) &
             ESxlTable.CondSql(args, grpFilter, cond)
         totalCount = CInt(Store.Scalar("select count(*)" & where, args.ToArray()))

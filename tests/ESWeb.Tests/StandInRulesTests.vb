@@ -113,6 +113,7 @@ Public Class StandInRulesTests
         Store("update agents set sphere = 0, tmpIds = '81' where clientId = 2 and agentUserId = 3")
         Try
             Assert.DoesNotContain(item, b.Get("main/left_begin.aspx"))
+            Assert.DoesNotContain("ProcStateTree.aspx?wiId=", b.Get("main/todolist.aspx"))
         Finally
             Store("update agents set sphere = 1, tmpIds = '' where clientId = 2 and agentUserId = 3")
         End Try
