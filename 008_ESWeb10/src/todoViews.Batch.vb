@@ -37,7 +37,7 @@ Partial Public Class Main_todoViews
             errWindow.errDebug(Me, objESM.errNumber - vbObjectError, objESM.errDescription, True)
             Exit Sub
         End If
-        Dim js As String = "todoBatch.aspx?tid=" & Server.UrlEncode(CStr(Session("tid1"))) & "&rtid=" & Server.UrlEncode(CStr(Session("repref"))) &
+        Dim js As String = "../main/todoBatch.aspx?tid=" & Server.UrlEncode(CStr(Session("tid1"))) & "&rtid=" & Server.UrlEncode(CStr(Session("repref"))) &
             "&swiIds=" & Server.UrlEncode(sWiIds) & "&srcIds=" & Server.UrlEncode(sRcIds)
         innerScript(Me, "BatchDowiClick('" & System.Web.HttpUtility.JavaScriptStringEncode(js) & "')", "JavaScript", "showMsgClientScript", True, 1)
     End Sub

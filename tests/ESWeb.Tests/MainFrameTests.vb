@@ -50,12 +50,13 @@ Public Class MainFrameTests
 
     <Theory>
     <InlineData("main/todolist.aspx?tid1=1&repref=1")>
-    <InlineData("main/todoViews.aspx?tid1=1&repref=1")>
+    <InlineData("Appfunc/Doing.aspx?tid1=1&repref=1")>
     Public Sub BatchHandsTheTickedItemsToTheBatchPage(ByVal list As String)
         Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         ' Whichever free item comes first: an item taken by another test leaves the template's list.
-        Assert.Matches("BatchDowiClick\('todoBatch.aspx\?tid=1&rtid=1&swiIds=WI000\d&srcIds=RC000\d'\)",
-                       b.Submit(list, "btnBatchDowi", "dbGrid1$ctl01$chkSel", "on"))
+        Dim url As String = Regex.Match(b.Submit(list, "btnBatchDowi", "dbGrid1$ctl01$chkSel", "on"), "BatchDowiClick\('([^']*)'\)").Groups(1).Value
+        Assert.Matches("todoBatch.aspx\?tid=1&rtid=1&swiIds=WI000\d&srcIds=RC000\d$", url)
+        Assert.Equal("/main/todoBatch.aspx", New Uri(New Uri(mSite.BaseUrl & list), url).AbsolutePath)
         Dim none As String = b.Submit(list, "btnBatchDowi")
         Assert.DoesNotContain("BatchDowiClick('", none)
         Assert.Contains("showError.aspx?errMessage=" & Web.HttpUtility.UrlEncode("没有可以处理的工作。"), none)
