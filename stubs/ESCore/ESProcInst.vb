@@ -20,7 +20,7 @@ Partial Public Class ESProcInstClass
     Public Function getSchedule(ByVal wiId As String, ByRef wiInfoXml As String, ByRef myWorkItem As String, ByVal i4 As Integer) As Boolean Implements ESProcInst.getSchedule
         Dim rcId As Object = Store.Scalar("select rcId from workItems where wiId = @p0", wiId)
         If rcId Is Nothing OrElse IsDBNull(rcId) Then Return False
-        Dim t As DataTable = Store.Query("select w.wiId, w.tName, u.name as userName, w.state, w.creDate, w.comDate from workItems w " &
+        Dim t As DataTable = Store.Query("select w.wiId, w.tName, ifnull(u.name, '') as userName, w.state, w.creDate, w.comDate from workItems w " &
                                          "left join users u on u.id = w.userId where w.rcId = @p0 order by w.creDate, w.wiId", rcId)
         Dim sb As New System.Text.StringBuilder("<schedule rcId=""" & SecurityElement.Escape(CStr(rcId)) & """>")
         For Each r As DataRow In t.Rows

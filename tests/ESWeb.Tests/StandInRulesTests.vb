@@ -150,12 +150,13 @@ Public Class StandInRulesTests
     Public Sub ARecordOfADeletedUserStaysInTheOthersLists()
         Store("insert into users (id, login, name, pwd, deptId) values (953, 'u953', '孙九', 'x', 1);" &
               "insert into cases (rcId, rtId, creBy, creDate) values ('RC0953', '1', 953, '2026-12-14 10:00:00');" &
-              "insert into workItems (wiId, rcId, userId, state, tName) values ('WI0953', 'RC0953', 2, 0, '财务审核')")
+              "insert into workItems (wiId, rcId, userId, state, tName) values ('WI0953', 'RC0953', 2, 0, '财务审核'), ('WI0954', 'RC0953', 953, 2, '填报')")
         Try
             mSite.SignIn("admin", "admin").Submit("sys/sysShowGrd.aspx?t=user&rootDeptId=1&rootDeptName=x", "btnDelete", "hidSelIds", "953", "hidisDel", "1")
             Dim b As Browser = mSite.SignIn("zhangsan", "123456")
             Assert.Contains("WI0953", b.Get("main/todolist.aspx"))
             Assert.Contains("WI0953", b.Get("main/todolist.aspx?tid1=1&repref=1"))
+            Assert.Contains("""wiId"":""WI0954""", b.Get("requesturl/procstatetree.aspx?wiId=WI0953"))
         Finally
             Store("delete from workItems where rcId = 'RC0953'; delete from cases where rcId = 'RC0953'")
         End Try
