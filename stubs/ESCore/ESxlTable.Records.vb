@@ -10,7 +10,7 @@ Partial Public Class ESxlTable
 
     ''' <summary>
     ''' Without rcId: the template's records, one page sorted by a shown column, with the key columns
-    ''' (_rcId, _wiId = the user's last finished work item, _lockState, _lstFiller, _first, _upd, _del),
+    ''' (_rcId, _wiId = the user's last finished work item, _lockState, _lstFiller, _first, _upd and _del = his rights to update and delete),
     ''' the columns of showFields, and for "datatable" this table's fields of row 1, of the records
     ''' that match grpFilter and cond (CondSql). With rcId: the rows of this table in that record.
     ''' Number fields are number columns.
@@ -25,8 +25,9 @@ Partial Public Class ESxlTable
             t = Store.Query("select distinct rcId as _rcId, rowNo as _rowNum from caseData where rcId = @p0 and tId = @p1 order by rowNo", rcId, Id)
             fldRow = 0
         Else
+            Dim acl As ESTmpAci = ESTmpAci.OfUser(CStr(mRow("rtId")), userId)
             Dim sel As String = "c.rcId as _rcId, ifnull(w.wiId, '') as _wiId, c.lockState as _lockState," &
-                " ifnull(w.userId, ifnull(c.updBy, c.creBy)) as _lstFiller, ifnull(w.isFirst, 0) as _first, 1 as _upd, 1 as _del"
+                " ifnull(w.userId, ifnull(c.updBy, c.creBy)) as _lstFiller, ifnull(w.isFirst, 0) as _first, " & If(acl.u, 1, 0) & " as _upd, " & If(acl.d, 1, 0) & " as _del"
             Dim names As New List(Of String)
             Dim x As New System.Xml.XmlDocument
             If showFields <> "" Then x.LoadXml(showFields) Else x.LoadXml("<field/>")

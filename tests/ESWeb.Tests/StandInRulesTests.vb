@@ -96,6 +96,8 @@ Public Class StandInRulesTests
             Assert.Equal("您没有导出此报表的权限。", z.Get("Appfunc/Export.aspx?t=1"))
             Assert.Contains("\""tbtn_print\"":\""disable\""", z.Get(record))
             Assert.Contains("rcFrame.aspx?repref=1&amp;flag=TR""", z.Get("main/left_begin.aspx"))
+            z.Get("Appfunc/rcFrame.aspx?repref=1&flag=TR")
+            Assert.DoesNotContain("id=""update-", z.Get("Appfunc/dataQuery.aspx"))
         Finally
             SetRights(SeedRights)
         End Try
