@@ -96,6 +96,8 @@ Public Class StandInRulesTests
             Assert.Equal("您没有导出此报表的权限。", z.Get("Appfunc/Export.aspx?t=1"))
             Assert.Contains("\""tbtn_print\"":\""disable\""", z.Get(record))
             Assert.Contains("rcFrame.aspx?repref=1&amp;flag=TR""", z.Get("main/left_begin.aspx"))
+            z.Get("Appfunc/rcFrame.aspx?repref=1&flag=TR")
+            Assert.DoesNotContain("id=""update-", z.Get("Appfunc/dataQuery.aspx"))
         Finally
             SetRights(SeedRights)
         End Try
@@ -113,6 +115,7 @@ Public Class StandInRulesTests
         Store("update agents set sphere = 0, tmpIds = '81' where clientId = 2 and agentUserId = 3")
         Try
             Assert.DoesNotContain(item, b.Get("main/left_begin.aspx"))
+            Assert.DoesNotContain("ProcStateTree.aspx?wiId=", b.Get("main/todolist.aspx"))
         Finally
             Store("update agents set sphere = 1, tmpIds = '' where clientId = 2 and agentUserId = 3")
         End Try
@@ -143,6 +146,22 @@ Public Class StandInRulesTests
         Assert.DoesNotContain("不存在", agents)
         Assert.DoesNotContain("id=""AG951""", agents)
         Assert.Equal(0L, Store("select count(*) from gridStyles where userId = 951"))
+    End Sub
+
+    <Fact>
+    Public Sub ARecordOfADeletedUserStaysInTheOthersLists()
+        Store("insert into users (id, login, name, pwd, deptId) values (953, 'u953', '孙九', 'x', 1);" &
+              "insert into cases (rcId, rtId, creBy, creDate) values ('RC0953', '1', 953, '2026-12-14 10:00:00');" &
+              "insert into workItems (wiId, rcId, userId, state, tName) values ('WI0953', 'RC0953', 2, 0, '财务审核'), ('WI0954', 'RC0953', 953, 2, '填报')")
+        Try
+            mSite.SignIn("admin", "admin").Submit("sys/sysShowGrd.aspx?t=user&rootDeptId=1&rootDeptName=x", "btnDelete", "hidSelIds", "953", "hidisDel", "1")
+            Dim b As Browser = mSite.SignIn("zhangsan", "123456")
+            Assert.Contains("WI0953", b.Get("main/todolist.aspx"))
+            Assert.Contains("WI0953", b.Get("main/todolist.aspx?tid1=1&repref=1"))
+            Assert.Contains("""wiId"":""WI0954""", b.Get("requesturl/procstatetree.aspx?wiId=WI0953"))
+        Finally
+            Store("delete from workItems where rcId = 'RC0953'; delete from cases where rcId = 'RC0953'")
+        End Try
     End Sub
 
     <Fact>
