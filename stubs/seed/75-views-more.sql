@@ -55,4 +55,4 @@ INSERT INTO stdTreeVals VALUES (1, 1, '01', '差旅费', ''), (1, 2, '0101', '�
 
 -- A work item the administrator has taken out to fill away from the site (in progress).
 INSERT INTO workItems (wiId, rcId, userId, state, tName, wiDesc, creDate, dlDate, comDate, isFirst) VALUES
-  ('WI0009', 'RC0001', 1, 1, '归档', '差旅费报销归档', '2026-12-14 10:00:00', NULL, NULL, 0);
+  ('WI0009', 'RC0001', 1, 1, '财务审核', '差旅费报销归档', '2026-12-14 10:00:00', NULL, NULL, 0);
