@@ -49,9 +49,7 @@ Partial Public Class ESRepCase
     Private mCase As DataRow
 
     Private Function NoCase(ByVal rcId As String) As Boolean
-        mErrNumber = vbObjectError + 301
-        mErrDesc = "记录 " & rcId & " 不存在。"
-        Return False
+        Return Fail(301, "记录 " & rcId & " 不存在。")
     End Function
 
     ''' <summary>Reads a record; its date and user read empty when there is none.</summary>

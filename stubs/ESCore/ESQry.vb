@@ -16,9 +16,7 @@ Partial Public Class ESQry
     Public Function GetOne(ByVal mode As Integer, ByVal id As Object, ByVal userId As Integer, ByVal b4 As Boolean) As Boolean
         Dim t As DataTable = Store.Query("select * from qrys where id = @p0", CStr(id))
         If t.Rows.Count = 0 Then
-            mErrNumber = vbObjectError + 301
-            mErrDesc = "查询 " & CStr(id) & " 不存在。"
-            Return False
+            Return Fail(301, "查询 " & CStr(id) & " 不存在。")
         End If
         mErrNumber = 0
         mRow = t.Rows(0)

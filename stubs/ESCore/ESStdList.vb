@@ -65,9 +65,7 @@ Partial Public Class ESStdList
     Public Function GetOne(ByVal mode As Integer, ByVal name As Object) As Boolean
         Dim t As DataTable = Store.Query("select * from stdLists where " & If(mode = 2, "name", "id") & " = @p0", CStr(name))
         If t.Rows.Count = 0 Then
-            mErrNumber = vbObjectError + 401
-            mErrDesc = "标准列表 " & CStr(name) & " 不存在。"
-            Return False
+            Return Fail(401, "标准列表 " & CStr(name) & " 不存在。")
         End If
         mErrNumber = 0
         mRow = t.Rows(0)

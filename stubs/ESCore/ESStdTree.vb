@@ -61,9 +61,7 @@ Partial Public Class ESStdTree
     Public Function GetOne(ByVal mode As Integer, ByVal name As Object) As Boolean
         Dim t As DataTable = Store.Query("select * from stdTrees where " & If(mode = 2, "name", "id") & " = @p0", CStr(name))
         If t.Rows.Count = 0 Then
-            mErrNumber = vbObjectError + 501
-            mErrDesc = "标准树 " & CStr(name) & " 不存在。"
-            Return False
+            Return Fail(501, "标准树 " & CStr(name) & " 不存在。")
         End If
         mErrNumber = 0
         mRow = t.Rows(0)

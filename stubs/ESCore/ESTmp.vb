@@ -16,9 +16,7 @@ Partial Public Class ESTmp
     Public Function GetOne(ByVal key As String, ByVal mode As Integer) As Boolean
         Dim t As DataTable = Store.Query("select * from tmps where " & If(mode = 2, "name", "rtId") & " = @p0", key)
         If t.Rows.Count = 0 Then
-            mErrNumber = vbObjectError + 101
-            mErrDesc = "模板 " & key & " 不存在。"
-            Return False
+            Return Fail(101, "模板 " & key & " 不存在。")
         End If
         mRow = t.Rows(0)
         mProp.WebFillable = CInt(mRow("webFillable")) <> 0

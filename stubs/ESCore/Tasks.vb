@@ -20,9 +20,7 @@ Partial Public Class ESwfTask
     Public Function GetOne(ByVal wftId As Integer, Optional ByVal p2 As Object = Nothing, Optional ByVal b3 As Boolean = False) As Boolean
         Dim t As DataTable = Store.Query("select * from wfTasks where id = @p0", wftId)
         If t.Rows.Count = 0 Then
-            mErrNumber = vbObjectError + 301
-            mErrDesc = "流程节点 " & wftId & " 不存在。"
-            Return False
+            Return Fail(301, "流程节点 " & wftId & " 不存在。")
         End If
         mRow = t.Rows(0)
         Return True

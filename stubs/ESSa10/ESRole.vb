@@ -36,9 +36,7 @@ Partial Public Class ESRole
     Public Function GetOne(ByVal mode As Integer, ByVal key As String, ByVal b As Boolean) As Boolean
         Dim t As DataTable = Store.Query("select * from roles where " & If(mode = 2, "name", "id") & " = @p0", key)
         If t.Rows.Count = 0 Then
-            mErrNumber = vbObjectError + 211
-            mErrDesc = "角色 " & key & " 不存在。"
-            Return False
+            Return Fail(211, "角色 " & key & " 不存在。")
         End If
         Fill(t.Rows(0))
         Return True

@@ -95,9 +95,7 @@ Partial Public Class ESUser
 
     Private Function Changed(ByVal rows As Integer, ByVal userId As Integer) As Boolean
         If rows > 0 Then Return True
-        mErrNumber = vbObjectError + 201
-        mErrDesc = "用户 " & userId & " 不存在。"
-        Return False
+        Return Fail(201, "用户 " & userId & " 不存在。")
     End Function
 End Class
 

@@ -18,9 +18,7 @@ Partial Public Class ESUser
     ''' <summary>Sets a new password when the old one is right; the server then stops asking for a change.</summary>
     Public Function ChgPwd(ByVal oldPwd As String, ByVal newPwd As String, ByVal login As Object) As Boolean
         If CStr(If(Store.Scalar("select pwd from users where login = @p0", CStr(login)), "")) <> ESAgent.HashPwd(oldPwd) Then
-            mErrNumber = vbObjectError + 103
-            mErrDesc = "原密码不正确。"
-            Return False
+            Return Fail(103, "原密码不正确。")
         End If
         Store.Exec("update users set pwd = @p0, mustChgPwd = 0 where login = @p1", ESAgent.HashPwd(newPwd), CStr(login))
         Return True

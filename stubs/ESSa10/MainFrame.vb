@@ -26,9 +26,7 @@ Partial Public Class ESUser
             Optional ByVal b5 As Boolean = False, Optional ByVal b6 As Boolean = False, Optional ByVal b7 As Boolean = False) As Boolean
         Dim t As DataTable = Store.Query("select * from (" & SelectSql & ") where " & If(mode = 1, "id", "login") & " = @p0", key)
         If t.Rows.Count = 0 Then
-            mErrNumber = vbObjectError + 301
-            mErrDesc = "用户 " & CStr(key) & " 不存在。"
-            Return False
+            Return Fail(301, "用户 " & CStr(key) & " 不存在。")
         End If
         mRow = t.Rows(0)
         Return True
@@ -113,9 +111,7 @@ Partial Public Class ESSessions
         If CInt(Store.Scalar("select count(*) from sessions s join agents a on a.agentUserId = s.userId where s.sesId = @p0 and a.clientId = @p1" &
                              " and a.state <> 1 and coalesce(a.beginTime, '') <= @p2 and (coalesce(a.dueTime, '') = '' or a.dueTime >= @p2)",
                              CStr(sesId), uid, now)) = 0 Then
-            mErrNumber = vbObjectError + 311
-            mErrDesc = "您不是该用户的代理人，不能代理其工作。"
-            Return False
+            Return Fail(311, "您不是该用户的代理人，不能代理其工作。")
         End If
         Store.Exec("update sessions set onBehalfOf = @p1 where sesId = @p0", CStr(sesId), uid)
         Return True

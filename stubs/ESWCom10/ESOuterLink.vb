@@ -69,9 +69,7 @@ Partial Public Class ESOuterLink
     Public Function GetOne(ByVal key As Integer, ByVal id As Integer) As Boolean
         Dim t As DataTable = Store.Query("select * from outerLinks where id = @p0", id)
         If t.Rows.Count = 0 Then
-            mErrNumber = vbObjectError + 301
-            mErrDesc = "链接 " & id & " 不存在。"
-            Return False
+            Return Fail(301, "链接 " & id & " 不存在。")
         End If
         Fill(t.Rows(0))
         Return True
