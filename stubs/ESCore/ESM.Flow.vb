@@ -62,14 +62,19 @@ Partial Public Class ESM
     ''' </summary>
     Private Function CheckSendOn(ByVal wiId As String, ByVal nextWfts As String, ByVal saveTempWi As Boolean) As Boolean
         If String.IsNullOrEmpty(wiId) OrElse saveTempWi Then Return True
-        For Each part As String In Split(If(nextWfts, ""), "|")
-            Dim i As Integer = part.IndexOf("-"c)
-            If i < 0 Then Continue For
-            Dim tName As Object = Store.Scalar("select name from wfTasks where id = @p0", part.Substring(0, i))
-            If tName Is Nothing Then Return Fail("流程节点 " & part.Substring(0, i) & " 不存在。")
-            If part.Substring(i + 1).Trim() = "" Then Return Fail("请为流程节点 " & CStr(tName) & " 选择处理人。")
+        For Each t As Object() In SendOnTasks(nextWfts)
+            If t(1) Is Nothing Then Return Fail("流程节点 " & t(0) & " 不存在。")
+            If t(2) = "" Then Return Fail("请为流程节点 " & CStr(t(1)) & " 选择处理人。")
         Next
         Return True
+    End Function
+
+    ''' <summary>The next tasks of a send-on "tId-user,user|...": each task's id, name (Nothing when there is no such task) and users.</summary>
+    Private Shared Iterator Function SendOnTasks(ByVal nextWfts As String) As IEnumerable(Of Object())
+        For Each part As String In Split(If(nextWfts, ""), "|")
+            Dim i As Integer = part.IndexOf("-"c)
+            If i >= 0 Then Yield {part.Substring(0, i), Store.Scalar("select name from wfTasks where id = @p0", part.Substring(0, i)), part.Substring(i + 1).Trim()}
+        Next
     End Function
 
     ''' <summary>
@@ -79,13 +84,9 @@ Partial Public Class ESM
     Private Function AdvanceWorkItem(ByVal wiId As String, ByVal rcId As String, ByVal nextWfts As String, ByVal saveTempWi As Boolean) As Boolean
         If String.IsNullOrEmpty(wiId) OrElse saveTempWi Then Return True
         Dim desc As String = CStr(If(Store.Scalar("select wiDesc from workItems where wiId = @p0", wiId), ""))
-        For Each part As String In Split(If(nextWfts, ""), "|")
-            Dim i As Integer = part.IndexOf("-"c)
-            If i < 0 Then Continue For
-            Dim tName As Object = Store.Scalar("select name from wfTasks where id = @p0", part.Substring(0, i))
-            Dim users As String = part.Substring(i + 1).Trim()
-            For Each u As String In users.Split(","c)
-                NewWorkItem(rcId, u.Trim(), CStr(tName), desc)
+        For Each t As Object() In SendOnTasks(nextWfts)
+            For Each u As String In CStr(t(2)).Split(","c)
+                NewWorkItem(rcId, u.Trim(), CStr(t(1)), desc)
             Next
         Next
         Store.Exec("update workItems set state = 2, lockedBy = null, comDate = @p1 where wiId = @p0", wiId, Now.ToString("yyyy-MM-dd HH:mm:ss"))
