@@ -379,12 +379,12 @@ function OpenPrint(aepUrl, msg, updId, mainUrl, popprint, loadcase) {
 // 0 整个表单；方向 0 纵向、1 横向)，由打印选项页(prePrintOptions.aspx)给出
 ES.print = function (options) {
   options = options || '1,0,1|0';
-  var cur = document.getElementById('txtCurSheet').value, all = options.split('|')[0].split(',')[2] != '1';
+  var parts = options.split('|'), cur = document.getElementById('txtCurSheet').value, all = parts[0].split(',')[2] != '1';
   ES.post('../requesturl/getprintdata.aspx?k=' + ES.kk(), { data: '[]', options: options, activesheet: cur }, function (o) {
     if (!o.isOk) { ES.msg(o.errMsg); return; }
     var st = document.getElementById('printPage') || document.head.appendChild(document.createElement('style'));
     st.id = 'printPage';
-    st.textContent = '@page { size: ' + (options.split('|')[1] == '1' ? 'landscape' : 'portrait') + '; }';
+    st.textContent = '@page { size: ' + (parts[1] == '1' ? 'landscape' : 'portrait') + '; }';
     for (var i = 0; all && document.getElementById('Panel' + i); i++) document.getElementById('Panel' + i).style.display = '';
     window.print();
     if (all) clkSheet(parseInt(cur, 10), parseInt(document.getElementById('txtCurBtn').value || '0', 10));
