@@ -29,7 +29,7 @@ Public Class Appfunc_haveDone
         Else
             Dim tabs As New ESCore.ESxlTables
             If Not getTabs_(Me, tabs, thisConn, repref, tid) Then Exit Sub
-            rs = tabs.item(1).GetData(thisConn.m_state.userId, "", "", tid, 0, 1, "", GetShowField(Me, thisConn, "work"), 2, ESCore.CESEnum_wiState1.wi_State_Nil)
+            rs = tabs.item(1).GetData(thisConn.m_state.userId, publicCls.makeGrpFilter(Request.QueryString("fldId"), Request.QueryString("fldV")), "", tid, 0, 1, "", GetShowField(Me, thisConn, "work"), 2, ESCore.CESEnum_wiState1.wi_State_Nil)
             If tabs.item(1).errNumber <> 0 Then
                 errWindow.errDebug(Me, tabs.item(1).errNumber - vbObjectError, tabs.item(1).errDescription, True)
                 Exit Sub

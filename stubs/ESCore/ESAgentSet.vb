@@ -40,15 +40,21 @@ Partial Public Class ESAgentSet
         Return True
     End Function
 
-    ''' <summary>Replaces the deputies of ClientID with those of AgentUsers.</summary>
+    ''' <summary>
+    ''' Replaces the deputies of ClientID with those of AgentUsers, from BeginTime to DueTime (none with
+    ''' style 0); the dates are kept as yyyy-MM-dd HH:mm:ss, the form they are compared in.
+    ''' </summary>
     Public Function Save() As Boolean
         Dim doc As New XmlDocument
         doc.LoadXml(AgentUsers)
+        Dim b, d As Date
+        If Not Date.TryParse(BeginTime, b) OrElse (style = 1 AndAlso Not Date.TryParse(DueTime, d)) Then Return Fail(312, "代理的起止日期不正确。")
+        Dim due As Object = If(style = 1, CObj(d.ToString("yyyy-MM-dd HH:mm:ss")), DBNull.Value)
         Store.Exec("delete from agents where clientId = @p0", ClientID)
         For Each e As XmlElement In doc.DocumentElement.ChildNodes
             Store.Exec("insert into agents (clientId, agentUserId, sphere, tmpIds, beginTime, dueTime, createTime, style, state) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8)",
                        ClientID, CInt(e.GetAttribute("AgentUserID")), CInt(Val(e.GetAttribute("AgentSphere"))), e.GetAttribute("TmpIDs"),
-                       BeginTime, DueTime, CreateTime.ToString("yyyy-MM-dd HH:mm:ss"), style, State)
+                       b.ToString("yyyy-MM-dd HH:mm:ss"), due, CreateTime.ToString("yyyy-MM-dd HH:mm:ss"), style, State)
         Next
         Return True
     End Function

@@ -96,7 +96,7 @@ Partial Public Class ESM
         Dim first As DataTable = Store.Query("select id, name from wfTasks where rtId = @p0 order by seq limit 1", rtId)
         If first.Rows.Count > 0 Then
             wftId = CInt(first.Rows(0)("id")) : wftName = CStr(first.Rows(0)("name"))
-            wiId = NewWorkItem(rcId, CStr(userId), wftName, CStr(Store.Scalar("select name from tmps where rtId = @p0", rtId)))
+            wiId = NewWorkItem(rcId, CStr(userId), wftName, CStr(Store.Scalar("select name from tmps where rtId = @p0", rtId)), 2)
         End If
         For Each f As DataRow In Store.Query("select f.id, f.tId, f.fillProp from xlFields f join xlTables t on t.id = f.tId where t.rtId = @p0 and f.fillProp <> ''", rtId).Rows
             Dim v As String = ""

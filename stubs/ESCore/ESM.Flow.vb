@@ -25,11 +25,12 @@ Partial Public Class ESM
         Return t.Rows(0)
     End Function
 
-    Private Shared Function NewWorkItem(ByVal rcId As String, ByVal userId As String, ByVal tName As String, ByVal desc As String) As String
+    ''' <summary>A waiting work item; isFirst 2 marks a record's first step.</summary>
+    Private Shared Function NewWorkItem(ByVal rcId As String, ByVal userId As String, ByVal tName As String, ByVal desc As String, Optional ByVal isFirst As Integer = 0) As String
         Dim n As Integer = CInt(Store.Scalar("select ifnull(max(cast(substr(wiId, 3) as integer)), 0) + 1 from workItems where wiId like 'WI%'"))
         Dim wiId As String = "WI" & n.ToString("0000")
-        Store.Exec("insert into workItems (wiId, rcId, userId, state, tName, wiDesc, creDate) values (@p0, @p1, @p2, 0, @p3, @p4, @p5)",
-                   wiId, rcId, userId, tName, desc, Now.ToString("yyyy-MM-dd HH:mm:ss"))
+        Store.Exec("insert into workItems (wiId, rcId, userId, state, tName, wiDesc, creDate, isFirst) values (@p0, @p1, @p2, 0, @p3, @p4, @p5, @p6)",
+                   wiId, rcId, userId, tName, desc, Now.ToString("yyyy-MM-dd HH:mm:ss"), isFirst)
         Return wiId
     End Function
 

@@ -53,11 +53,12 @@ Partial Public Class ESMenu
     ''' <summary>
     ''' The templates the user has rights on (ESTmpAci.OfUser), itmType by those rights: TRWC or TW
     ''' with the create right (TW without read or write), else TRW (write) or TR (read); then the
-    ''' saved query views, itmType V.
+    ''' saved query views, itmType V. For his deputy replacerId (0 for none), only the templates given him.
     ''' </summary>
     Public Function GetAll(ByVal userId As Integer, ByVal replacerId As Integer, ByVal b3 As Boolean, ByVal p4 As Object) As Boolean
         mItems.Clear()
-        For Each r As DataRow In Store.Query("select rtId, name, classId from tmps order by classId, name").Rows
+        For Each r As DataRow In Store.Query("select c.rtId, c.name, c.classId from tmps c, (select @p0 as userId) w where " &
+                                             ESWorkItems.GivenToDeputy.Replace("@p5", "@p1") & " order by c.classId, c.name", userId, replacerId).Rows
             Dim a As ESTmpAci = ESTmpAci.OfUser(CStr(r("rtId")), userId)
             If Not (a.r OrElse a.u OrElse a.c) Then Continue For
             Dim flag As String = If(a.c, If(a.r OrElse a.u, "TRWC", "TW"), If(a.u, "TRW", "TR"))

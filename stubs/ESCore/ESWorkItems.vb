@@ -31,7 +31,7 @@ Partial Public Class ESWorkItems
 
     Private mState As CESType_ConnState
 
-    ''' <summary>SQL: work item w of record c is of a template its user has given his deputy @p5 (sphere 1: all, else tmpIds; @p5 0: no deputy).</summary>
+    ''' <summary>SQL: template c.rtId (of work item w's record c) is one that user w.userId has given his deputy @p5 (sphere 1: all, else tmpIds; @p5 0: no deputy).</summary>
     Friend Const GivenToDeputy As String = "(@p5 = 0 or exists (select 1 from agents a where a.clientId = w.userId and a.agentUserId = @p5" &
         " and (a.sphere = 1 or instr(',' || a.tmpIds || ',', ',' || c.rtId || ',') > 0)))"
 

@@ -67,7 +67,7 @@ Partial Public Class ESUser
 
     ''' <summary>
     ''' Deletes the users of a comma list, built-in ones aside, with their roles, departments, deputies
-    ''' (both ways) and grid style; done receives the ids deleted.
+    ''' (both ways), grid style and template rights; done receives the ids deleted.
     ''' </summary>
     Public Function Delete_n(ByVal ids As String, ByRef done As String) As Boolean
         Dim l As New List(Of String)
@@ -77,6 +77,7 @@ Partial Public Class ESUser
                 Store.Exec("delete from deptAdmins where userId = @p0", CInt(id))
                 Store.Exec("delete from agents where clientId = @p0 or agentUserId = @p0", CInt(id))
                 Store.Exec("delete from gridStyles where userId = @p0", CInt(id))
+                Store.Exec("delete from tmpAcls where authType = 1 and userId = @p0", CInt(id))
                 l.Add(id)
             End If
         Next

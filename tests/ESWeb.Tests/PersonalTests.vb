@@ -41,6 +41,8 @@ Public Class PersonalTests
         Assert.Contains("请至少选择一个代理人。", b.Submit("sa/AgentSet.aspx", "btn_save"))
         Assert.Contains("保存成功。", b.Submit("sa/AgentSet.aspx", "btn_save", "hidIds", "3", "hidNames", "李四", "hidSphere", "0",
                                                "hidAllTmpIds", "1", "rdoEnd", "rdoNoDate"))
+        ' Saved with the page's own dates (today, no end), the deputy may work for the user at once.
+        Assert.Contains("<option value=""1"">系统管理员</option>", mSite.SignIn("lisi", "123456").Get("main/selectReplacer.aspx"))
         Dim page As String = b.Get("sa/AgentSet.aspx")
         Assert.Matches("<tr id=""AG3""><td[^>]*>3</td><td[^>]*>1</td><td>销售部</td><td>李四</td>.*'part' selected.*费用报销单", page)
         ' The template picker the row opens lists the class and ticks the row's template.

@@ -30,7 +30,7 @@ Public Class RecordListTests
     End Sub
 
     ''' <summary>The postback target of a row's link (lock-, delete-, unDo- ...) in the list, found by the row's record.</summary>
-    Private Shared Function RowLink(ByVal page As String, ByVal rcId As String, ByVal id As String) As String
+    Friend Shared Function RowLink(ByVal page As String, ByVal rcId As String, ByVal id As String) As String
         Dim row As String = Regex.Match(page, ">" & rcId & "</td>.*?</tr>", RegexOptions.Singleline).Value
         Return Regex.Match(row, "id=""" & id & "-\d+""[^>]*__doPostBack\(&#39;([^&]*)&#39;").Groups(1).Value
     End Function

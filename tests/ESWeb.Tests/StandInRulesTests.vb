@@ -46,12 +46,14 @@ Public Class StandInRulesTests
     End Sub
 
     <Fact>
-    Public Sub GroupNodesNarrowTheToDoListAndTheRecordList()
+    Public Sub GroupNodesNarrowTheToDoListTheDoneListAndTheRecordList()
         Dim b As Browser = mSite.SignIn("lisi", "123456")
         Dim sales As String = b.Get("main/todolist.aspx?tid1=1&repref=1" & Grp("销售部"))
         Assert.Contains("王五", sales)
         Assert.DoesNotContain("张三", sales)
         Assert.Contains("张三", b.Get("main/todolist.aspx?tid1=1&repref=1" & Grp("财务部")))
+        Assert.Contains("wiId=WI0001", b.Get("Appfunc/havedone.aspx?tid=1&repref=1" & Grp("销售部")))
+        Assert.DoesNotContain("wiId=WI0001", b.Get("Appfunc/havedone.aspx?tid=1&repref=1" & Grp("财务部")))
         Dim admin As Browser = mSite.SignIn("admin", "admin")
         admin.Get("Appfunc/rcFrame.aspx?repref=1&flag=TRWC" & Grp("财务部"))
         Dim list As String = admin.Get("Appfunc/dataQuery.aspx")
@@ -110,11 +112,13 @@ Public Class StandInRulesTests
     Public Sub ADeputysTreeHoldsTheTemplatesHeIsGiven()
         Dim b As Browser = mSite.SignIn("lisi", "123456")
         b.Get("main/Frameset.aspx?conid=2")
-        Const item As String = "todolist.aspx?tid1=1&amp;repref=1"""
+        Const item As String = "todolist.aspx?tid1=1&amp;repref=1""", menuItem As String = "rcFrame.aspx?repref=1&amp;"
         Assert.Contains(item, b.Get("main/left_begin.aspx"))
+        Assert.Contains(menuItem, b.Get("main/left_begin.aspx"))
         Store("update agents set sphere = 0, tmpIds = '81' where clientId = 2 and agentUserId = 3")
         Try
             Assert.DoesNotContain(item, b.Get("main/left_begin.aspx"))
+            Assert.DoesNotContain(menuItem, b.Get("main/left_begin.aspx"))
             Assert.DoesNotContain("ProcStateTree.aspx?wiId=", b.Get("main/todolist.aspx"))
         Finally
             Store("update agents set sphere = 1, tmpIds = '' where clientId = 2 and agentUserId = 3")
@@ -137,7 +141,7 @@ Public Class StandInRulesTests
     Public Sub DeputiesKeepToTheirPeriodAndGoWithTheirUser()
         Store("insert into users (id, login, name, pwd, deptId) values (951, 'u951', '钱十', 'x', 1);" &
               "insert into agents (clientId, agentUserId, sphere, beginTime, dueTime) values (60, 3, 1, '2026-11-01', '2026-11-30'), (60, 951, 1, '2026-12-01', null);" &
-              "insert into gridStyles values (951, 'CInRowNum', '5')")
+              "insert into gridStyles values (951, 'CInRowNum', '5'); insert into tmpAcls (rtId, authType, userId, userName, r) values ('1', 1, 951, '钱十', 1)")
         Dim page As String = mSite.SignIn("lisi", "123456").Get("main/selectReplacer.aspx")
         Assert.Contains("<option value=""2"">张三</option>", page)
         Assert.DoesNotContain("赵六", page)
@@ -146,6 +150,7 @@ Public Class StandInRulesTests
         Assert.DoesNotContain("不存在", agents)
         Assert.DoesNotContain("id=""AG951""", agents)
         Assert.Equal(0L, Store("select count(*) from gridStyles where userId = 951"))
+        Assert.Equal(0L, Store("select count(*) from tmpAcls where authType = 1 and userId = 951"))
     End Sub
 
     <Fact>
