@@ -100,6 +100,8 @@ function WorkBook_init(n) {
     })(t);
   }
   window.addEventListener('pagehide', ES.leave);
+  // 由浏览器缓存退回的页面，其表单已离开会话：重新打开
+  window.addEventListener('pageshow', function (e) { if (e.persisted) location.replace(location.href); });
   var cur = document.getElementById('txtCurSheet');
   clkSheet(parseInt(cur && cur.value || '0', 10), 0);
   ES.loadRows();

@@ -3,11 +3,6 @@
 <html>
 <head><meta charset="utf-8" /><title><%# mRm.GetString("S00009") %></title><link rel="stylesheet" href="../css/site.css" />
 <script type="text/javascript">
-  // An item opened read-only: the tree is refreshed and the record opens in this frame.
-  function todoWi(url, flag) {
-    if (parent.leftFrame) parent.leftFrame.location.reload();
-    window.location.href = url;
-  }
   // The checked items are filled in together on the batch page, shown over the list.
   function BatchDowiClick(url) {
     var f = document.getElementById('batchFrame');

@@ -46,9 +46,10 @@
       $('hidTmpClassId').value = id;
       $('txtRtClass').value = fullName.split(',').pop();
     }
-    // Checked before the form goes: a name and at least one role; the access list goes into hidRoles/hidDepts.
+    // Checked before the form goes: a name, an address and at least one role; the access list goes into hidRoles/hidDepts.
     function checkUrlData() {
       if ($('txtUrlName').value.replace(/\s/g, '') == '') { alert('链接名称不能为空。'); return false; }
+      if ($('txtUrlPath').value.replace(/\s/g, '') == '') { alert('链接地址不能为空。'); return false; }
       if (roles.length == 0) { alert('请选择可使用该链接的角色。'); return false; }
       $('hidRoles').value = roles.map(function (r) { return r.id + '|' + r.name; }).join(':');
       $('hidDepts').value = roles.map(function (r) { return r.deptIds + '|' + r.deptNames; }).join(':');

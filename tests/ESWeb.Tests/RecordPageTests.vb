@@ -57,6 +57,18 @@ Public Class RecordPageTests
     End Sub
 
     <Fact>
+    Public Sub ARecordStartedWithNewCanBeDeletedByItsCreator()
+        Dim b As Browser = mSite.SignIn("zhangsan", "123456")
+        Dim page As String = b.Get("Appfunc/main.aspx?repref=1&aepUrl=rcFrame.aspx&flag=TRWC&isReadOnly=0")
+        Edit(b, Key(page), 3, 2, "新增后删除")
+        b.Post("requesturl/rtlverify.aspx?k=" & Key(page), "data", "[]")
+        Assert.Contains("保存成功", b.Submit(SaveUrl(page), "btnSave", "GridUser$ctl01$txtUser", "3"))
+        b.Get("Appfunc/rcFrame.aspx?repref=1&flag=TRWC&fldId=" & Uri.EscapeDataString("事由_$") & "&fldV=" & Uri.EscapeDataString("新增后删除_$"))
+        Dim rcId As String = Regex.Match(page, "var sRcid_main = '(\w+)'").Groups(1).Value
+        Assert.NotEqual("", RecordListTests.RowLink(b.Get("Appfunc/dataQuery.aspx"), rcId, "delete"))
+    End Sub
+
+    <Fact>
     Public Sub EmptyRequiredFieldStopsTheSave()
         Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Dim k As String = Key(b.Get("Appfunc/main.aspx?repref=1&aepUrl=rcFrame.aspx&flag=TRWC&isReadOnly=0"))
@@ -161,6 +173,20 @@ Public Class RecordPageTests
         lisi.Post("requesturl/leave.aspx?k=" & k, "useBy", "leaveMain")
         zhangsan.Post("requesturl/leave.aspx?k=" & Key(zhangsan.Get(url)), "useBy", "leaveMain")
         Assert.Contains("ES.ActiveBook.readonly = false;", OpenWorkItem(lisi, "张三的会议费报销，请审批"))
+    End Sub
+
+    <Fact>
+    Public Sub AReloadedRecordPageKeepsTheRecord()
+        Dim lisi As Browser = mSite.SignIn("lisi", "123456"), zhangsan As Browser = mSite.SignIn("zhangsan", "123456")
+        Const url As String = "Appfunc/main.aspx?repref=1&rcId=RC0004&flag=TRWC&isReadOnly=0"
+        ' The reloaded page opens the record before the old page's leave arrives.
+        Dim k As String = Key(lisi.Get(url)), k2 As String = Key(lisi.Get(url))
+        lisi.Post("requesturl/leave.aspx?k=" & k, "useBy", "leaveMain")
+        Assert.Contains("pageLoadError = true", zhangsan.Get(url))
+        lisi.Post("requesturl/leave.aspx?k=" & k2, "useBy", "leaveMain")
+        Dim page As String = zhangsan.Get(url)
+        Assert.Contains("ES.ActiveBook.readonly = false;", page)
+        zhangsan.Post("requesturl/leave.aspx?k=" & Key(page), "useBy", "leaveMain")
     End Sub
 
     <Fact>

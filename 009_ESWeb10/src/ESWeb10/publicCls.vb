@@ -761,7 +761,13 @@ Public Class publicCls
         If currBookDatas.Count = 0 Then Exit Sub
         If currBookDatas.ContainsKey(bookKey) = False Then Exit Sub
         Dim bData As BookData = CType(currBookDatas.Item(bookKey), BookData)
-        ESVbPub.checkInBook(CType(page.Session("conn"), connInfo), bData.thisBook, removeBookDataFromSession)
+        ' A reloaded page has opened the record anew before the old page's leave comes: the record stays taken.
+        Dim heldAgain As Boolean = False
+        For Each otherKey As String In currBookDatas.Keys
+            Dim other As BookData = CType(currBookDatas.Item(otherKey), BookData)
+            If otherKey <> bookKey AndAlso Not other.thisBook.IsReadOnly AndAlso other.thisBook.RcId = bData.thisBook.RcId Then heldAgain = True
+        Next
+        If Not heldAgain Then ESVbPub.checkInBook(CType(page.Session("conn"), connInfo), bData.thisBook, removeBookDataFromSession)
         If removeBookDataFromSession Then
             currBookDatas.Remove(bookKey)
             If currBookDatas.Count = 0 Then Exit Sub
