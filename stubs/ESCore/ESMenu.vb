@@ -57,8 +57,8 @@ Partial Public Class ESMenu
     ''' </summary>
     Public Function GetAll(ByVal userId As Integer, ByVal replacerId As Integer, ByVal b3 As Boolean, ByVal p4 As Object) As Boolean
         mItems.Clear()
-        For Each r As DataRow In Store.Query("select c.rtId, c.name, c.classId from tmps c, (select @p0 as userId) w where " &
-                                             ESWorkItems.GivenToDeputy.Replace("@p5", "@p1") & " order by c.classId, c.name", userId, replacerId).Rows
+        For Each r As DataRow In Store.Query("select c.rtId, c.name, c.classId from tmps c where " & ESWorkItems.GivenToDeputy("@p0", "@p1") &
+                                             " order by c.classId, c.name", userId, replacerId).Rows
             Dim a As ESTmpAci = ESTmpAci.OfUser(CStr(r("rtId")), userId)
             If Not (a.r OrElse a.u OrElse a.c) Then Continue For
             Dim flag As String = If(a.c, If(a.r OrElse a.u, "TRWC", "TW"), If(a.u, "TRW", "TR"))
@@ -86,7 +86,7 @@ Partial Public Class ESMenu
         Dim t As DataTable = Store.Query("select c.rtId, t.name, t.classId, coalesce((select min(x.id) from xlTables x where x.rtId = c.rtId), 0) as tId," &
             " case when w.state = 2 then 2 when w.state = 1 then 1 else 0 end as menu from workItems w join cases c on c.rcId = w.rcId join tmps t on t.rtId = c.rtId" &
             " where w.userId = @p0 and (w.state = 1 and @p3 = 1 or @p3 <> 1 and (w.state = 0 or (w.state = 2 and @p1 <> 'no' and (@p1 = '' or w.comDate between @p1 and @p2))))" &
-            " and (@p4 = 0 or c.rtId = (select x.rtId from xlTables x where x.id = @p4)) and " & ESWorkItems.GivenToDeputy &
+            " and (@p4 = 0 or c.rtId = (select x.rtId from xlTables x where x.id = @p4)) and " & ESWorkItems.GivenToDeputy("w.userId", "@p5") &
             " group by c.rtId, menu order by menu, t.name", userId, f(0), f(1), CInt(state), tid, CLng(If(agentId, 0)))
         For Each r As DataRow In t.Rows
             mItems.Add(New CESType_ESMenuItem With {.Id = r("rtId") & "/" & r("tId") & "-" & r("menu"), .Name = CStr(r("name")),

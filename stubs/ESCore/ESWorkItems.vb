@@ -31,9 +31,11 @@ Partial Public Class ESWorkItems
 
     Private mState As CESType_ConnState
 
-    ''' <summary>SQL: template c.rtId (of work item w's record c) is one that user w.userId has given his deputy @p5 (sphere 1: all, else tmpIds; @p5 0: no deputy).</summary>
-    Friend Const GivenToDeputy As String = "(@p5 = 0 or exists (select 1 from agents a where a.clientId = w.userId and a.agentUserId = @p5" &
-        " and (a.sphere = 1 or instr(',' || a.tmpIds || ',', ',' || c.rtId || ',') > 0)))"
+    ''' <summary>SQL: template c.rtId is one that user has given his deputy (sphere 1: all, else tmpIds; deputy 0: none), both SQL expressions.</summary>
+    Friend Shared Function GivenToDeputy(ByVal user As String, ByVal deputy As String) As String
+        Return "(" & deputy & " = 0 or exists (select 1 from agents a where a.clientId = " & user & " and a.agentUserId = " & deputy &
+            " and (a.sphere = 1 or instr(',' || a.tmpIds || ',', ',' || c.rtId || ',') > 0)))"
+    End Function
 
     Public Sub connect(ByVal state As CESType_ConnState)
         mState = state
@@ -81,7 +83,7 @@ Partial Public Class ESWorkItems
         Dim args As New List(Of Object) From {userId, rtId, rcId, wiId, CInt(state1), agentId}
         Dim where As String = " from workItems w join cases c on c.rcId = w.rcId left join users u on u.id = c.creBy" &
             " where w.userId = @p0 and (@p1 = '' or c.rtId = @p1) and (@p2 = '' or w.rcId = @p2) and (@p3 = '' or w.wiId = @p3)" &
-            " and (@p4 < 0 or w.state1 = @p4) and " & GivenToDeputy & " and w.state " &
+            " and (@p4 < 0 or w.state1 = @p4) and " & GivenToDeputy("w.userId", "@p5") & " and w.state " &
             If(state = CESEnum_wiState.wi_open_all, "in (0, 1)", If(state = CESEnum_wiState.All, ">= 0", "= " & CInt(state))) &
             ESxlTable.CondSql(args, grpFilter, cond)
         totalCount = CInt(Store.Scalar("select count(*)" & where, args.ToArray()))
