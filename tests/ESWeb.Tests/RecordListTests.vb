@@ -1,6 +1,4 @@
-Imports System.IO
 Imports System.Text.RegularExpressions
-Imports Mono.Data.Sqlite
 Imports Xunit
 
 ''' <summary>The record frame and list, cell files and links, and the spreadsheet client's handlers, over HTTP as a user runs them.</summary>
@@ -12,20 +10,9 @@ Public Class RecordListTests
         mSite = site
     End Sub
 
-    ''' <summary>Data of this test put straight into the site's store (made by the sign-in before).</summary>
-    Private Shared Sub StoreExec(ByVal sql As String)
-        Using cn As New SqliteConnection("Data Source=" & Path.Combine(SiteFixture.Root, "site", "App_Data", "server.db3") & ";Version=3;")
-            cn.Open()
-            Using cmd As SqliteCommand = cn.CreateCommand()
-                cmd.CommandText = sql
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
-
     ''' <summary>A record of template 1 with its 报销人.</summary>
     Private Shared Sub AddRecord(ByVal rcId As String, ByVal who As String, Optional ByVal creBy As Integer = 1)
-        StoreExec("insert into cases (rcId, rtId, creBy, creDate) values ('" & rcId & "', '1', " & creBy & ", '2026-12-14 10:00:00');" &
+        SiteFixture.Store("insert into cases (rcId, rtId, creBy, creDate) values ('" & rcId & "', '1', " & creBy & ", '2026-12-14 10:00:00');" &
                   "insert into caseData (rcId, tId, rowNo, fldId, v) values ('" & rcId & "', 1, 1, 1, '" & who & "')")
     End Sub
 
@@ -79,7 +66,7 @@ Public Class RecordListTests
         Dim b As Browser = mSite.SignIn("lisi", "123456")
         For Each rc As String In {"RC0201", "RC0202"}
             AddRecord(rc, "李四", 3)
-            StoreExec("insert into workItems (wiId, rcId, userId, state, tName, creDate, comDate, isFirst) values ('W" & rc & "a', '" & rc & "', 3, 2, '填报', '2026-12-14 10:00:00', '2026-12-14 10:00:00', 2);" &
+            SiteFixture.Store("insert into workItems (wiId, rcId, userId, state, tName, creDate, comDate, isFirst) values ('W" & rc & "a', '" & rc & "', 3, 2, '填报', '2026-12-14 10:00:00', '2026-12-14 10:00:00', 2);" &
                       "insert into workItems (wiId, rcId, userId, state, state1, tName, creDate) values ('W" & rc & "b', '" & rc & "', 4, 0, " & If(rc = "RC0201", 0, 1) & ", '财务审核', '2026-12-14 10:00:00')")
         Next
         b.Get("Appfunc/rcFrame.aspx?repref=1&flag=TRWC")
@@ -128,7 +115,7 @@ Public Class RecordListTests
     <Fact>
     Public Sub OpenLinkSendsAUrlLinkWithTheCellsValue()
         Dim b As Browser = mSite.SignIn("zhangsan", "123456")
-        StoreExec("update xlFields set linkType = 2, linkUrl = 'http://example.com/find', linkPara = 'who=1' where id = 1")
+        SiteFixture.Store("update xlFields set linkType = 2, linkUrl = 'http://example.com/find', linkPara = 'who=1' where id = 1")
         Try
             Dim k As String = Regex.Match(b.Post("requesturl/newCaseByXl.aspx?k=", "TmpID", "1"), """k"":""(\w+)""").Groups(1).Value
             Assert.Contains("href=""http://example.com/find?who=%e5%bc%a0%e4%b8%89""", b.Get("requesturl/openLink.aspx?k=" & k & "&fld=1&r=2&c=2"))
@@ -137,7 +124,7 @@ Public Class RecordListTests
             Assert.Contains(Uri.EscapeDataString("链接字段无效。").ToLower(), r)
             Assert.Contains("window.close()", r)
         Finally
-            StoreExec("update xlFields set linkType = 1, linkUrl = '', linkPara = '报销人=1' where id = 1")
+            SiteFixture.Store("update xlFields set linkType = 1, linkUrl = '', linkPara = '报销人=1' where id = 1")
         End Try
     End Sub
 End Class

@@ -4,6 +4,7 @@ Imports System.Net
 Imports System.Linq
 Imports System.Net.Http
 Imports System.Text.RegularExpressions
+Imports Mono.Data.Sqlite
 Imports Xunit
 
 ''' <summary>The site as the README starts it, on a fresh server store; one for all HTTP tests.</summary>
@@ -24,10 +25,25 @@ Public Class SiteFixture
 
     Public Sub New()
         Run("stop " & Port)
-        Dim store As String = Path.Combine(Root, "site", "App_Data", "server.db3")
-        If File.Exists(store) Then File.Delete(store)
+        If File.Exists(StorePath) Then File.Delete(StorePath)
         Run(CStr(Port))
     End Sub
+
+    Private Shared ReadOnly StorePath As String = Path.Combine(Root, "site", "App_Data", "server.db3")
+
+    ''' <summary>Runs statements on the site's store (values as @p0, @p1 ...); the first value of the last query comes back.</summary>
+    Public Shared Function Store(ByVal sql As String, ByVal ParamArray args() As Object) As Object
+        Using cn As New SqliteConnection("Data Source=" & StorePath & ";Version=3;")
+            cn.Open()
+            Using cmd As SqliteCommand = cn.CreateCommand()
+                cmd.CommandText = sql
+                For i As Integer = 0 To args.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, args(i))
+                Next
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
 
     Private Shared Sub Run(ByVal args As String)
         Dim p As Process = Process.Start(New ProcessStartInfo("bash", Path.Combine(Root, "start.sh") & " " & args) With {.UseShellExecute = False})

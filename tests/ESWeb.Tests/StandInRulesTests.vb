@@ -1,7 +1,5 @@
-Imports System.IO
 Imports System.Net
 Imports System.Text.RegularExpressions
-Imports Mono.Data.Sqlite
 Imports Xunit
 
 ''' <summary>
@@ -15,17 +13,6 @@ Public Class StandInRulesTests
     Public Sub New(ByVal site As SiteFixture)
         mSite = site
     End Sub
-
-    ''' <summary>Runs statements on the site's store; the first value of the last query comes back.</summary>
-    Private Shared Function Store(ByVal sql As String) As Object
-        Using cn As New SqliteConnection("Data Source=" & Path.Combine(SiteFixture.Root, "site", "App_Data", "server.db3") & ";Version=3;")
-            cn.Open()
-            Using cmd As SqliteCommand = cn.CreateCommand()
-                cmd.CommandText = sql
-                Return cmd.ExecuteScalar()
-            End Using
-        End Using
-    End Function
 
     Private Shared Function Grp(ByVal dept As String) As String
         Return "&fldId=" & Uri.EscapeDataString("部门_$") & "&fldV=" & Uri.EscapeDataString(dept & "_$")
@@ -63,7 +50,7 @@ Public Class StandInRulesTests
 
     <Fact>
     Public Sub BatchChecksTheRequiredFieldsAndPassesTheItemsOn()
-        Store("insert into cases (rcId, rtId, creBy, creDate) values ('RC0801', '1', 3, '2026-12-14 12:00:00');" &
+        SiteFixture.Store("insert into cases (rcId, rtId, creBy, creDate) values ('RC0801', '1', 3, '2026-12-14 12:00:00');" &
               "insert into workItems (wiId, rcId, userId, state, tName, wiDesc, creDate) values ('W0801', 'RC0801', 3, 0, '部门审批', '批量的报销，请审批', '2026-12-14 12:00:00')")
         Dim b As Browser = mSite.SignIn("lisi", "123456")
         Const url As String = "main/todoBatch.aspx?tid=1&rtid=1&swiIds=W0801&srcIds=RC0801"
@@ -115,20 +102,20 @@ Public Class StandInRulesTests
         Const item As String = "todolist.aspx?tid1=1&amp;repref=1""", menuItem As String = "rcFrame.aspx?repref=1&amp;"
         Assert.Contains(item, b.Get("main/left_begin.aspx"))
         Assert.Contains(menuItem, b.Get("main/left_begin.aspx"))
-        Store("update agents set sphere = 0, tmpIds = '81' where clientId = 2 and agentUserId = 3")
+        SiteFixture.Store("update agents set sphere = 0, tmpIds = '81' where clientId = 2 and agentUserId = 3")
         Try
             Assert.DoesNotContain(item, b.Get("main/left_begin.aspx"))
             Assert.DoesNotContain(menuItem, b.Get("main/left_begin.aspx"))
             Assert.DoesNotContain("ProcStateTree.aspx?wiId=", b.Get("main/todolist.aspx"))
         Finally
-            Store("update agents set sphere = 1, tmpIds = '' where clientId = 2 and agentUserId = 3")
+            SiteFixture.Store("update agents set sphere = 1, tmpIds = '' where clientId = 2 and agentUserId = 3")
         End Try
         Assert.Equal("<TREENODES />", b.Get("requesturl/getTreeWI.aspx?t=notGrp&tid=99&url=x"))
     End Sub
 
     <Fact>
     Public Sub ADepartmentAdministratorKeepsToHisDepartment()
-        Store("insert into users (id, login, name, pwd, deptId) values (952, 'u952', '郑九', '8d969eef6ecad3c29a3a629280e686cf0c3f5d5a86aff3ca12020c923adc6c92', 1);" &
+        SiteFixture.Store("insert into users (id, login, name, pwd, deptId) values (952, 'u952', '郑九', '8d969eef6ecad3c29a3a629280e686cf0c3f5d5a86aff3ca12020c923adc6c92', 1);" &
               "insert into userRoles values (952, 60); insert into deptAdmins values (3, 952)")
         Dim b As Browser = mSite.SignIn("u952", "123456")
         Assert.DoesNotContain("disabled", Regex.Match(b.Get("sys/sysDept.aspx?deptId=3&deptName=x"), "<input[^>]*id=""btnOk""[^>]*>").Value)
@@ -139,7 +126,7 @@ Public Class StandInRulesTests
 
     <Fact>
     Public Sub DeputiesKeepToTheirPeriodAndGoWithTheirUser()
-        Store("insert into users (id, login, name, pwd, deptId) values (951, 'u951', '钱十', 'x', 1);" &
+        SiteFixture.Store("insert into users (id, login, name, pwd, deptId) values (951, 'u951', '钱十', 'x', 1);" &
               "insert into agents (clientId, agentUserId, sphere, beginTime, dueTime) values (60, 3, 1, '2026-11-01', '2026-11-30'), (60, 951, 1, '2026-12-01', null);" &
               "insert into gridStyles values (951, 'CInRowNum', '5'); insert into tmpAcls (rtId, authType, userId, userName, r) values ('1', 1, 951, '钱十', 1)")
         Dim page As String = mSite.SignIn("lisi", "123456").Get("main/selectReplacer.aspx")
@@ -149,13 +136,13 @@ Public Class StandInRulesTests
         Dim agents As String = mSite.SignIn("sysadm", "admin").Get("sa/AgentSet.aspx")
         Assert.DoesNotContain("不存在", agents)
         Assert.DoesNotContain("id=""AG951""", agents)
-        Assert.Equal(0L, Store("select count(*) from gridStyles where userId = 951"))
-        Assert.Equal(0L, Store("select count(*) from tmpAcls where authType = 1 and userId = 951"))
+        Assert.Equal(0L, SiteFixture.Store("select count(*) from gridStyles where userId = 951"))
+        Assert.Equal(0L, SiteFixture.Store("select count(*) from tmpAcls where authType = 1 and userId = 951"))
     End Sub
 
     <Fact>
     Public Sub ARecordOfADeletedUserStaysInTheOthersLists()
-        Store("insert into users (id, login, name, pwd, deptId) values (953, 'u953', '孙九', 'x', 1);" &
+        SiteFixture.Store("insert into users (id, login, name, pwd, deptId) values (953, 'u953', '孙九', 'x', 1);" &
               "insert into cases (rcId, rtId, creBy, creDate) values ('RC0953', '1', 953, '2026-12-14 10:00:00');" &
               "insert into workItems (wiId, rcId, userId, state, tName) values ('WI0953', 'RC0953', 2, 0, '财务审核'), ('WI0954', 'RC0953', 953, 2, '填报')")
         Try
@@ -165,17 +152,17 @@ Public Class StandInRulesTests
             Assert.Contains("WI0953", b.Get("main/todolist.aspx?tid1=1&repref=1"))
             Assert.Contains("""wiId"":""WI0954""", b.Get("requesturl/procstatetree.aspx?wiId=WI0953"))
         Finally
-            Store("delete from workItems where rcId = 'RC0953'; delete from cases where rcId = 'RC0953'")
+            SiteFixture.Store("delete from workItems where rcId = 'RC0953'; delete from cases where rcId = 'RC0953'")
         End Try
     End Sub
 
     <Fact>
     Public Sub ALockedRecordIsNeitherOpenedForEditingNorSaved()
-        Store("insert into cases (rcId, rtId, creBy, creDate) values ('RC0901', '1', 1, '2026-12-14 10:00:00')")
+        SiteFixture.Store("insert into cases (rcId, rtId, creBy, creDate) values ('RC0901', '1', 1, '2026-12-14 10:00:00')")
         Dim b As Browser = mSite.SignIn("admin", "admin")
         Const edit As String = "Appfunc/main.aspx?repref=1&rcId=RC0901&flag=TRWC&isReadOnly=0"
         Dim page As String = b.Get(edit)
-        Store("update cases set lockState = 1 where rcId = 'RC0901'")
+        SiteFixture.Store("update cases set lockState = 1 where rcId = 'RC0901'")
         Dim locked As String = WebUtility.UrlEncode("已被管理员锁定").ToLower()
         Assert.Contains(locked, b.Get(Regex.Unescape(Regex.Match(page, "saveUrl = ""\.\./([^""]+)""").Groups(1).Value)).ToLower())
         Assert.Contains(locked, b.Get(edit).ToLower())

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Text.RegularExpressions
-Imports Mono.Data.Sqlite
 Imports Xunit
 
 ''' <summary>The log, notice, message, view and verify-code jobs, over HTTP as a signed-in user runs them.</summary>
@@ -49,13 +48,7 @@ Public Class ViewsTests
         Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Assert.DoesNotContain("popmsg(""", b.Get("Appfunc/currentMsg.aspx"))
         Threading.Thread.Sleep(2000)
-        Using cn As New SqliteConnection("Data Source=" & Path.Combine(SiteFixture.Root, "site", "App_Data", "server.db3"))
-            cn.Open()
-            Using cmd As New SqliteCommand("insert into messages (userId, sendTime, content) values (2, @t, '报销单已退回')", cn)
-                cmd.Parameters.AddWithValue("@t", Now.ToString("yyyy-MM-dd HH:mm:ss"))
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        SiteFixture.Store("insert into messages (userId, sendTime, content) values (2, @p0, '报销单已退回')", Now.ToString("yyyy-MM-dd HH:mm:ss"))
         ' The page looks again once searchMsgTime (at least 60 seconds) has passed.
         Threading.Thread.Sleep(60000)
         Assert.Contains("popmsg(""您有[1]条新消息"",""报销单已退回"")", b.Get("Appfunc/currentMsg.aspx"))
