@@ -66,21 +66,11 @@ End Class
 
 ''' <summary>The entries of a template's access list, 1-based.</summary>
 Partial Public Class ESTmpAcl
-    Private ReadOnly mItems As New List(Of ESTmpAci)
+    Inherits ESCommon.ESList(Of ESTmpAci)
 
     Public Sub Add(ByVal aci As ESTmpAci)
         mItems.Add(aci)
     End Sub
-
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return mItems.Count
-        End Get
-    End Property
-
-    Public Function item(ByVal i As Integer) As ESTmpAci
-        Return mItems(i - 1)
-    End Function
 End Class
 
 Partial Public Class ESTmp

@@ -24,11 +24,10 @@ End Class
 
 ''' <summary>Templates, 1-based.</summary>
 Partial Public Class ESTmps
-    Inherits ESCommon.ESObject
+    Inherits ESCommon.ESList(Of ESTmp)
 
     Private mState As CESType_ConnState
     Private mFilter As CESType_FilterTmp
-    Private ReadOnly mItems As New List(Of ESTmp)
 
     Public Sub conn(ByVal state As CESType_ConnState)
         mState = state
@@ -50,16 +49,6 @@ Partial Public Class ESTmps
         Next
         Return True
     End Function
-
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return mItems.Count
-        End Get
-    End Property
-
-    Public Function item(ByVal i As Integer) As ESTmp
-        Return mItems(i - 1)
-    End Function
 End Class
 
 Partial Public Class ESTmpsClass
@@ -76,10 +65,9 @@ End Class
 
 ''' <summary>Template classes, 1-based, each after its superior.</summary>
 Partial Public Class ESTmpClass
-    Inherits ESCommon.ESObject
+    Inherits ESCommon.ESList(Of ESTmpClassItem)
 
     Private mState As CESType_ConnState
-    Private ReadOnly mItems As New List(Of ESTmpClassItem)
 
     Public Sub conn(ByVal state As CESType_ConnState)
         mState = state
@@ -100,16 +88,6 @@ Partial Public Class ESTmpClass
             Add(t, c.Id, c.FullName)
         Next
     End Sub
-
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return mItems.Count
-        End Get
-    End Property
-
-    Public Function item(ByVal i As Integer) As ESTmpClassItem
-        Return mItems(i - 1)
-    End Function
 End Class
 
 Partial Public Class ESTmpClassClass

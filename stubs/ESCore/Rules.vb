@@ -65,11 +65,10 @@ End Class
 
 ''' <summary>The rules that match the filter, 1-based.</summary>
 Partial Public Class ESRules
-    Inherits ESCommon.ESObject
+    Inherits ESCommon.ESList(Of ESRuleQry)
 
     Private mState As CESType_ConnState
     Private mFilter As CESType_FilterRule
-    Private mItems As New List(Of ESRuleQry)
 
     Public Sub conn(ByVal state As CESType_ConnState)
         mState = state
@@ -101,16 +100,6 @@ Partial Public Class ESRules
             mItems.Add(New ESRuleQry With {.mRow = r})
         Next
     End Sub
-
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return mItems.Count
-        End Get
-    End Property
-
-    Public Function item(ByVal index As Integer) As ESRuleQry
-        Return mItems(index - 1)
-    End Function
 End Class
 
 Partial Public Class ESRulesClass

@@ -115,10 +115,9 @@ End Class
 
 ''' <summary>Departments, 1-based, each after its superior.</summary>
 Partial Public Class ESDepts
-    Inherits ESCommon.ESObject
+    Inherits ESCommon.ESList(Of ESDept)
 
     Private mState As CESType_ConnState
-    Private ReadOnly mItems As New List(Of ESDept)
 
     Public Sub conn(ByVal m_state As CESType_ConnState)
         mState = m_state
@@ -153,16 +152,6 @@ Partial Public Class ESDepts
             Next
         End If
     End Sub
-
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return mItems.Count
-        End Get
-    End Property
-
-    Public Function Item(ByVal i As Integer) As ESDept
-        Return mItems(i - 1)
-    End Function
 End Class
 
 Partial Public Class ESDeptsClass

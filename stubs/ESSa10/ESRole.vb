@@ -209,10 +209,9 @@ End Class
 
 ''' <summary>Roles, 1-based.</summary>
 Partial Public Class ESRoles
-    Inherits ESCommon.ESObject
+    Inherits ESCommon.ESList(Of ESRole)
 
     Private mState As CESType_ConnState
-    Private ReadOnly mItems As New List(Of ESRole)
 
     Public Sub conn(ByVal m_state As CESType_ConnState)
         mState = m_state
@@ -235,16 +234,6 @@ Partial Public Class ESRoles
     ''' <summary>The roles a user is a member of.</summary>
     Public Function GetAllofUser(ByVal userId As Short, ByVal b As Boolean) As Boolean
         Return Load("select * from roles where id in (select roleId from userRoles where userId = @p0) order by id", userId)
-    End Function
-
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return mItems.Count
-        End Get
-    End Property
-
-    Public Function Item(ByVal i As Integer) As ESRole
-        Return mItems(i - 1)
     End Function
 End Class
 

@@ -102,11 +102,10 @@ End Class
 
 ''' <summary>Users, 1-based.</summary>
 Partial Public Class ESUsers
-    Inherits ESCommon.ESObject
+    Inherits ESCommon.ESList(Of ESUser)
 
     Private mState As CESType_ConnState
     Private mFilter As CESType_FilterUser
-    Private ReadOnly mItems As New List(Of ESUser)
 
     Public Sub conn(ByVal m_state As CESType_ConnState)
         mState = m_state
@@ -173,16 +172,6 @@ Partial Public Class ESUsers
     ''' <summary>The users who may design templates.</summary>
     Public Function GetAllDesigner(ByVal userId As Object, ByVal p2 As Integer, ByVal p3 As Integer) As Boolean
         Return Load("isDesigner <> 0")
-    End Function
-
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return mItems.Count
-        End Get
-    End Property
-
-    Public Function Item(ByVal i As Integer) As ESUser
-        Return mItems(i - 1)
     End Function
 End Class
 

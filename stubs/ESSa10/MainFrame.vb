@@ -67,10 +67,9 @@ End Class
 
 ''' <summary>The roles of a user, 1-based.</summary>
 Partial Public Class ESUserRoles
-    Inherits ESCommon.ESObject
+    Inherits ESCommon.ESList(Of CESType_UserRole)
 
     Private mState As CESType_ConnState
-    Private mItems As New List(Of CESType_UserRole)
 
     Public Sub Connect(ByVal m_state As CESType_ConnState)
         mState = m_state
@@ -82,16 +81,6 @@ Partial Public Class ESUserRoles
             mItems.Add(New CESType_UserRole With {.roleId = CInt(r(0))})
         Next
         Return True
-    End Function
-
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return mItems.Count
-        End Get
-    End Property
-
-    Public Function Item(ByVal i As Integer) As CESType_UserRole
-        Return mItems(i - 1)
     End Function
 End Class
 

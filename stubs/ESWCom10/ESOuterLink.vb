@@ -11,21 +11,11 @@ End Structure
 
 ''' <summary>Access entries, 1-based.</summary>
 Partial Public Class ESOuterLinkAcl
-    Private ReadOnly mItems As New List(Of CESType_OuterLinkAci)
+    Inherits ESCommon.ESList(Of CESType_OuterLinkAci)
 
     Public Sub Add(ByVal aci As CESType_OuterLinkAci)
         mItems.Add(aci)
     End Sub
-
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return mItems.Count
-        End Get
-    End Property
-
-    Public Function Item(ByVal i As Integer) As CESType_OuterLinkAci
-        Return mItems(i - 1)
-    End Function
 End Class
 
 Partial Public Class ESOuterLinkAclClass

@@ -3,10 +3,9 @@ Imports ESCommon
 
 ''' <summary>Links, 1-based.</summary>
 Partial Public Class ESOuterLinks
-    Inherits ESCommon.ESObject
+    Inherits ESCommon.ESList(Of ESOuterLink)
 
     Private mState As CESType_ConnState
-    Private ReadOnly mItems As New List(Of ESOuterLink)
 
     Public Sub conn(ByVal m_state As CESType_ConnState)
         mState = m_state
@@ -20,15 +19,5 @@ Partial Public Class ESOuterLinks
             mItems.Add(l)
         Next
         Return True
-    End Function
-
-    Public ReadOnly Property Count() As Integer
-        Get
-            Return mItems.Count
-        End Get
-    End Property
-
-    Public Function Item(ByVal i As Integer) As ESOuterLink
-        Return mItems(i - 1)
     End Function
 End Class
