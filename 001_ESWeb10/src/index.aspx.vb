@@ -238,6 +238,9 @@ Public Class index
                 ' If the code is missing, the box is re-ticked and the OTP field shown again so
                 ' the user can enter it on the next post.
                 If Not chkOtpAuth.Checked Or sOtpPwd = "" Then
+                    If thisConn.m_state.sesId <> "" Then
+                        TerminateSession(thisConn)
+                    End If
                     doError(S00023 + S00636)
                     chkOtpAuth.Checked = True
                     txtOtpAuth.Style.Item("display") = ""
@@ -247,6 +250,9 @@ Public Class index
                     ' inside the S00637 message.
                     pError = OtpAuth(sUid, sOtpPwd, cfgFullPath)
                     If pError <> 0 Then '有錯誤
+                        If thisConn.m_state.sesId <> "" Then
+                            TerminateSession(thisConn)
+                        End If
                         doError(S00023 & rmFunc(S00637, CStr(pError)))
                         Exit Sub
                     End If
@@ -296,6 +302,7 @@ Public Class index
                 innerScript(Me, "window.open('sa/chgPwd.aspx?exp=1&login=" + Server.UrlEncode(txtUid.Text).Replace("'", "%27") + "','resetpwd','toolbar=0,location=0,status=0,menubar=0,scrollbars=0,resizable=0,width=400,height=320');", "JavaScript", "chkpwd", False, 1)
             Else
                 nPwdErr = nPwdErr + 1
+                Session("iErrPwdTimes") = nPwdErr
                 doError(oAgent.errDescription)
             End If
         End If
@@ -389,7 +396,6 @@ next_cookie_process2:
             noticeCount = 0
         End If
         If noticeCount = 0 Then Exit Sub
-        sb.Append("<table>")
         sb.Append("<table style='width:100%;'>")
         For i = 1 To noticeCount
             thisNotice = oNotices.item(i)
