@@ -224,6 +224,7 @@ Public Class AgentSet
             ' btn_save reads the template ids from this field, not from hidTmpIds.
             Me.hidAllTmpIds.Value = sAllTmpIds
         Catch ex As Exception
+            Throw New Exception(ex.ToString)
         End Try
     End Sub
     Private Function JsArg(ByVal s As String) As String
@@ -313,7 +314,10 @@ Public Class AgentSet
                 root.AppendChild(xmlInclude)
             Next
             ESAgent.AgentUsers = root.OuterXml
-            If Not ESAgent.Save() Then errWindow.errDebug(Me, ESAgent.errNumber, ESAgent.errDescription, True)
+            If Not ESAgent.Save() Then
+                errWindow.errDebug(Me, ESAgent.errNumber, ESAgent.errDescription, True)
+                Exit Sub
+            End If
             Response.Write("<Script>alert('" + mRm.GetString("S00554") + "')</script>")
             ' Reloads the page without a postback, so Page_Load runs InitData and showData
             ' against the saved setup.
