@@ -88,7 +88,7 @@ Public Class RequestUrl_applyRules
 
                     If splitsV <> "" Then
                         Dim nameNode As XmlElement
-                        nameNode = allInputVarsNode.SelectSingleNode("InputVars/InputVar[@name='" & splitsC & "' and ../@id='" & splitsN & "']")
+                        nameNode = allInputVarsNode.SelectSingleNode("InputVars/InputVar[@name=" & XPathLiteral(splitsC) & " and ../@id=" & XPathLiteral(splitsN) & "]")
                         If Not nameNode Is Nothing Then
                             nameNode.InnerText = splitsV
                         End If
@@ -193,5 +193,11 @@ ERP:    If moBaseBook IsNot Nothing Then publicCls.SaveBookToSession(Me, moBaseB
         Response.Close()
 
     End Sub
+
+    Private Function XPathLiteral(ByVal value As String) As String
+        If Not value.Contains("'") Then Return "'" & value & "'"
+        If Not value.Contains("""") Then Return """" & value & """"
+        Return "concat('" & value.Replace("'", "',""'"",'") & "')"
+    End Function
 
 End Class
