@@ -27,6 +27,7 @@ Partial Public Class common
             Me.Response.Write(sXhTxt)
             Me.Response.Flush()
             Response.Close()
+            Exit Sub
         End If
         Dim bookKey As String
         Dim opType As String
