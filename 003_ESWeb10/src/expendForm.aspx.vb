@@ -50,6 +50,7 @@ Public Class RequestUrl_expendForm
 			mbHasError = True
 			miErrNum = 64
 			msErrMsg = mRm.GetString("S00272")
+			makeResult()
 		Else
 			Dim hasLoaded As Boolean = False
 			Try
@@ -121,6 +122,7 @@ Public Class RequestUrl_expendForm
 				mbHasError = True
 				miErrNum = 239
 				msErrMsg = ex.Message
+				makeResult()
 				Return
 			End Try
 			saveBookToSession(Me, moBaseBook)
