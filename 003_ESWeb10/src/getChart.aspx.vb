@@ -116,7 +116,6 @@ Public Class getChart
 
         Try
             updateChart = chartCLs.setChart(xmlChartObj, mArrv)
-            updateChart = True
         Catch ex As Exception
             mbHasError = True
             miErrNum = -89
