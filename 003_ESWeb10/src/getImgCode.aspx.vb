@@ -15,6 +15,7 @@ Imports ESWeb10.PubWeb
 Partial Public Class getImgCode
     Inherits ESBasePage
     Implements System.Web.SessionState.IRequiresSessionState
+    Private Shared ReadOnly mImgLock As New Object
 
     Public Enum vfWebCfig
         vfShow = 1
@@ -33,11 +34,13 @@ Partial Public Class getImgCode
         Dim iOprType As Integer
         If Request.QueryString("sType") = Nothing OrElse Request.QueryString("sType") = "" Then
             Call subExitPage(False, 484, mRm.GetString("S00484"))
+            Exit Sub
         End If
         Dim iCodeVerityMode As Integer = 1
         If Request.QueryString("sType") = SendOprType.GetVerity Then
             If Request.QueryString("sSendVfCode") = Nothing OrElse Request.QueryString("sSendVfCode") = "" Then
                 Call subExitPage(False, 479, mRm.GetString("S00479"))
+                Exit Sub
             End If
         End If
         Dim iCodeNum As Integer = vfWebCfig.vfCodeNum
@@ -51,6 +54,7 @@ Partial Public Class getImgCode
                 Dim s As Array = vaVertityCfig.Split(","c)
                 If s.Length < 4 Then
                     Call subExitPage(False, 486, mRm.GetString("S00486"))
+                    Exit Sub
                 Else
                     If s(0) <> Nothing And s(0) <> "" Then
                         iCodeVerityMode = CInt(s(0))
@@ -69,6 +73,7 @@ Partial Public Class getImgCode
 
         Catch ex As Exception
             Call subExitPage(False, -2, ex.Message)
+            Exit Sub
         End Try
 
         Dim iESImgClass As New ESImgCode
@@ -78,6 +83,7 @@ Partial Public Class getImgCode
                 Call subDelImgFile(Me.Session("ImgPath"))
             End If
             Try
+                SyncLock mImgLock
                 ESImgCode.CharNum = iCodeNum
                 ESImgCode.CharMode = iCodeMode
                 If Not Request.QueryString("sWidth") = Nothing And Request.QueryString("sWidth") <> 0 Then
@@ -94,7 +100,7 @@ Partial Public Class getImgCode
 
                 If ESImgCode.CreateImg Then
                     Dim sImgPath As String
-                    Dim sFileName As String = System.DateTime.Now.ToString("yyMMddThhmmssTZD")
+                    Dim sFileName As String = System.DateTime.Now.ToString("yyMMddHHmmss") & Guid.NewGuid().ToString("N")
                     sImgPath = "chart/" & sFileName & ".gif" '从网站路径开始
                     Dim sCode As String = ESImgCode.Code
                     Me.Session("ImgCode") = ESImgCode.Code
@@ -119,6 +125,7 @@ Partial Public Class getImgCode
                     iESImgClass = Nothing
                     Call subExitPage(False, -2, sMsg)
                 End If
+                End SyncLock
             Catch ex As Exception
                 iESImgClass = Nothing
                 Call subExitPage(False, -2, ex.Message)
@@ -131,6 +138,7 @@ Partial Public Class getImgCode
                 ESImgCode.VerityMode = iCodeMode1
                 If ESImgCode.GetVerity(Me.Session("ImgCode"), Request.QueryString("sSendVfCode").Trim()) = True Then
                     iESImgClass = Nothing
+                    Me.Session.Remove("ImgCode")
                     '删除原先的
                     If Me.Session("ImgPath") <> Nothing Then
                         Call subDelImgFile(Me.Session("ImgPath"))
