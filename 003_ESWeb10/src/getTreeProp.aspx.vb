@@ -28,10 +28,11 @@ Partial Public Class getTreeProp
 
         If Me.Session("conn") Is Nothing Then
             errWindow.ResponseErr(Me, -120, mRm.GetString("S00272"))
+            Exit Sub
         End If
 
         ' A blank tid is read as 0 and passed to GetWiTree as the tree id.
-        miTid = CInt(If(Me.Request.Item("tid").Trim = "", 0, CInt(Me.Request.Item("tid").Trim)))
+        miTid = CInt(If(If(Me.Request.Item("tid"), "").Trim = "", 0, CInt(Me.Request.Item("tid").Trim)))
         Dim _esMenu As ESCore.ESMenu
         _esMenu = New ESCore.ESMenu
         _esMenu.conn(thisConn.m_state)
