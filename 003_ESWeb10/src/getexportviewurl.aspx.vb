@@ -43,6 +43,7 @@ Public Class getExportViewUrl
 			Response.Write(exportUrl)
 			Response.Flush()
 			Response.Close()
+			Exit Sub
 		End If
 		sPath = Request("sPath").Trim
 		If sPath = "" Then
