@@ -5,7 +5,7 @@ Partial Public Class leave
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         On Error Resume Next
         If Not Page.IsPostBack Then
-            Dim sUseBy As String = Request.Form("useBy")
+            Dim sUseBy As String = Request.Form("useBy") & ""
             If sUseBy.ToLower = "leavemain" Then
                 publicCls.checkInAtLeave(Me, Request.QueryString("k"), True, False)
             ElseIf sUseBy.ToLower = "leavesavebyxl" Then
