@@ -55,6 +55,7 @@ Public Class newCaseByXl
 			Response.Write(exportUrl)
 			Response.Flush()
 			Response.Close()
+			Exit Sub
 		End If
 		If Me.Request.QueryString("k").Trim <> "" Then
 			If Not mhBookDatas Is Nothing Then
