@@ -42,6 +42,7 @@ Public Class RequestUrl_preSaveByXl
 			Response.Write(mSResult)
 			Response.Flush()
 			Response.Close()
+			Exit Sub
 		End If
 		Dim sReturn As String
 		thisBookKey = Me.Request.QueryString("k")
