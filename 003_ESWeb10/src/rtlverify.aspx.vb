@@ -33,6 +33,7 @@ Public Class RequestUrl_verify
             Response.Write(sOutMsg)
             Response.Flush()
             Response.Close()
+            Exit Sub
         End If
 
         thisBookKey = CType(Request.QueryString("k"), String)
@@ -107,7 +108,7 @@ Public Class RequestUrl_verify
             iT = CType(ht.Item("t"), Integer)
             If ht.ContainsKey("pp") = True Then
                 sPPone = CType(ht.Item("pp"), String)
-                If sPP.IndexOf(sPPone) < 0 Then
+                If (vbCrLf & sPP).IndexOf(vbCrLf & sPPone & vbCrLf) < 0 Then
                     sPP = sPP & sPPone & vbCrLf
                 Else
                     Continue While
