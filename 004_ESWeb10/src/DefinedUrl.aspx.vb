@@ -384,7 +384,11 @@ Partial Class DefinedUrl
 
                 With aclItem
                     ' A blank role id is stored as 0.
-                    .roleId = IIf(vaRole(0).Trim = "", 0, CInt(vaRole(0).Trim))
+                    If vaRole(0).Trim = "" Then
+                        .roleId = 0
+                    Else
+                        .roleId = CInt(vaRole(0).Trim)
+                    End If
                     .roleName = vaRole(1).Trim
                     .deptIds = vaDept(0).Trim
                     .deptNames = vaDept(1).Trim
