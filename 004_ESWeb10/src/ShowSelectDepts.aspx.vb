@@ -4,6 +4,7 @@ Imports adotnet = System.Data
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Web.UI.HtmlControls
+Imports System.Text.RegularExpressions
 
 '-----------------------------------------------------------------------------
 ' 类名：ESWeb10.ShowSelectDepts
@@ -133,8 +134,8 @@ Public Class ShowSelectDepts
 						.Cells(0).Controls.Add(chk)
 
 						.Cells(0).Attributes.Add("onclick", "javascript:GetDeptNames()")
-						' A row is ticked when its id text occurs anywhere inside sDeptIds.
-						If InStr(sDeptIds, .Cells(1).Text) > 0 Then
+						' A row is ticked when its id text occurs in sDeptIds as a whole item, not inside a longer id.
+						If Regex.IsMatch(sDeptIds, "(^|[^0-9A-Za-z])" & Regex.Escape(.Cells(1).Text) & "($|[^0-9A-Za-z])") Then
 							CType(.Cells(0).Controls(0), CheckBox).Checked = True
 						End If
 					End With
