@@ -84,13 +84,16 @@ Public Class ShowSelectRoles
 		Dim arrValue() As String
 		Dim oRole As ESSa10.ESRole
 		Dim sName As String
+		Dim bBuiltIn As Boolean
 
 		arrValue = Split(ViewState("rolesCanSel"), ",")
 		For i = 0 To UBound(arrValue)
 			oRole = New ESSa10.ESRoleClass
 			oRole.conn(thisConn.m_State)
 			oRole.GetOne(1, arrValue(i), False)
-			If oRole.BuiltIn Then
+			bBuiltIn = False
+			bBuiltIn = oRole.BuiltIn
+			If bBuiltIn Then
 				sName = IIf(sName = "", arrValue(i), sName & "," & arrValue(i))
 			End If
 			oRole = Nothing
