@@ -307,7 +307,12 @@ Public Class sysRole
                 .conn(thisConn.m_state)
                 ' For an existing role this loads the stored role by name, so fields not set below
                 ' keep their loaded values.
-                If ViewState("roleName") <> "" Then .GetOne(2, ViewState("roleName"), False)
+                If ViewState("roleName") <> "" Then
+                    If .GetOne(2, ViewState("roleName"), False) = False Then
+                        errWindow.errDebug(Me, .errNumber, .errDescription, True)
+                        Exit Sub
+                    End If
+                End If
                 .Name = txtName.Value
                 .description = txtDesc.Value
                 If ViewState("roleName") = "" Then
@@ -527,7 +532,7 @@ Public Class sysRole
             oHash.Add(sFKey, New nodeValue)
             notParentKey = False
         End If
-        If notKey And notParentKey Then Exit Sub
+        If notKey And notParentKey AndAlso CType(oHash(sKey), nodeValue).parent <> "" Then Exit Sub
 
 
         node = oHash(sKey)
