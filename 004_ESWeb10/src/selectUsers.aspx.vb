@@ -256,10 +256,10 @@ Public Class sysSelectUsers
         Dim sId As String
         Dim i As Integer
         Dim oNode As New Microsoft.Web.UI.WebControls.TreeNode
-        oNode = tvTreeView.Nodes.Item(0)
+        oNode = tvTreeView.Nodes.Item(CInt(tvTreeView.SelectedNodeIndex.Split("."c)(0)))
         ' SelectedNodeIndex is a dotted path such as "0.2.1", which leads to
-        ' Nodes(0).Nodes(2).Nodes(1). The first segment is not read, and the walk always starts at
-        ' the first top-level node.
+        ' Nodes(0).Nodes(2).Nodes(1). The first segment picks the top-level node the walk starts
+        ' from.
         strarr = tvTreeView.SelectedNodeIndex.Split("."c)
         If UBound(strarr) > 0 Then
             For i = 1 To UBound(strarr)
@@ -364,9 +364,9 @@ Public Class sysSelectUsers
             oHash.Add(sFKey, oNodeValue)
             empty2 = False
         End If
-        ' When both keys were already in the table, the call returns without setting text, parent
-        ' or a child link.
-        If empty And empty2 Then
+        ' When both keys were already in the table and the child already has its own record, the
+        ' call returns without setting text, parent or a child link.
+        If empty And empty2 AndAlso CType(oHash(sKey), nodeValue).parent IsNot Nothing Then
             Return
         End If
         ' nodeValue is a Structure, so reading it from the Hashtable gives a copy; both copies
