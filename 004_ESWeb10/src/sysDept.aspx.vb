@@ -120,7 +120,10 @@ Public Class sysDept
             With objQuery
                 .conn(thisConn.m_state)
                 If Me.ViewState("dept") <> "" Then
-                    .GetOne(ESSa10.ESDeptField.esName, Me.ViewState("dept"))
+                    If .GetOne(ESSa10.ESDeptField.esName, Me.ViewState("dept")) = False Then
+                        errWindow.errDebug(Me, objQuery.errNumber, objQuery.errDescription, True)
+                        Exit Sub
+                    End If
                 End If
                 .Name = txtName.Value
                 .no = txtNo.Value
