@@ -186,7 +186,7 @@ Public Class sysSelectDepts
         End If
 
         '全部存在，不再处理
-        If blnChildExists And blnParentExists Then Exit Sub
+        If blnChildExists And blnParentExists And Not CType(oHash(sKey), nodeValue).parent Is Nothing Then Exit Sub
 
         '建立父子集关系
         '1、取节点
@@ -431,7 +431,7 @@ Public Class sysDeptsSet
         End If
 
         '全部存在，不再处理
-        If blnChildExists And blnParentExists Then Exit Sub
+        If blnChildExists And blnParentExists And Not CType(oHash(sKey), nodeValue).parent Is Nothing Then Exit Sub
 
         '建立父子集关系
         '1、取节点
