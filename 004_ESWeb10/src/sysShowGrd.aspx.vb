@@ -668,7 +668,7 @@ Partial Public Class sysShowGrd
 
                     If Not m_deptobj.Delete(sSelIds, Nothing) Then
                         '显示删除确认
-                        sresult = "alert('" & m_deptobj.errDescription & "');"
+                        sresult = "alert('" & System.Web.HttpUtility.JavaScriptStringEncode(m_deptobj.errDescription) & "');"
                         innerScript(Me, sresult, "JavaScript", "showMsgClientScript", True, 0)
                         Exit Try
                     End If
@@ -701,12 +701,14 @@ Partial Public Class sysShowGrd
             innerScript(Me, sScript, "JavaScript", "showMsgClientScript", True, 1)
         ElseIf ViewState("t") = "user" Then
             Dim m_userObj As New ESSa10.ESUserClass
+            Dim bUserDelOk As Boolean = False
             Try
                 m_userObj.conn(thisConn.m_state)
                 If Not m_userObj.Delete_n(sSelIds, sresult) Then
                     errDebug(Me, m_userObj.errNumber, m_userObj.errDescription, True)
                     Exit Try
                 End If
+                bUserDelOk = True
             Catch ex As Exception
                 errDebug(Me, -3001, ex.Message, True)
             Finally
@@ -716,8 +718,10 @@ Partial Public Class sysShowGrd
 
             '删除成功后才更新图标
             Dim sUrl As Object
-            sUrl = "sysShowGrd.aspx?t=" & ViewState("t") & "&rootDeptId=" & ViewState("rootDeptId") & "&rootDeptName=" & ViewState("rootDeptName")
-            Response.Redirect(sUrl)
+            If bUserDelOk Then
+                sUrl = "sysShowGrd.aspx?t=" & ViewState("t") & "&rootDeptId=" & ViewState("rootDeptId") & "&rootDeptName=" & Server.UrlEncode(CStr(ViewState("rootDeptName")))
+                Response.Redirect(sUrl)
+            End If
         End If
         hidSelIds.Value = ""
     End Sub
