@@ -278,7 +278,7 @@ Public Class sysTmpAuth
         ' Row 1 is highlighted from the start, to match the setCurruntRow(1) call that BuiltGrid
         ' registers.
         If iRow = 1 Then
-            tRow.Style.Add("backgroundColor", "#fff5d7")
+            tRow.Style.Add("background-color", "#fff5d7")
         End If
 
         With aci
