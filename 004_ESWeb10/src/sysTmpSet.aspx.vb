@@ -99,6 +99,8 @@ Public Class sysTmpSet
         If oHash.ContainsKey(sKey) = False Then
             oHash.Add(sKey, mynodeValue)
             bKey = False
+        ElseIf CType(oHash.Item(sKey), nodeValue).parent Is Nothing Then
+            bKey = False
         End If
         If oHash.ContainsKey(sFKey) = False Then
             oHash.Add(sFKey, mynodeValue)
