@@ -125,7 +125,7 @@ Dim oFN As nodeValue
             bHead = False
         End If
 
-        If bFind And bHead Then
+        If bFind AndAlso bHead AndAlso Not CType(oHash.Item(sKey), nodeValue).parent Is Nothing Then
         Else
             oFN = oHash.Item(sKey)
             oFN.parent = sFKey
