@@ -57,6 +57,7 @@ Public Class ESWebBook
     ''' <returns></returns>
     Public Function conn(ByVal server As String, ByVal port As Integer) As Boolean
 
+        ResetErr_()
         Dim ag As ESSa10.ESAgent = New ESSa10.ESAgent
         Try
             '开始连接数据库
@@ -90,6 +91,7 @@ Public Class ESWebBook
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function NewCase(ByVal db As String, ByVal rtId As String, ByVal userId As Integer, Optional ByVal initData As String = "") As Boolean
+        ResetErr_()
         Dim esM As ESCore.ESM = New ESCore.ESM
 
         Try
