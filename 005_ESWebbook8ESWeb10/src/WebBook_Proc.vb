@@ -617,7 +617,7 @@ Partial Public Class WebBook
             oFs = flds.Split(",")
             For s = 0 To UBound(oFs, 1)
                 Dim fNode As XmlElement = tsNode.SelectSingleNode("t/f[@i='" & oFs(s) & "']")
-                fNode.SetAttribute("st", stId)
+                If Not (fNode Is Nothing) Then fNode.SetAttribute("st", stId)
             Next
         Next
 
@@ -751,7 +751,7 @@ Public Sub dealMenu(ByVal thisBook As BookProp)
     End If
 
     ' A template with no tables has nothing to save.
-    If m_oESTabs.Count = 0 Then
+    If m_oESTabs.Count = 0 AndAlso Not maMenus.ContainsKey("btnSave") Then
         maMenus.Add("btnSave", "disable")
     End If
 
