@@ -50,7 +50,7 @@ Partial Public Class Appfunc_currentMsg
         thisEsm = Nothing
         ' Text is HTML-encoded first, so the <br> and &nbsp; added afterwards stay markup while
         ' message content does not.
-        lsMsgs = HttpUtility.HtmlEncode(lsMsgs).Replace(vbCrLf, "<br>").Replace(" ", "&nbsp;")
+        lsMsgs = HttpUtility.HtmlEncode(lsMsgs).Replace("\", "\\").Replace(vbCrLf, "<br>").Replace(vbLf, "<br>").Replace(" ", "&nbsp;")
         Dim lsErr As String
         If lnMsgNum > 0 Then
             lsErr = "popmsg(""" & publicCls.rmFunc(Resources.res.S00311, lnMsgNum.ToString) & """,""" & lsMsgs & """)"
