@@ -72,7 +72,7 @@ Public Class FileUpload : Inherits ESBasePage : Implements System.Web.SessionSta
                 "" & """, """ & _
                 sRandomFileName & """, """ & _
                 Me.msOpType & """, """ & _
-                sDisplay & """);"
+                JsEscape(sDisplay) & """);"
         sJS &= "</script>"
         Page.ClientScript.RegisterStartupScript(Me.GetType, "upload_notifier", sJS)
 
@@ -126,7 +126,7 @@ Public Class FileUpload : Inherits ESBasePage : Implements System.Web.SessionSta
                 Dim sBaseDir As String = Path.GetFullPath(Server.MapPath("..") & "\chart\")
                 sPath = Path.GetFullPath(sBaseDir & sTempValue)
                 Dim bInBase As Boolean = sPath.StartsWith(sBaseDir, StringComparison.OrdinalIgnoreCase) AndAlso _
-                    sPath.Length > sBaseDir.Length
+                    sPath.Length > sBaseDir.Length AndAlso Not IsServerExecutable(Path.GetExtension(sPath))
                 If bInBase Then
                     File1.PostedFile.SaveAs(sPath)
                 End If
@@ -137,15 +137,15 @@ Public Class FileUpload : Inherits ESBasePage : Implements System.Web.SessionSta
 
                         sJScriptHead &= "feedback(""" & _
                             "" & """, """ & _
-                            Server.UrlPathEncode(sTempValue) & """, """ & _
+                            JsEscape(Server.UrlPathEncode(sTempValue)) & """, """ & _
                             Me.msOpType & """,""" & _
-                            sFileName & """);"
+                            JsEscape(sFileName) & """);"
                     Else
                         sJScriptHead &= "feedback(""" & _
                             "" & """, """ & _
-                            sTempValue & """, """ & _
+                            JsEscape(sTempValue) & """, """ & _
                             Me.msOpType & """,""" & _
-                            sFileName & """);"
+                            JsEscape(sFileName) & """);"
 
                     End If
 
@@ -223,6 +223,28 @@ Public Class FileUpload : Inherits ESBasePage : Implements System.Web.SessionSta
         DBPub.SetDbCol(dbCol(5), fldId, "rtfId", ESCommon.CESEnum_DataType.String, False, "=", False, False)
         m_oDba.DeleteTable(sCaseTable, dbCol, "", "")
     End Sub
+
+    Private Shared Function JsEscape(ByVal s As String) As String
+        If s Is Nothing Then Return String.Empty
+        Dim sb As New System.Text.StringBuilder(s.Length)
+        For Each ch As Char In s
+            Dim iCode As Integer = AscW(ch)
+            If ch = "\"c Then
+                sb.Append("\\")
+            ElseIf iCode < 32 OrElse iCode = &H2028 OrElse iCode = &H2029 OrElse "<>'""&".IndexOf(ch) >= 0 Then
+                sb.Append("\u").Append(iCode.ToString("x4"))
+            Else
+                sb.Append(ch)
+            End If
+        Next
+        Return sb.ToString()
+    End Function
+
+    Private Shared Function IsServerExecutable(ByVal sExt As String) As Boolean
+        If sExt Is Nothing Then Return False
+        Dim sList() As String = {"aspx", "asp", "asa", "asax", "ascx", "ashx", "asmx", "axd", "cdx", "cer", "cshtml", "vbhtml", "master", "rem", "soap", "svc", "shtml", "shtm", "stm", "idc", "htr", "php"}
+        Return Array.IndexOf(sList, sExt.Trim().TrimStart("."c).ToLowerInvariant()) >= 0
+    End Function
 
 
 End Class
