@@ -149,7 +149,7 @@ Public Class Main1
         Page.ClientScript.RegisterStartupScript(Me.GetType(), "test", str)
 
         str = "<SCRIPT LANGUAGE=javascript>"
-        str = str & " document.createStyleSheet(""../tmpStyles/" & hidCssFile1.Value & """); "
+        str = str & " document.createStyleSheet(""../tmpStyles/" & toJsString(hidCssFile1.Value) & """); "
         str = str & "</SCRIPT>"
         Page.ClientScript.RegisterClientScriptBlock(Me.GetType(), "css", str)
 
@@ -226,7 +226,8 @@ Public Class Main1
 
         If insertBy = 1 Then
             Dim oTtRoot As XmlElement = moBaseBook.moTsNode
-            oCell = oTtRoot.SelectSingleNode("t/f[@sh='" & txtCurSheet.Value + 1 & "' and @r1<=" & hidCurR.Value & " and " & hidCurR.Value & "<=@r2 and @c1<=" & hidCurC.Value & " and " & hidCurC.Value & "<=@c2 ]")
+            oCell = oTtRoot.SelectSingleNode("t/f[@sh='" & txtCurSheet.Value + 1 & "' and @r1<=" & CLng(hidCurR.Value) & " and " & CLng(hidCurR.Value) & "<=@r2 and @c1<=" & CLng(hidCurC.Value) & " and " & CLng(hidCurC.Value) & "<=@c2 ]")
+            If oCell Is Nothing Then Exit Sub
             oTmpNode = oCell.ParentNode
             If insertAt Is Nothing OrElse insertAt.Length = 0 Then
                 insertAt = "r"
@@ -425,16 +426,17 @@ Public Class Main1
             Dim bHasWaitFor As Boolean = False
 
 TryAgain:
+            Application.Lock()
             If CType(Application("WritingCssFiles"), Hashtable).ContainsKey(sFile) Then
+                Application.UnLock()
                 Thread.Sleep(1000)
                 bHasWaitFor = True
                 GoTo TryAgain
             Else
                 If Not bHasWaitFor Then
-                    Application.Lock()
                     CType(Application("WritingCssFiles"), Hashtable).Add(sFile, Now())
-                    Application.UnLock()
                 End If
+                Application.UnLock()
             End If
 
             If bHasWaitFor Then
@@ -1222,7 +1224,7 @@ TryAgain:
             If pnew2 Is Nothing Then Exit Sub
             mainPanel = pnew2.FindControl("PanelMain" & sSheet)
             If mainPanel Is Nothing Then Exit Sub
-            path = Environment.CurrentDirectory & "\chart\" & oImgNode.GetAttribute("path")
+            path = (Request.PhysicalApplicationPath & "chart\" & oImgNode.GetAttribute("path")).Replace("\"c, System.IO.Path.DirectorySeparatorChar)
             If System.IO.File.Exists(path) Then
                 img = System.Drawing.Image.FromFile(path)
             Else
@@ -1231,6 +1233,7 @@ TryAgain:
             If img IsNot Nothing Then
                 scaleX = img.HorizontalResolution
                 scaleY = img.VerticalResolution
+                img.Dispose()
             Else
                 scaleX = 96
                 scaleY = 96
