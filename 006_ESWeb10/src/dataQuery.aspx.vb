@@ -1094,12 +1094,13 @@ lableEnd:
             Dim iLenLong As Integer = 0
             ' Formatting covers visible columns after the first data column, and skips the rcId
             ' column.
-            For i = miFixCol To iCnt3 - 1
-                If e.Item.Cells(CInt(i)).Visible And i > miFixCol And i <> thisColIndex.rcId + miFixCol Then
+            Dim iFix As Integer = CInt(IIf(CType(sender, DataGrid).ID.ToLower = "dbgrid1", miFixCol, 0))
+            For i = iFix To iCnt3 - 1
+                If e.Item.Cells(CInt(i)).Visible And i > iFix And i <> thisColIndex.rcId + iFix Then
                     tmpStr = e.Item.Cells(CInt(i)).Text.Trim
                     If tmpStr <> "" Then
                         ' 根据日期格式设置时间显示格式
-                        If IsDate(tmpStr) And e.Item.DataItem(CInt(i - miFixCol)).GetType.ToString.ToLower = "system.datetime" Then
+                        If IsDate(tmpStr) And e.Item.DataItem(CInt(i - iFix)).GetType.ToString.ToLower = "system.datetime" Then
                             If Hour(CDate(tmpStr)) = 0 And Minute(CDate(tmpStr)) = 0 And Second(CDate(tmpStr)) = 0 Then
                                 e.Item.Cells(CInt(i)).Text = CDate(tmpStr).ToShortDateString()
                             End If
