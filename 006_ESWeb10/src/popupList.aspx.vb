@@ -145,6 +145,8 @@ Partial Class popupList
                 moArrv = inc.mainfunc.joinClnArrvToSession(Request.QueryString("data"), Page, ViewState("thisBookKey"), True)
             Catch ex As Exception
                 '出现异常
+                errWindow.errDebug(Me, -3001, ex.Message)
+                Exit Sub
             End Try
         End If
 
@@ -220,7 +222,9 @@ Partial Class popupList
         Next
         ViewState("isMultiSel") = f.multiSelList
 
-        If t.style = ESCore.CESEnum_TabStyle.kesOneRowUnit Or (t.style = ESCore.CESEnum_TabStyle.kesOneR1CntLvlDown And f.HeadMark = 1) Then
+        If mcrd Is Nothing Then
+            ViewState("TabNum") = 0
+        ElseIf t.style = ESCore.CESEnum_TabStyle.kesOneRowUnit Or (t.style = ESCore.CESEnum_TabStyle.kesOneR1CntLvlDown And f.HeadMark = 1) Then
             ViewState("TabNum") = mcrd.GetAttribute("r2") - r + 1
         ElseIf t.style = ESCore.CESEnum_TabStyle.kesOneColUnit Or (t.style = ESCore.CESEnum_TabStyle.kesOneR1CntLvlDown And f.HeadMark = 2) Then
             ViewState("TabNum") = mcrd.GetAttribute("c2") - c + 1
@@ -258,7 +262,7 @@ Partial Class popupList
             Dim rAgent As New ESCore.ESRuleAgent
             rAgent.connect(thisConn.m_state, thisConn.conn)
             rAgent.initForApply(thisBook.RtId, thisConn.m_state.userId, thisBook.RcId, thisBook.kk, thisBook.wftName, oTabs.TabsProp)
-            If msParas.Length > 0 Then '过滤条件中有固定参数
+            If Len(msParas) > 0 Then '过滤条件中有固定参数
                 getParasD()
             End If
         End If
@@ -664,6 +668,7 @@ Partial Class popupList
             rs = a_oList.ExecuteGrp(ViewState("ExpSpec"), , , , thisBook.RtId, thisBook.kk, thisConn.conn)
             If a_oList.errNumber <> 0 Then
                 errWindow.errDebug(Me, a_oList.errNumber - vbObjectError, a_oList.errDescription)
+                Exit Sub
             End If
             If a_oList.CountListFld() = 0 Or rs.RowCount = 0 Then
                 tv.Nodes.Add(New TreeNode(mRm.GetString("S00107"), mRm.GetString("S00107")))
@@ -681,7 +686,7 @@ Partial Class popupList
                     For cc = 0 To rs.FieldCount - 1
                         If InStr("," & sGrouping & ",", "," & rs.get_FieldName(CShort(cc)) & ",") > 0 Then '是分组列
                             If rs.get_RowFields(r, cc).ToString = "" Then
-                                s1 = s1 & cc
+                                s1 = s1 & "\" & cc
                             Else
                                 s1 = s1 & "\" & rs.get_RowFields(r, cc).ToString
                             End If
