@@ -122,6 +122,8 @@ Public Class Scratch
                 Try
                     Me.moArrv = mainfunc.joinClnArrvToSession(Me.Page.Request.QueryString("data"), Me.Page, ViewState("thisBookKey"), True)
                 Catch ex As Exception
+                    errWindow.errDebug(Me, -3001, ex.Message, True)
+                    Exit Sub
                 End Try
             End If
 
@@ -409,6 +411,7 @@ PROC_EXIT:
             End If
 
             j = 0
+            sFk = ""
             For i = 0 To UBound(arr)
                 j = j + arr(i)
                 If iLen = arr(0) Then
@@ -491,7 +494,7 @@ PROC_EXIT:
                 Exit Function
 
             Case GlobalVar.CeTreeValType.CeTree_table
-                If Len(f.StdFilter) = 0 Then
+                If f Is Nothing OrElse Len(f.StdFilter) = 0 Then
                     oRs = oTree.Execute(thisBook.RtId, thisBook.kk)
                     If oTree.errNumber <> 0 Then
                         errWindow.errDebug(Me, oTree.errNumber - vbObjectError, oTree.errDescription, True)
@@ -515,7 +518,7 @@ PROC_EXIT:
                     oAgent.connect(thisConn.m_state, thisConn.conn)
                     oAgent.initForApply(thisBook.RtId, thisConn.m_state.userId, thisBook.RcId, thisBook.kk, thisBook.wftName, oTabs.TabsProp)
 
-                    If msParas.Length > 0 Then   '给全局变量数组赋值
+                    If Len(msParas) > 0 Then   '给全局变量数组赋值
                         Call getParasD()
                     End If
 
@@ -559,6 +562,9 @@ PROC_EXIT:
             Exit Sub
         End If
         Dim oField As System.Xml.XmlElement
+        If moTpRoot Is Nothing Then
+            Exit Sub
+        End If
         oField = moTpRoot.SelectSingleNode("ts/t/f[@i='" & msRtfId & "']")
         If oField Is Nothing Then
             Exit Sub
@@ -607,6 +613,9 @@ PROC_EXIT:
         tRc = moRcXml.CreateElement("d")
 
         Dim oTab As System.Xml.XmlElement
+        If moTpRoot Is Nothing Then
+            Exit Sub
+        End If
         oField = moTpRoot.SelectSingleNode("ts/t/f[@i='" & Me.msRtfId & "']")
         If Not (oField.Attributes.GetNamedItem("tpara") Is Nothing) Then
 
