@@ -118,7 +118,7 @@ Public Class selUser1
             oHash.Add(sFKey, oParentNode)
             b2 = False
         End If
-        If b1 And b2 Then
+        If b1 AndAlso Not CType(oHash.Item(sKey), nodeValue).parent Is Nothing Then
         Else
             oChildNode = CType(oHash.Item(sKey), nodeValue)
             oChildNode.parent = sFKey
