@@ -39,7 +39,7 @@ Public Class externalLink_preMain
             If Request.QueryString("RcId") IsNot Nothing Then sRcId = Request.QueryString("RcId")
 
             Dim iMaxpagesize As Integer
-            If Request.QueryString("PageSize") IsNot Nothing Then iMaxpagesize = Request.QueryString("PageSize")
+            If Request.QueryString("PageSize") IsNot Nothing Then Integer.TryParse(Request.QueryString("PageSize"), iMaxpagesize)
 
             Dim _Server As String = publicCls.GetSettings("Server", "")
             Dim _Port As String = publicCls.GetSettings("Port", "7777")
