@@ -159,6 +159,12 @@ Partial Public Class main_left_begin
         ClearSpaceChar = sStr
     End Function
 
+    Private Function XPathLiteral(ByVal s As String) As String
+        If s.IndexOf("'") < 0 Then Return "'" & s & "'"
+        If s.IndexOf("""") < 0 Then Return """" & s & """"
+        Return "concat('" & s.Replace("'", "',""'"",'") & "')"
+    End Function
+
 
     Private Function GetParas(ByVal sPath As String, ByVal sPara As String) As String
         Dim busPara, busPara2(), busParaA() As String
@@ -223,7 +229,7 @@ Partial Public Class main_left_begin
         End If
 
         '处理路径
-        oMenu = CType(oMenuRoot.SelectSingleNode("descendant::menu[@path='" & sFullDirectory & "']"), XmlElement)
+        oMenu = CType(oMenuRoot.SelectSingleNode("descendant::menu[@path=" & XPathLiteral(sFullDirectory) & "]"), XmlElement)
         If (oMenu Is Nothing) Then
             '表示节点不存在,先创建节点
 
@@ -246,7 +252,7 @@ Partial Public Class main_left_begin
                     Array.Copy(dirs, 0, newArr, 0, i + 1)
                     sFullDirectory = Join(newArr, ",")
                     'get node
-                    n = CType(oMenu.SelectSingleNode("menu[@path='" & sFullDirectory & "']"), XmlElement)
+                    n = CType(oMenu.SelectSingleNode("menu[@path=" & XPathLiteral(sFullDirectory) & "]"), XmlElement)
                     If (n Is Nothing) Then
                         n = NewNode(oMenu, value, path:=sFullDirectory)
                     End If
@@ -294,7 +300,7 @@ Partial Public Class main_left_begin
                 If sUrl.IndexOf(",") >= 0 Then
                     ' Only "EsOuterLink,1,url" is unpacked. Any other URL that contains commas is
                     ' used as it stands.
-                    aUrl = sUrl.Split(",")
+                    aUrl = sUrl.Split(New Char() {","c}, 3)
 
                     If aUrl(0) = "EsOuterLink" AndAlso aUrl.Length >= 3 Then
                         sWinMode = aUrl(1)
@@ -522,7 +528,7 @@ Partial Public Class main_left_begin
                             End If
                         Next
                         If ifContinue Then
-                            sUrl = ClearSpaceChar(.url)
+                            sUrl = ClearSpaceChar(.url) & ""
                             If InStr(sUrl.ToLower, HTTP_STRING) = 0 AndAlso InStr(sUrl.ToLower, "https://") = 0 Then
                                 sUrl = HTTP_STRING & sUrl
                             End If
@@ -537,11 +543,10 @@ Partial Public Class main_left_begin
                     End If
                 End With
             Next
-            Exit Function
+            Return True
         Catch ex As Exception
             Throw New System.Exception(ex.ToString())
         Finally
-            ShowTree_OuterLink = True
             outerLinks = Nothing
         End Try
     End Function
