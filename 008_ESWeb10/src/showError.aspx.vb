@@ -42,7 +42,7 @@ Public Class Main_showError
         lblNumber.Text = HttpUtility.HtmlEncode(Request.QueryString("errNumber"))
         ' Encoding runs before Replace, so the inserted <br> tags stay markup while the message
         ' text stays plain. Only CR-LF pairs become breaks; a lone LF is left as is.
-        lblError.Text = HttpUtility.HtmlEncode(Request.QueryString("errMessage").ToString).Replace(vbCrLf, "<br><br>")
+        lblError.Text = HttpUtility.HtmlEncode(If(Request.QueryString("errMessage"), String.Empty)).Replace(vbCrLf, "<br><br>")
         lblDesc.Text = mRm.GetString("S00070")
     End Sub
 End Class
