@@ -458,6 +458,7 @@ not_get_items:
             Me.lblRecordNum.Text = 0
             ViewState("PageCount") = 1
             ViewState("CurrentPageIndex") = 0
+            Call ShowButton()
             Return
         End Try
 
