@@ -287,7 +287,7 @@ Public Class ESCalculator
                     lr1 = -1
                     lr2 = -1
                     For i = 0 To CDbl(pcNode.GetAttribute("c1_n")) - CDbl(pcNode.GetAttribute("c1"))
-                        If CDbl(pcNode.GetAttribute("c1")) + i <= c And c <= CDbl(pcNode.GetAttribute("c1_n")) + i Then
+                        If CDbl(pcNode.GetAttribute("c1")) + i <= c And c <= CDbl(pcNode.GetAttribute("c2")) + i Then
                             If lr1 = -1 Then lr1 = i
                         Else
                             If lr1 <> -1 Then
@@ -461,7 +461,7 @@ Public Class ESCalculator
                         End If
                     End If
                     If bIsRngMergeDiff Then
-                        If iC1MergeDiff > arrcol.Count - 1 Or iC2MergeDiff > arrcol.Count - 1 Then
+                        If iC1MergeDiff > CType(arrcol.Item(iR1MergeDiff), ArrayList).Count - 1 Or iC2MergeDiff > CType(arrcol.Item(iR1MergeDiff), ArrayList).Count - 1 Then
                             iC1MergeDiff = CInt(pcNode.GetAttribute("c1"))
                             iC2MergeDiff = CInt(pcNode.GetAttribute("c2"))
                         End If
@@ -801,7 +801,7 @@ Public Class ESCalculator
                         fValue = hCell("v")
                         Dim port As String
                         port = fcNode.GetAttribute("t")
-                        If TypeName(fcNode.GetAttribute("top")) = "String" Then Continue For
+                        If Not IsNumeric(fcNode.GetAttribute("top")) Then Continue For
                         If CDbl(fcNode.GetAttribute("top")) = 0 Then
                             condition = IIf(InStr(CStr(fValue), port) > 0, True, False)
                         ElseIf CDbl(fcNode.GetAttribute("top")) = 1 Then
