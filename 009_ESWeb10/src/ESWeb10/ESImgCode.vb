@@ -115,7 +115,11 @@ Public Class ESImgCode
             Dim rect As New Rectangle(0, 0, bmp.Width, bmp.Width)
             lineBrush = New LinearGradientBrush(rect, System.Drawing.Color.Blue, System.Drawing.Color.Purple, 1.2F, True)
             g.DrawString(msCode, ftWord, lineBrush, 2, 2)
-            g.DrawRectangle(New Pen(System.Drawing.Color.SaddleBrown), 0, 0, bmp.Width - 1, bmp.Height - 1)
+            Dim pnBorder As New Pen(System.Drawing.Color.SaddleBrown)
+            g.DrawRectangle(pnBorder, 0, 0, bmp.Width - 1, bmp.Height - 1)
+            pnBorder.Dispose()
+            lineBrush.Dispose()
+            ftWord.Dispose()
 
             Dim streamer As MemoryStream
             streamer = New MemoryStream
