@@ -162,8 +162,9 @@ Public Class ESVbPub
                 esm = Nothing
             End If
         Catch e As Exception
+            Throw
         End Try
-        ' Runs even if a step above threw, so the session can hold a partly filled connInfo.
+        ' Runs only when every step above completed, so the session holds a fully filled connInfo.
         page.Session("conn") = thisConn
     End Sub
 
