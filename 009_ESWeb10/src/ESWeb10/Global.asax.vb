@@ -64,6 +64,9 @@ Public Class [Global]
         Dim hashEntry As IEnumerator
         Dim thisBook As BookData
         If Session.Item("conn") Is Nothing Then
+            Application.Lock()
+            Application.Item("SessionCount") -= 1
+            Application.UnLock()
             Return
         End If
         If Session.Item("conn") IsNot Nothing Then
