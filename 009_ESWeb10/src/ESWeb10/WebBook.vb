@@ -668,7 +668,7 @@ Namespace ESWeb10
                 Err.Raise(m_oESTabs.errNumber, , m_oESTabs.errDescription)
             End If
 
-            If m_oESTabs.Count = 0 Then
+            If m_oESTabs.Count = 0 AndAlso Not maMenus.ContainsKey("btnSave") Then
                 maMenus.Add("btnSave", "disable")
             End If
         End Sub
