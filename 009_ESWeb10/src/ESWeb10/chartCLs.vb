@@ -45,7 +45,7 @@ Partial Public Class chartCLs
             Left = CSng(ChartNode.GetAttribute("top"))
         End If
 
-        Dim chartFloaty As Panel = CType(Panel3.FindControl("chartBox_" & CStr(sheet) & "_" & no.ToString), System.Web.UI.WebControls.Panel)
+        Dim chartFloaty As Panel = CType(Panel3.FindControl("chartBox" & CStr(sheet) & "_" & no.ToString), System.Web.UI.WebControls.Panel)
         If (chartFloaty Is Nothing) Then
             chartFloaty = New Panel
             chartFloaty.ID = "chartBox" & CStr(sheet) & "_" & no.ToString
