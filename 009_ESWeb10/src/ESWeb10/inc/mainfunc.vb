@@ -7,7 +7,7 @@ Imports System.Xml
 Namespace ESWeb10.inc
 Public Module mainfunc
     Function getXHID(ByVal coll As NameValueCollection) As String
-        Dim XHID As String = coll.GetValues("xh-id")(0).ToString
+        Dim XHID As String = If(coll.GetValues("xh-id") Is Nothing, "", coll.GetValues("xh-id")(0).ToString)
         Return XHID
     End Function
 
