@@ -110,7 +110,9 @@ Public Class publicCls
                 objDataRow = objTable.NewRow
                 With objDataRow
                     .Item(0) = ""
-                    .Item(1) = Resources.res.S00061
+                    If objTable.Columns.Count > 1 Then
+                        .Item(1) = Resources.res.S00061
+                    End If
                 End With
                 objTable.Rows.Add(objDataRow)
             End If
@@ -171,7 +173,7 @@ Public Class publicCls
                     Return 1
                 End If
             ElseIf String.Compare(sText, "[noText]") <> 0 Then
-                objItem = objDropDownList.Items.FindByValue(sText.Trim)
+                objItem = objDropDownList.Items.FindByText(sText.Trim)
                 If objItem Is Nothing = False Then
                     objDropDownList.SelectedIndex = -1
                     objItem.Selected = True
@@ -298,7 +300,11 @@ Public Class publicCls
         For Each obj In pal.Controls
             sT = obj.GetType.Name.ToLower
             If sType.IndexOf("|" + sT + "|") <> -1 Then
-                obj.enabled = False
+                If sT = "htmlinputtext" Then
+                    obj.Disabled = True
+                Else
+                    obj.enabled = False
+                End If
             End If
             If sT = "panel" Then
                 setPanelDisabled(obj)
@@ -525,7 +531,7 @@ Public Class publicCls
     End Function
     Public Shared Function toJSON_execTranslate(ByVal s As String) As String
         s = s.Replace("\", "\\")
-        s = s.Replace(vbCrLf, "\n\r")
+        s = s.Replace(vbCrLf, "\r\n")
         s = s.Replace(vbLf, "\n")
         s = s.Replace(vbCr, "\r")
         s = s.Replace(vbBack, "\b")
@@ -732,8 +738,8 @@ Public Class publicCls
         scS = New StringBuilder
         With scS
             .Append("<script language=javascript>" & vbCrLf)
-            .Append("printing.header = """ & node.GetAttribute("head") & """;" & vbCrLf)
-            .Append("printing.footer = """ & node.GetAttribute("foot") & """;" & vbCrLf)
+            .Append("printing.header = """ & toJSON_execTranslate(node.GetAttribute("head")) & """;" & vbCrLf)
+            .Append("printing.footer = """ & toJSON_execTranslate(node.GetAttribute("foot")) & """;" & vbCrLf)
             If node.GetAttribute("way") = 0 Then
                 .Append("printing.portrait = true;" & vbCrLf)
             Else
@@ -1024,7 +1030,9 @@ Public Class publicCls
                 If bIsSpe Then
                     retStr = retStr & "<" & child.Name
                     For Each att In child.Attributes
-                        retStr = retStr & " " & att.Name & "=" & att.Value
+                        If att.Name.ToLower.StartsWith("on") = False AndAlso isScriptUrl(att.Value) = False Then
+                            retStr = retStr & " " & att.Name & "=""" & HttpUtility.HtmlAttributeEncode(att.Value) & """"
+                        End If
                     Next
                     retStr = retStr & ">"
                     If child.HasChildNodes Then
@@ -1035,10 +1043,18 @@ Public Class publicCls
                     retStr = retStr & child.OuterXml.Replace("<", "&lt;").Replace(">", "&gt;")
                 End If
             ElseIf child.NodeType = XmlNodeType.Text Then
-                retStr = retStr & child.InnerText
+                retStr = retStr & HttpUtility.HtmlEncode(child.InnerText)
             End If
         Next
     End Sub
+    Private Shared Function isScriptUrl(ByVal v As String) As Boolean
+        Dim sb As New StringBuilder
+        For Each c As Char In v
+            If Not Char.IsWhiteSpace(c) AndAlso Not Char.IsControl(c) Then sb.Append(Char.ToLower(c))
+        Next
+        Dim t As String = sb.ToString
+        Return t.StartsWith("javascript:") OrElse t.StartsWith("vbscript:")
+    End Function
     Private Shared Function getArrayMark()
         Dim arr As New ArrayList
         arr.Add("html")
