@@ -176,13 +176,12 @@ Public Class ESFormat
                     sTxt = Format(CDate(sV), sNfl)
                 Case "d7"
                     sTxt = CStr(Weekday(CDate(sV)))
-                    ' Weekday counts Sunday as 1, while WeekdayName reads that number against the
-                    ' system's first day of week.
-                    sTxt = WeekdayName(CInt(sTxt), False, FirstDayOfWeek.System)
+                    ' Weekday counts Sunday as 1, and WeekdayName reads that number the same way.
+                    sTxt = WeekdayName(CInt(sTxt), False, FirstDayOfWeek.Sunday)
                 Case "d8"
                     sTxt = CStr(Weekday(CDate(sV)))
                     ' Keeps only the last character of the abbreviated day name.
-                    sTxt = Right(WeekdayName(CInt(sTxt), True, FirstDayOfWeek.System), 1)
+                    sTxt = Right(WeekdayName(CInt(sTxt), True, FirstDayOfWeek.Sunday), 1)
                 Case "d9"
                     sTxt = Format(CDate(sV), sNfl)
                 Case "d10"
@@ -300,16 +299,21 @@ Public Class ESFormat
         Next
         iLen2 = p
         sv = ""
-        ' With units, each digit is followed by its place unit and zeros are kept, so 305 gives
-        ' three, hundreds, zero, tens, five. Without units, 2024 becomes four digit strings.
+        ' With units, each nonzero digit is followed by its place unit, and a run of inner zeros
+        ' gives one zero digit, so 305 gives three, hundreds, zero, five. Without units, 2024
+        ' becomes four digit strings.
         For i = iLen2 To 0 Step -1
             If hasUnit = True Then
-                sv = sv & iTC(1, i) & iTC(2, i)
+                If iTC(0, i) <> "0" Then
+                    sv = sv & iTC(1, i) & iTC(2, i)
+                ElseIf i > 0 AndAlso iTC(0, i - 1) <> "0" Then
+                    sv = sv & iTC(1, i)
+                End If
             Else
                 sv = sv & iTC(1, i)
             End If
         Next
-        If sv.Length > 2 Then
+        If sv.Length >= 2 Then
             ' When the text starts with the one digit followed by the tens unit, the leading digit
             ' is dropped, so 12 with units reads as tens unit plus two. The two-character test
             ' assumes each digit and unit string is one character.
@@ -347,10 +351,10 @@ Public Class ESFormat
                 sTxt = Format(CDate(sV), sNfl)
             Case "d7"
                 sTxt = CStr(Weekday(CDate(sV)))
-                sTxt = WeekdayName(CInt(sTxt), False, FirstDayOfWeek.System)
+                sTxt = WeekdayName(CInt(sTxt), False, FirstDayOfWeek.Sunday)
             Case "d8"
                 sTxt = CStr(Weekday(CDate(sV)))
-                sTxt = Right(WeekdayName(CInt(sTxt), True, FirstDayOfWeek.System), 1)
+                sTxt = Right(WeekdayName(CInt(sTxt), True, FirstDayOfWeek.Sunday), 1)
             Case "d9"
                 sTxt = Format(CDate(sV), sNfl)
             Case "d10"
