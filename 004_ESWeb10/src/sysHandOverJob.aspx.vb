@@ -182,8 +182,8 @@ Public Class sysHandOverJob
             If txtToName.Text <> "" Then
                 tab1.Style.Add("display", "none")
                 tab2.Style.Add("display", "")
-                lblTab1.Style.Add("backgroundColor", "#f0f8ff")
-                lblTab2.Style.Add("backgroundColor", "#3399cc")
+                lblTab1.Style.Add("background-color", "#f0f8ff")
+                lblTab2.Style.Add("background-color", "#3399cc")
             End If
             If grd.Items.Count = 0 Then
                 tab1.Disabled = True
