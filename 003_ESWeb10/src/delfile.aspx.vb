@@ -24,7 +24,7 @@ Public Class delFile
             Return
         End If
 
-        If Request("sfN").Trim = "" Then Return
+        If If(Request("sfN"), "").Trim = "" Then Return
         sFileName = System.IO.Path.GetFileName(Request("sfN").Trim)
         sFileName = Me.Server.MapPath("../chart") + "\" + sFileName
         If System.IO.File.Exists(sFileName) = True Then System.IO.File.Delete(sFileName)

@@ -39,7 +39,7 @@ Public Class getDloadRtUrl
             Exit Sub
         End If
         Dim emlTmp As ESCore.ESTmp
-        If Request("sTid").Trim = "" Then Exit Sub
+        If If(Request("sTid"), "").Trim = "" Then Exit Sub
         Dim sTid As String
         Dim sFilePath As String
         Dim sFilePathForClient As String
