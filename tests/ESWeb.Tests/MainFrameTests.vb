@@ -21,6 +21,13 @@ Public Class MainFrameTests
         Dim tree As String = b.Get("main/left_begin.aspx")
         Assert.Contains("href=""../main/todolist.aspx?tid1=1&amp;repref=1"" target=""main"">费用报销单 (财务报表)</a>", tree)
         Assert.Contains("href=""http://example.com?user=zhangsan"" target=""_blank"">公司网站</a>", tree)
+        ' A link opened in a new window keeps an address with a comma whole.
+        SiteFixture.Store("update outerLinks set url = 'example.com/a?x=1,2' where id = 1")
+        Try
+            Assert.Contains("href=""http://example.com/a?x=1,2&amp;user=zhangsan"" target=""_blank"">公司网站</a>", b.Get("main/left_begin.aspx"))
+        Finally
+            SiteFixture.Store("update outerLinks set url = 'example.com' where id = 1")
+        End Try
         Assert.Contains("<a href=""../sa/chgpwd.aspx"" target=""main"">修改密码</a>", b.Get("main/left_me.aspx"))
         Assert.Contains("<option value=""1"">费用报销单</option>", b.Get("main/left_log.aspx"))
         Assert.Equal("", b.Get("main/left_sys.aspx"))
@@ -130,6 +137,7 @@ Public Class MainFrameTests
     Public Sub ErrorPopupAndOuterFrameShowWhatTheyAreGiven()
         Dim b As Browser = mSite.SignIn("zhangsan", "123456")
         Assert.Contains("<span id=""lblError"">a&lt;b<br><br>c</span>", b.Get("main/showError.aspx?errNumber=5&errMessage=" & Uri.EscapeDataString("a<b" & vbCrLf & "c")))
+        Assert.Contains("<span id=""lblError""></span>", b.Get("main/showError.aspx?errNumber=5"))
         Assert.Contains("src=""../Appfunc/main.aspx?repref=1&rcId=RC0001&wiId=WI0002&aepUrl=preMain.aspx&isReadOnly=0&flag=B""",
                         b.Get("main/Framemain.aspx?op=dowi&repref=1&rcId=RC0001&wiId=WI0002"))
     End Sub

@@ -39,6 +39,9 @@ Public Class PersonalTests
     Public Sub DeputiesAreSavedShownAgainAndRevoked()
         Dim b As Browser = mSite.SignIn("admin", "admin")
         Assert.Contains("请至少选择一个代理人。", b.Submit("sa/AgentSet.aspx", "btn_save"))
+        ' A date the server refuses is reported, and the page does not go on to say it saved.
+        Assert.DoesNotContain("保存成功。", b.Submit("sa/AgentSet.aspx", "btn_save", "hidIds", "3", "hidNames", "李四", "hidSphere", "0",
+                                                      "hidAllTmpIds", "1", "txtBeginDate", "abc"))
         Assert.Contains("保存成功。", b.Submit("sa/AgentSet.aspx", "btn_save", "hidIds", "3", "hidNames", "李四", "hidSphere", "0",
                                                "hidAllTmpIds", "1", "rdoEnd", "rdoNoDate"))
         ' Saved with the page's own dates (today, no end), the deputy may work for the user at once.

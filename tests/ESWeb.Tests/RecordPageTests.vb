@@ -50,6 +50,8 @@ Public Class RecordPageTests
         Dim rcId As String = Regex.Match(page, "var sRcid_main = '(\w+)'").Groups(1).Value
         Dim again As String = b.Get("Appfunc/main.aspx?repref=1&rcId=" & rcId & "&flag=R")
         Assert.Contains("ES.ActiveBook.readonly = true;", again)
+        ' A template without tables opens read-only too.
+        Assert.Contains("ES.ActiveBook.readonly = true;", b.Get("Appfunc/main.aspx?repref=81&flag=R"))
         Assert.Contains(">出差</td>", again)
         Assert.Contains(">7.00</td>", again)
         ' 报销人's link opens 张三's first record, not the new one.

@@ -139,7 +139,7 @@ Public Class WorkbookTests
     <Fact>
     Public Sub FormatShowsNumbersPercentsAndDates()
         Dim sts As New XmlDocument
-        sts.LoadXml("<sts><st t=""1"" nfl=""#,##0.00"" flds=""1""/><st t=""2"" d=""1"" flds=""2""/><st t=""3"" s=""d4"" nfl=""yyyy-mm-dd"" flds=""3""/></sts>")
+        sts.LoadXml("<sts><st t=""1"" nfl=""#,##0.00"" flds=""1""/><st t=""2"" d=""1"" flds=""2""/><st t=""3"" s=""d4"" nfl=""yyyy-mm-dd"" flds=""3""/><st t=""3"" s=""d3"" flds=""4""/></sts>")
         Dim f As New ESFormat(sts.DocumentElement)
         Dim txt As String = ""
         f.getValByStyle("1", "1234.5", txt)
@@ -150,6 +150,8 @@ Public Class WorkbookTests
         Assert.Equal("2026-01-05", txt)
         f.getValByStyle("3", "abc", txt)
         Assert.Equal("", txt)
+        f.getValByStyle("4", "2026-10-20", txt)
+        Assert.Equal("十月二十日", txt)
     End Sub
 
     <Fact>
