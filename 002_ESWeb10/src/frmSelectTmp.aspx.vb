@@ -202,13 +202,13 @@ Public Class frmSelectTmp
                 Dim sName As String
                 sName = sm(i)
                 If i = 0 Then
-                    oNode = FindChild(m_oMenuRoot, sName)
+                    oNode = m_oMenuRoot.SelectSingleNode("Templete[@text=" & publicCls.XPathLiteral(sName) & "]")
                     If oNode Is Nothing Then
                         oNode = NewNode(m_oMenuRoot, sName)
                     End If
                     xmlFloderParent = oNode
                 Else
-                    oNode = FindChild(xmlFloderParent, sName)
+                    oNode = xmlFloderParent.SelectSingleNode("Templete[@text=" & publicCls.XPathLiteral(sName) & "]")
                     If oNode Is Nothing Then
                         oNode = NewNode(xmlFloderParent, sName)
                     End If
@@ -223,14 +223,6 @@ Public Class frmSelectTmp
         PNode.AppendChild(xmlFloder)
         xmlFloder.SetAttribute("text", text)
         NewNode = xmlFloder
-    End Function
-
-    Private Function FindChild(ByVal PNode As XmlElement, ByVal text As String) As XmlElement
-        Dim oChild As XmlNode
-        For Each oChild In PNode.ChildNodes
-            If TypeOf oChild Is XmlElement AndAlso oChild.Name = "Templete" AndAlso CType(oChild, XmlElement).GetAttribute("text") = text Then Return CType(oChild, XmlElement)
-        Next
-        Return Nothing
     End Function
 
     Public Sub showTree(ByVal nodes As Microsoft.Web.UI.WebControls.TreeNodeCollection, ByVal oMenuRoot As XmlElement)

@@ -88,7 +88,7 @@ Public Class RequestUrl_applyRules
 
                     If splitsV <> "" Then
                         Dim nameNode As XmlElement
-                        nameNode = allInputVarsNode.SelectSingleNode("InputVars/InputVar[@name=" & XPathLiteral(splitsC) & " and ../@id=" & XPathLiteral(splitsN) & "]")
+                        nameNode = allInputVarsNode.SelectSingleNode("InputVars/InputVar[@name=" & publicCls.XPathLiteral(splitsC) & " and ../@id=" & publicCls.XPathLiteral(splitsN) & "]")
                         If Not nameNode Is Nothing Then
                             nameNode.InnerText = splitsV
                         End If
@@ -193,11 +193,5 @@ ERP:    If moBaseBook IsNot Nothing Then publicCls.SaveBookToSession(Me, moBaseB
         Response.Close()
 
     End Sub
-
-    Private Function XPathLiteral(ByVal value As String) As String
-        If Not value.Contains("'") Then Return "'" & value & "'"
-        If Not value.Contains("""") Then Return """" & value & """"
-        Return "concat('" & value.Replace("'", "',""'"",'") & "')"
-    End Function
 
 End Class

@@ -116,7 +116,7 @@ Public Class ShowRtClass
         Dim oXmlnode As System.Xml.XmlElement
         ' An item whose name already appears anywhere in the tree, at any depth, is not added
         ' again.
-        oXmlnode = CType(oMenuRoot.SelectSingleNode("descendant::menu[@text=" & ToXPathLiteral(sMenu) & "]"), System.Xml.XmlElement)
+        oXmlnode = CType(oMenuRoot.SelectSingleNode("descendant::menu[@text=" & publicCls.XPathLiteral(sMenu) & "]"), System.Xml.XmlElement)
 
         Dim oTempNode As System.Xml.XmlElement
         If oXmlnode Is Nothing Then
@@ -140,7 +140,7 @@ Public Class ShowRtClass
                 For i As Integer = 0 To iTmp
                     sTmp = saTemp(i)
                     If i = 0 Then
-                        oTempNode = CType(oMenuRoot.SelectSingleNode("menu[@text=" & ToXPathLiteral(sTmp) & "]"), System.Xml.XmlElement)
+                        oTempNode = CType(oMenuRoot.SelectSingleNode("menu[@text=" & publicCls.XPathLiteral(sTmp) & "]"), System.Xml.XmlElement)
                         If oTempNode Is Nothing Then
                             oTempNode = oXml.CreateElement("menu")
                             oMenuRoot.AppendChild(oTempNode)
@@ -154,7 +154,7 @@ Public Class ShowRtClass
                         End If
                         oXmlnode = oTempNode
                     Else
-                        oTempNode = CType(oXmlnode.SelectSingleNode("menu[@text=" & ToXPathLiteral(sTmp) & "]"), System.Xml.XmlElement)
+                        oTempNode = CType(oXmlnode.SelectSingleNode("menu[@text=" & publicCls.XPathLiteral(sTmp) & "]"), System.Xml.XmlElement)
                         If oTempNode Is Nothing Then
                             oTempNode = oXml.CreateElement("menu")
                             oXmlnode.AppendChild(oTempNode)
@@ -218,15 +218,5 @@ Public Class ShowRtClass
             End If
         Next
         Return sb.ToString()
-    End Function
-
-    Private Shared Function ToXPathLiteral(ByVal s As String) As String
-        If s.IndexOf("'"c) < 0 Then
-            Return "'" & s & "'"
-        End If
-        If s.IndexOf(""""c) < 0 Then
-            Return """" & s & """"
-        End If
-        Return "concat('" & s.Replace("'", "',""'"",'") & "')"
     End Function
 End Class

@@ -149,7 +149,7 @@ Partial Public Class ShowRt
       If i = 0 Then
         ' The lookup searches direct children only, so equal names under different parents stay
         ' separate folders.
-        MenuItem = CType(oMenuRoot.SelectSingleNode("menu[@text=" & xpathLiteral(ss) & "]"), System.Xml.XmlElement)
+        MenuItem = CType(oMenuRoot.SelectSingleNode("menu[@text=" & publicCls.XPathLiteral(ss) & "]"), System.Xml.XmlElement)
         If MenuItem Is Nothing Then
           MenuItem = oXml.CreateElement("menu")
           oMenuRoot.AppendChild(MenuItem)
@@ -157,7 +157,7 @@ Partial Public Class ShowRt
         End If
         PreviousItem = MenuItem
       Else
-        MenuItem = CType(PreviousItem.SelectSingleNode("menu[@text=" & xpathLiteral(ss) & "]"), System.Xml.XmlElement)
+        MenuItem = CType(PreviousItem.SelectSingleNode("menu[@text=" & publicCls.XPathLiteral(ss) & "]"), System.Xml.XmlElement)
         If MenuItem Is Nothing Then
           MenuItem = oXml.CreateElement("menu")
           PreviousItem.AppendChild(MenuItem)
@@ -176,12 +176,6 @@ Partial Public Class ShowRt
     MenuItem.SetAttribute("Mid", menuID)
     MenuItem.SetAttribute("img", CStr(CInt(img)))
   End Sub
-
-  Private Function xpathLiteral(ByVal s As String) As String
-    If s.IndexOf("'"c) < 0 Then Return "'" & s & "'"
-    If s.IndexOf(""""c) < 0 Then Return """" & s & """"
-    Return "concat('" & s.Replace("'", "',""'"",'") & "')"
-  End Function
 
   ''' <summary>
   ''' Recursive. Menus with a Mid become leaves carrying the template id; the rest become folders.

@@ -159,12 +159,6 @@ Partial Public Class main_left_begin
         ClearSpaceChar = sStr
     End Function
 
-    Private Function XPathLiteral(ByVal s As String) As String
-        If s.IndexOf("'") < 0 Then Return "'" & s & "'"
-        If s.IndexOf("""") < 0 Then Return """" & s & """"
-        Return "concat('" & s.Replace("'", "',""'"",'") & "')"
-    End Function
-
 
     Private Function GetParas(ByVal sPath As String, ByVal sPara As String) As String
         Dim busPara, busPara2(), busParaA() As String
@@ -229,7 +223,7 @@ Partial Public Class main_left_begin
         End If
 
         '处理路径
-        oMenu = CType(oMenuRoot.SelectSingleNode("descendant::menu[@path=" & XPathLiteral(sFullDirectory) & "]"), XmlElement)
+        oMenu = CType(oMenuRoot.SelectSingleNode("descendant::menu[@path=" & publicCls.XPathLiteral(sFullDirectory) & "]"), XmlElement)
         If (oMenu Is Nothing) Then
             '表示节点不存在,先创建节点
 
@@ -252,7 +246,7 @@ Partial Public Class main_left_begin
                     Array.Copy(dirs, 0, newArr, 0, i + 1)
                     sFullDirectory = Join(newArr, ",")
                     'get node
-                    n = CType(oMenu.SelectSingleNode("menu[@path=" & XPathLiteral(sFullDirectory) & "]"), XmlElement)
+                    n = CType(oMenu.SelectSingleNode("menu[@path=" & publicCls.XPathLiteral(sFullDirectory) & "]"), XmlElement)
                     If (n Is Nothing) Then
                         n = NewNode(oMenu, value, path:=sFullDirectory)
                     End If

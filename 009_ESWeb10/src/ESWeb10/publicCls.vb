@@ -540,6 +540,15 @@ Public Class publicCls
         Return s
 
     End Function
+    ''' <summary>
+    ''' A text as an XPath string literal: in single quotes, in double quotes when it holds a single
+    ''' quote, and through concat when it holds both.
+    ''' </summary>
+    Public Shared Function XPathLiteral(ByVal s As String) As String
+        If s.IndexOf("'"c) < 0 Then Return "'" & s & "'"
+        If s.IndexOf(""""c) < 0 Then Return """" & s & """"
+        Return "concat('" & s.Replace("'", "',""'"",'") & "')"
+    End Function
     Public Shared Function JSONto(ByVal source As String)
         Dim isList As Boolean = False
         Dim isMap As Boolean = False
