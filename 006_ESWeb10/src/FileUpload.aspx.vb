@@ -72,7 +72,7 @@ Public Class FileUpload : Inherits ESBasePage : Implements System.Web.SessionSta
                 "" & """, """ & _
                 sRandomFileName & """, """ & _
                 Me.msOpType & """, """ & _
-                JsEscape(sDisplay) & """);"
+                HttpUtility.JavaScriptStringEncode(sDisplay) & """);"
         sJS &= "</script>"
         Page.ClientScript.RegisterStartupScript(Me.GetType, "upload_notifier", sJS)
 
@@ -137,15 +137,15 @@ Public Class FileUpload : Inherits ESBasePage : Implements System.Web.SessionSta
 
                         sJScriptHead &= "feedback(""" & _
                             "" & """, """ & _
-                            JsEscape(Server.UrlPathEncode(sTempValue)) & """, """ & _
+                            HttpUtility.JavaScriptStringEncode(Server.UrlPathEncode(sTempValue)) & """, """ & _
                             Me.msOpType & """,""" & _
-                            JsEscape(sFileName) & """);"
+                            HttpUtility.JavaScriptStringEncode(sFileName) & """);"
                     Else
                         sJScriptHead &= "feedback(""" & _
                             "" & """, """ & _
-                            JsEscape(sTempValue) & """, """ & _
+                            HttpUtility.JavaScriptStringEncode(sTempValue) & """, """ & _
                             Me.msOpType & """,""" & _
-                            JsEscape(sFileName) & """);"
+                            HttpUtility.JavaScriptStringEncode(sFileName) & """);"
 
                     End If
 
@@ -223,22 +223,6 @@ Public Class FileUpload : Inherits ESBasePage : Implements System.Web.SessionSta
         DBPub.SetDbCol(dbCol(5), fldId, "rtfId", ESCommon.CESEnum_DataType.String, False, "=", False, False)
         m_oDba.DeleteTable(sCaseTable, dbCol, "", "")
     End Sub
-
-    Private Shared Function JsEscape(ByVal s As String) As String
-        If s Is Nothing Then Return String.Empty
-        Dim sb As New System.Text.StringBuilder(s.Length)
-        For Each ch As Char In s
-            Dim iCode As Integer = AscW(ch)
-            If ch = "\"c Then
-                sb.Append("\\")
-            ElseIf iCode < 32 OrElse iCode = &H2028 OrElse iCode = &H2029 OrElse "<>'""&".IndexOf(ch) >= 0 Then
-                sb.Append("\u").Append(iCode.ToString("x4"))
-            Else
-                sb.Append(ch)
-            End If
-        Next
-        Return sb.ToString()
-    End Function
 
     Private Shared Function IsServerExecutable(ByVal sExt As String) As Boolean
         If sExt Is Nothing Then Return False
