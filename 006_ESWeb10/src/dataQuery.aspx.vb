@@ -1094,7 +1094,7 @@ lableEnd:
             Dim iLenLong As Integer = 0
             ' Formatting covers visible columns after the first data column, and skips the rcId
             ' column.
-            Dim iFix As Integer = CInt(IIf(CType(sender, DataGrid).ID.ToLower = "dbgrid1", miFixCol, 0))
+            Dim iFix As Integer = If(CType(sender, DataGrid).ID.ToLower = "dbgrid1", miFixCol, 0)
             For i = iFix To iCnt3 - 1
                 If e.Item.Cells(CInt(i)).Visible And i > iFix And i <> thisColIndex.rcId + iFix Then
                     tmpStr = e.Item.Cells(CInt(i)).Text.Trim
