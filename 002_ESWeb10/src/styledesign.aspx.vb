@@ -103,8 +103,8 @@ Public Class styledesign
                     ' The selection colour differs from the hover colour here, so both scripts
                     ' leave a row alone while its inline colour equals the selection colour.
                     ' Otherwise hovering would wipe out the selected row's colour.
-                    e.Item.Attributes.Add("onmouseover", "var d=document.createElement('div');d.style.backgroundColor='" & JsText(txt_sel1.Text.ToString.Trim.ToLower) & "';if(d.style.backgroundColor!=this.style.backgroundColor){this.style.backgroundColor='" & JsText(txt_sel2.Text.ToString.Trim()) & "'}")
-                    e.Item.Attributes.Add("onmouseout", "var d=document.createElement('div');d.style.backgroundColor='" & JsText(txt_sel1.Text.ToString.Trim.ToLower) & "';if(d.style.backgroundColor!=this.style.backgroundColor){this.style.backgroundColor='" & JsText(txt_colbgcolor.Text.ToString.Trim()) & "'}")
+                    e.Item.Attributes.Add("onmouseover", publicCls.rowHoverScript(JsText(txt_sel1.Text.ToString.Trim.ToLower), JsText(txt_sel2.Text.ToString.Trim())))
+                    e.Item.Attributes.Add("onmouseout", publicCls.rowHoverScript(JsText(txt_sel1.Text.ToString.Trim.ToLower), JsText(txt_colbgcolor.Text.ToString.Trim())))
                 Else
                     ' The selection and hover colours are the same here. The selected row gets no
                     ' onmouseout, so it keeps that colour after the mouse leaves.

@@ -1076,8 +1076,8 @@ lableEnd:
                 ' already showing the selected colour alone. Otherwise the selected row keeps its
                 ' colour on mouseout.
                 If selbgcolor.Trim.ToLower <> thisstyle.thoverColor.Trim.ToLower Then
-                    e.Item.Attributes.Add("onmouseover", "var d=document.createElement('div');d.style.backgroundColor='" & selbgcolor.Trim.ToLower & "';if(d.style.backgroundColor!=this.style.backgroundColor){this.style.backgroundColor='" & thisstyle.thoverColor & "'}")
-                    e.Item.Attributes.Add("onmouseout", "var d=document.createElement('div');d.style.backgroundColor='" & selbgcolor.Trim.ToLower & "';if(d.style.backgroundColor!=this.style.backgroundColor){this.style.backgroundColor='" & thisstyle.thoutColor & "'}")
+                    e.Item.Attributes.Add("onmouseover", publicCls.rowHoverScript(selbgcolor.Trim.ToLower, thisstyle.thoverColor))
+                    e.Item.Attributes.Add("onmouseout", publicCls.rowHoverScript(selbgcolor.Trim.ToLower, thisstyle.thoutColor))
                 Else
                     e.Item.Attributes.Add("onmouseover", "this.style.backgroundColor='" & thisstyle.thoverColor & "'")
                     Dim selectedIndex As Integer = dbGrid1.SelectedIndex

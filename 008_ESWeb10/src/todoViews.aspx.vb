@@ -916,8 +916,8 @@ CMERR:
                 ' When the selected color differs from the hover color, the hover scripts leave
                 ' alone a row that is painted in the selected color.
                 If thisstyle.thselBgColor.Trim.ToLower <> thisstyle.thoverColor.Trim.ToLower Then
-                    e.Item.Attributes.Add("onmouseover", "var d=document.createElement('div');d.style.backgroundColor='" & thisstyle.thselBgColor.Trim.ToLower & "';if(d.style.backgroundColor!=this.style.backgroundColor){this.style.backgroundColor='" & thisstyle.thoverColor & "'}")
-                    e.Item.Attributes.Add("onmouseout", "var d=document.createElement('div');d.style.backgroundColor='" & thisstyle.thselBgColor.Trim.ToLower & "';if(d.style.backgroundColor!=this.style.backgroundColor){this.style.backgroundColor='" & thisstyle.thoutColor & "'}")
+                    e.Item.Attributes.Add("onmouseover", publicCls.rowHoverScript(thisstyle.thselBgColor.Trim.ToLower, thisstyle.thoverColor))
+                    e.Item.Attributes.Add("onmouseout", publicCls.rowHoverScript(thisstyle.thselBgColor.Trim.ToLower, thisstyle.thoutColor))
                 Else
                     e.Item.Attributes.Add("onmouseover", "this.style.backgroundColor='" & thisstyle.thoverColor & "'")
                     Dim selIndex As Integer = dbGrid1.SelectedIndex

@@ -980,8 +980,8 @@ PerfExit:
             ' selected row's background untouched. When they are equal, the selected row gets no
             ' onmouseout, so it keeps the hover colour.
             If thisstyle.thselBgColor.Trim.ToLower <> thisstyle.thoverColor.Trim.ToLower Then
-                e.Item.Attributes.Add("onmouseover", "var d=document.createElement('div');d.style.backgroundColor='" & thisstyle.thselBgColor.Trim.ToLower & "';if(d.style.backgroundColor!=this.style.backgroundColor){this.style.backgroundColor='" & thisstyle.thoverColor & "'}")
-                e.Item.Attributes.Add("onmouseout", "var d=document.createElement('div');d.style.backgroundColor='" & thisstyle.thselBgColor.Trim.ToLower & "';if(d.style.backgroundColor!=this.style.backgroundColor){this.style.backgroundColor='" & thisstyle.thoutColor & "'}")
+                e.Item.Attributes.Add("onmouseover", publicCls.rowHoverScript(thisstyle.thselBgColor.Trim.ToLower, thisstyle.thoverColor))
+                e.Item.Attributes.Add("onmouseout", publicCls.rowHoverScript(thisstyle.thselBgColor.Trim.ToLower, thisstyle.thoutColor))
             Else
                 e.Item.Attributes.Add("onmouseover", "this.style.backgroundColor='" & thisstyle.thoverColor & "'")
                 k = dbGrid1.SelectedIndex

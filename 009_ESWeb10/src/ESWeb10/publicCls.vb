@@ -544,6 +544,13 @@ Public Class publicCls
     ''' A text as an XPath string literal: in single quotes, in double quotes when it holds a single
     ''' quote, and through concat when it holds both.
     ''' </summary>
+    ''' <summary>
+    ''' A grid row's hover script: it paints the row in sColor unless the row shows sSelColor, the
+    ''' two compared in the form the browser reports colours in.
+    ''' </summary>
+    Public Shared Function rowHoverScript(ByVal sSelColor As String, ByVal sColor As String) As String
+        Return "var d=document.createElement('div');d.style.backgroundColor='" & sSelColor & "';if(d.style.backgroundColor!=this.style.backgroundColor){this.style.backgroundColor='" & sColor & "'}"
+    End Function
     Public Shared Function XPathLiteral(ByVal s As String) As String
         If s.IndexOf("'"c) < 0 Then Return "'" & s & "'"
         If s.IndexOf(""""c) < 0 Then Return """" & s & """"
