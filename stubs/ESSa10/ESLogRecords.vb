@@ -26,8 +26,10 @@ Partial Public Class ESLogRecords
         mFilter = flt
     End Sub
 
-    ''' <summary>Fields: 0 time, 1 operator, 2 function, 3 application, 4 session, 5 description, 6 template name.</summary>
-    Public ReadOnly Property GetAll() As IRecordset
+    ''' <summary>Fields: 0 time, 1 operator, 2 function, 3 application, 4 session, 5 description, 6 template name;
+    ''' ordered by ordByFld (the log page's column: description, logtime, repName, operator; ordBy 2 = descending),
+    ''' else newest first.</summary>
+    Public ReadOnly Property GetAll(Optional ByVal ordByFld As String = "", Optional ByVal ordBy As Integer = 0) As IRecordset
         Get
             Dim sql As String = "select l.logTime, coalesce(u.name, '') as operator, l.funcName, l.appNo, l.sesId, l.descr, coalesce(t.name, '') as repName" &
                 " from logs l left join users u on u.id = l.userId left join tmps t on t.rtId = l.rtId where l.logType = @p0"
@@ -54,7 +56,15 @@ Partial Public Class ESLogRecords
                 sql &= " and l.userId = @p" & args.Count
                 args.Add(CStr(mFilter.userId))
             End If
-            Return New IRecordset(Store.Query(sql & " order by l.logTime desc, l.id desc", args.ToArray()))
+            Dim order As String = "l.logTime desc"
+            Select Case LCase(ordByFld)
+                Case "description" : order = "l.descr"
+                Case "logtime" : order = "l.logTime"
+                Case "repname" : order = "repName"
+                Case "operator" : order = "operator"
+            End Select
+            If ordBy = 2 AndAlso order <> "l.logTime desc" Then order &= " desc"
+            Return New IRecordset(Store.Query(sql & " order by " & order & ", l.id desc", args.ToArray()))
         End Get
     End Property
 End Class

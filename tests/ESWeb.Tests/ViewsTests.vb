@@ -29,6 +29,12 @@ Public Class ViewsTests
         Assert.Equal(1, r.Count)
         ' Without an operator the signed-in user's own lines are shown.
         Assert.All(Rows(b.Get("Appfunc/log.aspx?type=4")), Sub(x) Assert.EndsWith("系统管理员", x))
+        ' A column sorts all the lines, not only the page shown (15 a page): the oldest comes first by its text.
+        For i As Integer = 1 To 16
+            SiteFixture.Store("insert into logs (logTime, userId, funcName, descr, appNo, logType) values (@p0, 61, '报表 - 保存', @p1, 3, 2)",
+                              "2026-11-" & (10 + i) & " 08:00:00", If(i = 1, "A", "M") & (10 + i))
+        Next
+        Assert.StartsWith("A11 ", Rows(b.Submit("Appfunc/log.aspx?type=5&startdate=2026-11-01&enddate=2026-11-30&operator=61", "dbGrid1$ctl00$ctl00"))(0))
     End Sub
 
     <Fact>
