@@ -132,7 +132,7 @@ Partial Class popupList
         If Not IsPostBack Then
             ViewState("thisBookKey") = Request.QueryString("k")
         End If
-        thisBookData = mhBookDatas(ViewState("thisBookKey"))
+        If ViewState("thisBookKey") <> "" Then thisBookData = mhBookDatas(ViewState("thisBookKey"))
         thisBook = thisBookData.thisBook
         If ViewState("thisBookKey") = "" Then
             '如果是数据选取

@@ -111,5 +111,7 @@ Public Class ViewsMoreTests
         Assert.Contains("data-id=""销售部王五""", b.Get("Appfunc/scratch.aspx?k=" & k & "&treeName=" & Q("部门人员") & "&id=4&r=3&c=2&paras=0:2:4&data=" & dept))
         Assert.Contains("<td>1</td><td>设置预算</td><td>预算</td>", b.Get("Appfunc/InputVar.aspx?k=" & k & "&sSelRules=1"))
         Assert.Contains("msgbox ""没有需要输入的参数。""", b.Get("Appfunc/InputVar.aspx?k=" & k & "&sSelRules=7"))
+        ' Without a record (no k) a list is picked from as data.
+        Assert.Contains("<td>3</td><td>销售部</td>", b.Get("Appfunc/popupList.aspx?rtId=1&name=" & Q("部门列表") & "&id=2&data=%5B%5D"))
     End Sub
 End Class
