@@ -17,10 +17,10 @@ Partial Public Class Main_todoBatch
 	Public fldNotNull As String = ""
 
     ''' <summary>
-    ''' Runs at the end of every request, including after OK or Cancel, so CheckIn is called again
-    ''' then too.
+    ''' Not tied to the page's Disposed event, which ends every request: the items stay checked out
+    ''' while the user fills them in, and OK and Cancel check them in.
     ''' </summary>
-    Private Sub Page_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+    Private Sub Page_Disposed(ByVal sender As Object, ByVal e As System.EventArgs)
         oEm.connect(Me.thisConn.m_state)
         ' Subtracting vbObjectError gives the component's own error code, e.g. vbObjectError + 5
         ' gives 5.
@@ -104,6 +104,7 @@ Partial Public Class Main_todoBatch
 		End If
 		oEm.connect(Me.thisConn.m_state, Me.thisConn.conn, True)
 		If oEm.DealWis(Me.Session("repref"), Me.ViewState("swiIds"), xmlOut, Me.ViewState("srcIds")) Then
+			Me.checkin()
 			errWindow.innerScript(Me, "putOffShelter();window.parent.ReturnDeptsSet(true);")
 		Else
 			errWindow.innerScript(Me, "putOffShelter()")

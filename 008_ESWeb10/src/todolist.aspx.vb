@@ -1084,7 +1084,7 @@ PerfExit:
     ''' </summary>
     Protected Sub btnBatchDowi_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnBatchDowi.Click
 
-        Dim ReadOnly1 As Boolean, HasOperate As Boolean
+        Dim ReadOnly1 As Boolean, HasOperate As Boolean, HasOperate1 As Boolean
         Dim objESM As New ESCore.ESM
         Dim Strrc1 As String, Strid1 As String
         objESM.Connect(thisConn.m_state)
@@ -1103,10 +1103,11 @@ PerfExit:
             lNum = lNum + 1
             Dim Wid1 As String = dbGrid1.Items(CInt(j)).Cells(thisColIndex.wiId + miFixCol).Text
             Dim Rcid1 As String = dbGrid1.Items(CInt(j)).Cells(thisColIndex.rcId + miFixCol).Text
-            If Not objESM.MarkOpen(Rcid1, Wid1, ReadOnly1, HasOperate, 1) Then
+            If Not objESM.MarkOpen(Rcid1, Wid1, ReadOnly1, HasOperate1, 1) Then
                 lNoNum = lNoNum + 1
             Else
                 lDealNum = lDealNum + 1
+                HasOperate = HasOperate Or HasOperate1
                 ' Ids of successfully opened rows are appended as comma-separated lists for
                 ' CheckOut and the batch page.
                 inc.pubfunc.f_appItemToList(Wid1, Strid1, ",")

@@ -64,9 +64,29 @@ Public Class MainFrameTests
         Dim url As String = Regex.Match(b.Submit(list, "btnBatchDowi", "dbGrid1$ctl01$chkSel", "on"), "BatchDowiClick\('([^']*)'\)").Groups(1).Value
         Assert.Matches("todoBatch.aspx\?tid=1&rtid=1&swiIds=WI000\d&srcIds=RC000\d$", url)
         Assert.Equal("/main/todoBatch.aspx", New Uri(New Uri(mSite.BaseUrl & list), url).AbsolutePath)
+        ' The item stays checked out while the batch page is filled in, until Cancel.
+        Dim wi As String = Regex.Match(url, "swiIds=(\w+)").Groups(1).Value
+        Dim batch As String = New Uri(New Uri(mSite.BaseUrl & list), url).PathAndQuery.Substring(1)
+        b.Get(batch)
+        Assert.Equal("2", CStr(SiteFixture.Store("select lockedBy from workItems where wiId = @p0", wi)))
+        Assert.Contains("ReturnDeptsSet(false)", b.Submit(batch, "", "btnCancel", "取消"))
+        Assert.Equal(DBNull.Value, SiteFixture.Store("select lockedBy from workItems where wiId = @p0", wi))
         Dim none As String = b.Submit(list, "btnBatchDowi")
         Assert.DoesNotContain("BatchDowiClick('", none)
         Assert.Contains("showError.aspx?errMessage=" & Web.HttpUtility.UrlEncode("没有可以处理的工作。"), none)
+    End Sub
+
+    <Fact>
+    Public Sub BatchStopsWhenATickedItemIsHeldByAnother()
+        SiteFixture.Store("insert into cases (rcId, rtId, creBy, creDate) values ('RC0811', '1', 62, '2026-12-14 12:00:00'), ('RC0812', '1', 62, '2026-12-14 12:00:00');" &
+              "insert into workItems (wiId, rcId, userId, state, tName) values ('W0811', 'RC0811', 62, 0, '部门审批'), ('W0812', 'RC0812', 62, 0, '部门审批')")
+        Dim b As Browser = mSite.SignIn("wuba", "123456")
+        Const list As String = "main/todolist.aspx?tid1=1&repref=1"
+        ' Only the first of the two ticked rows is held by lisi.
+        SiteFixture.Store("update workItems set lockedBy = 3 where wiId = @p0", Regex.Match(b.Get(list), "W081\d").Value)
+        Assert.Contains(Web.HttpUtility.UrlEncode("所选工作中有已被他人处理的项目，不能批量处理。"),
+                        b.Submit(list, "btnBatchDowi", "dbGrid1$ctl01$chkSel", "on", "dbGrid1$ctl02$chkSel", "on"))
+        SiteFixture.Store("delete from workItems where wiId in ('W0811', 'W0812'); delete from cases where rcId in ('RC0811', 'RC0812')")
     End Sub
 
     <Fact>
