@@ -95,7 +95,8 @@ Public Class RequestUrl_preSaveByXl
 		Dim oRules As Rules
 		oRules = New Rules()
 		If Not oRules.Rule_Apply("manualApply", RuleIds, Nothing, oConnInfo, mRm, oBaseBook, False, False, False, -1, -1, -1, -1, -1) Then
-
+			errWindow.ResponseErr(Me, oRules.errNumber, oRules.errDesc)
+			Response.End()
 		End If
 		oBaseBook.xl_2_localDb()
 		'保存到session

@@ -102,6 +102,13 @@ Public Class RecordListTests
         Assert.Contains("<f i=""1"" s=""5"" bt=""2"" v=""张三"" />", rc)
         rc = rc.Replace("<f i=""4"" s=""1"" bt=""2"" v="""" />", "<f i=""4"" s=""1"" bt=""2"" v=""年会"" />")
         Assert.Equal("{""isOk"":true}", b.Post("requesturl/preSaveByXl.aspx?k=" & k, "data", New ESCal10.Calculator().EncryptMessage(rc, "")))
+        ' A pre-save rule that fails is reported, not success.
+        SiteFixture.Store("insert into rules (ruleId, rtId, name, ruleType, op, spec) values (91, '1', '保存前', 2, '3', '<sets><set i=""4"">{事由}</set></sets>')")
+        Try
+            Assert.Contains("""errMsg"":""保存前: {事由}""", b.Post("requesturl/preSaveByXl.aspx?k=" & k, "data", New ESCal10.Calculator().EncryptMessage(rc, "")))
+        Finally
+            SiteFixture.Store("delete from rules where ruleId = 91")
+        End Try
         For Each rec As String() In {New String() {"RC0301", "丙"}, New String() {"RC0302", "丁"}}
             AddRecord(rec(0), rec(1), 2)
             r = b.Post("requesturl/ImportExcel.aspx", "sRcid", rec(0), "sRtId", "1", "sFlag", "B", "sKK", "")
