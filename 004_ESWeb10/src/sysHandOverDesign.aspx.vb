@@ -285,7 +285,7 @@ Public Class sysHandOverDesign
 
             Response.Write("<script>window.parent.AfterDeptAdmin();</script>")
         Catch ex As Exception
-
+            errWindow.errDebug(Me, -3001, ex.Message, True)
         Finally
             oDoc = Nothing
         End Try
