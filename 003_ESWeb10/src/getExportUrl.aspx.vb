@@ -71,10 +71,10 @@ Public Class getExportUrl
 		sFile = String.Empty
 		sFilePath = Me.Server.MapPath("../chart") & "\"
 		sFilePath = sFilePath & ran
-		If Request.ServerVariables("SERVER_PORT") = "80" Then
-			sfileRturl = "HTTP://" & Request.ServerVariables("SERVER_NAME") & Request.ServerVariables("URL")
+		If Request.Url.IsDefaultPort Then
+			sfileRturl = Request.Url.Scheme & "://" & Request.ServerVariables("SERVER_NAME") & Request.ServerVariables("URL")
 		Else
-			sfileRturl = "HTTP://" & Request.ServerVariables("SERVER_NAME") & ":" & Request.ServerVariables("SERVER_PORT") & Request.ServerVariables("URL")
+			sfileRturl = Request.Url.Scheme & "://" & Request.ServerVariables("SERVER_NAME") & ":" & Request.ServerVariables("SERVER_PORT") & Request.ServerVariables("URL")
 		End If
 		qry = New ESCore.ESTmp
 		qry.conn(thisConn.m_state, Nothing)

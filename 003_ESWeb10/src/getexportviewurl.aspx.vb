@@ -69,10 +69,10 @@ Public Class getExportViewUrl
 		sFile = String.Empty
 		sFilePath = Me.Server.MapPath("../chart") & "\"
 		sFilePath = sFilePath & ran & ".txt"
-		If Request.ServerVariables("SERVER_PORT") = "80" Then
-			sfileRturl = "HTTP://" & Request.ServerVariables("SERVER_NAME") & Request.ServerVariables("URL")
+		If Request.Url.IsDefaultPort Then
+			sfileRturl = Request.Url.Scheme & "://" & Request.ServerVariables("SERVER_NAME") & Request.ServerVariables("URL")
 		Else
-			sfileRturl = "HTTP://" & Request.ServerVariables("SERVER_NAME") & ":" & Request.ServerVariables("SERVER_PORT") & Request.ServerVariables("URL")
+			sfileRturl = Request.Url.Scheme & "://" & Request.ServerVariables("SERVER_NAME") & ":" & Request.ServerVariables("SERVER_PORT") & Request.ServerVariables("URL")
 		End If
 		qAll = CType(Request.QueryString("exportAll").ToString, Boolean)
 		qry = New ESCore.ESQry
