@@ -57,9 +57,9 @@ Partial Public Class Main_todoBatch
 				Dim chk As HtmlControls.HtmlInputCheckBox = CType(tbbatch.Rows(i).Cells(1).Controls(0), HtmlControls.HtmlInputCheckBox)
 				Dim lblText As WebControls.Label = CType(tbbatch.Rows(i).Cells(1).Controls(1), WebControls.Label)
 				Dim txtValue As HtmlControls.HtmlInputText = CType(tbbatch.Rows(i).Cells(2).Controls(0), HtmlControls.HtmlInputText)
-				' A row is missing when its Id appears anywhere in fldNotNull (a substring match)
-				' and it is unchecked or its value is blank.
-				If fldNotNull.IndexOf(hdValue.Value) <> -1 And (txtValue.Value.Trim = "" Or chk.Checked = False) Then
+				' A row is missing when its Id is one of fldNotNull's and it is unchecked or its value
+				' is blank.
+				If (fldNotNull & ",").IndexOf("," & hdValue.Value & ",") <> -1 And (txtValue.Value.Trim = "" Or chk.Checked = False) Then
 					' Each name gets a leading comma and loses its full-width colon, e.g.
 					' ",Name,Date".
 					flds = flds & "," & lblText.Text.Replace("：", "")

@@ -55,6 +55,13 @@ Public Class StandInRulesTests
         Dim b As Browser = mSite.SignIn("lisi", "123456")
         Const url As String = "main/todoBatch.aspx?tid=1&rtid=1&swiIds=W0801&srcIds=RC0801"
         Assert.Contains("alert('请输入[报销人,日期]中必填项的信息！')", b.Submit(url, "", "btnOk", "确定", "chk14", "on", "txt14", "x"))
+        ' With 14 required and 1 not, 1 is not asked for.
+        SiteFixture.Store("update xlFields set required = 1 - required where id in (1, 14)")
+        Try
+            Assert.Contains("alert('请输入[日期]中必填项的信息！')", b.Submit(url, "", "btnOk", "确定", "chk14", "on", "txt14", "x"))
+        Finally
+            SiteFixture.Store("update xlFields set required = 1 - required where id in (1, 14)")
+        End Try
         Assert.Contains("ReturnDeptsSet(true)", b.Submit(url, "", "btnOk", "确定", "chk1", "on", "txt1", "李四", "chk3", "on", "txt3", "2026-12-14"))
         ' zhangsan does the next task, 财务审核.
         Assert.Contains("批量的报销，请审批", mSite.SignIn("zhangsan", "123456").Get("main/todolist.aspx"))
