@@ -63,10 +63,11 @@ Public Class MainFrameTests
         ' Whichever free item comes first: an item taken by another test leaves the template's list.
         Dim url As String = Regex.Match(b.Submit(list, "btnBatchDowi", "dbGrid1$ctl01$chkSel", "on"), "BatchDowiClick\('([^']*)'\)").Groups(1).Value
         Assert.Matches("todoBatch.aspx\?tid=1&rtid=1&swiIds=WI000\d&srcIds=RC000\d$", url)
-        Assert.Equal("/main/todoBatch.aspx", New Uri(New Uri(mSite.BaseUrl & list), url).AbsolutePath)
+        Dim target As New Uri(New Uri(mSite.BaseUrl & list), url)
+        Assert.Equal("/main/todoBatch.aspx", target.AbsolutePath)
         ' The item stays checked out while the batch page is filled in, until Cancel.
         Dim wi As String = Regex.Match(url, "swiIds=(\w+)").Groups(1).Value
-        Dim batch As String = New Uri(New Uri(mSite.BaseUrl & list), url).PathAndQuery.Substring(1)
+        Dim batch As String = target.PathAndQuery.Substring(1)
         b.Get(batch)
         Assert.Equal("2", CStr(SiteFixture.Store("select lockedBy from workItems where wiId = @p0", wi)))
         Assert.Contains("ReturnDeptsSet(false)", b.Submit(batch, "", "btnCancel", "取消"))
